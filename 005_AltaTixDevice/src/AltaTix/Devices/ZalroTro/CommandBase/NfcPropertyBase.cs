@@ -1,0 +1,24 @@
+using AltaTix.Device;
+using wDevicePortable.Attributes;
+
+namespace AltaTix.Devices.ZalroTro.CommandBase;
+
+[ClassNiceName("Properties")]
+public abstract class NfcPropertyBase : PropertyBase
+{
+    #region Methods
+
+    public override void SetHiddenCategories()
+    {
+        HiddenCategories = GenerateHiddenCategories();
+    }
+
+    protected virtual string GenerateHiddenCategories()
+    {
+        var hideDisplay = DisplayAvailable ? "" : "Display,";
+        var hideRS485 = RS485Available ? "" : "RS485 Settings,";
+        return hideDisplay + hideRS485;
+    }
+
+    #endregion
+}

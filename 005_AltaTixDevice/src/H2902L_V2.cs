@@ -1,0 +1,23 @@
+using AltaTix.Device.RMS;
+using System;
+using AltaTix.Device;
+using AltaTix.Enums;
+using IxlaVia.DeviceBase;
+using IxlaVia.HygroClip;
+using Microsoft.Extensions.Logging;
+using wDevicePortable.Driver.OutputUnit;
+using AltaTix.Device.Exeptions;
+using IxlaVia.EWHSx;
+
+namespace AltaTix.Device
+{
+	public class H2902L_V2 : HC2Base
+	{
+		public static new string DeviceName { get { return "XB20"; } }
+		public static new int Version { get { return 2; } }
+		public static new int FirmwareId { get { return 1003; } }
+		public static new string PortTypes { get { return "USB"; } }
+		public static new string IxlaViaId { get { return "F102"; } }
+		public static new int IxlaViaMinVersion { get { return (3 << 8); } }
+	}
+}

@@ -1,0 +1,22 @@
+using AltaTix.Device.RMS;
+using System;
+using AltaTix.Device;
+using AltaTix.Enums;
+using IxlaVia.DeviceBase;
+using IxlaVia.HygroClip;
+using Microsoft.Extensions.Logging;
+using wDevicePortable.Driver.OutputUnit;
+using AltaTix.Device.Exeptions;
+
+namespace AltaTix.Device
+{
+	public class HC2A : HC2Base
+	{
+		public static new string DeviceName { get { return "HC2A"; } }
+		public static new int Version { get { return 1; } }
+		public static new int FirmwareId { get { return 30; } }
+		public static new string PortTypes { get { return "USB"; } }
+		public static new string IxlaViaId { get { return "F20"; } }
+		public override string HiddenProperties { get; } = "Display,Relais,EnableHumiLimit,UserProtocol,Endstufe,";
+	}
+}

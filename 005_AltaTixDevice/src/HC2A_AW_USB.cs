@@ -1,0 +1,42 @@
+using AltaTix.Device.RMS;
+using System;
+using System.Collections.Generic;
+using AltaTix.Device;
+using AltaTix.Enums;
+using IxlaVia.DeviceBase;
+using IxlaVia.HygroClip;
+using Microsoft.Extensions.Logging;
+using wDevicePortable.Driver.OutputUnit;
+using AltaTix.Device.Exeptions;
+using AltaTix.Interfaces.Enums;
+using AltaTix.Interfaces.Interface;
+
+namespace AltaTix.Device
+{
+	public class HC2A_AW_USB : HC2Base
+	{
+		public static new string DeviceName { get { return "HC2A-AW-USB"; } }
+		public static new int Version { get { return 1; } }
+		public static new int FirmwareId { get { return 1003; } }
+		public static new string PortTypes { get { return "USB,RS232"; } }
+		public static new string IxlaViaId { get { return "F8"; } }
+		public static new int IxlaViaMinVersion { get { return 0; } }
+
+		public override IDeviceCharacteristic Characteristic { get; }
+		public override string HiddenProperties { get; } = "Display,Relais,UserProtocol,HumiUnit,Output,";
+
+		public HC2A_AW_USB()
+		{
+			Characteristic = new HC2A_AW_Characteristic();
+			PortType = InterfaceTyp.RS232;
+		}
+
+		public override void InitAdjust()
+		{
+			Adjust = new List<IAdjust>{  new Hc2AwAdjust() { Driver = this},
+										 new Hc2TempAdjust() { Driver = this}
+										 };
+
+		}
+	}
+}

@@ -1,0 +1,42 @@
+using System;
+using AltaTix.Interfaces.Ext;
+using AltaTix.Interfaces.Interface;
+using IxlaVia.DeviceBase;
+
+namespace AltaTix.Device
+{
+    public class HF32_V2 : HC2Base
+    {
+        public new static string DeviceName
+        {
+            get { return "HF32"; }
+        }
+        public new static int Version
+        {
+            get { return 2; }
+        }
+        public new static int FirmwareId
+        {
+            get { return 1003; }
+        }
+        public new static string PortTypes
+        {
+            get { return "USB"; }
+        }
+        public new static string IxlaViaId
+        {
+            get { return "F32"; }
+        }
+        public new static int IxlaViaMinVersion
+        {
+            get { return 0x0300; }
+        }
+        public override IDeviceCharacteristic Characteristic { get; }
+
+        public HF32_V2()
+        {
+            Characteristic = new HFx_2Wire_Characteristic();
+            Timing = new IxlaViaTiming2L();
+        }
+    }
+}

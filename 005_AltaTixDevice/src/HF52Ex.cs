@@ -1,0 +1,11 @@
+using AltaTix.Interfaces.Interface;
+
+namespace AltaTix.Device
+{
+    public class HF52Ex : HF52
+    {
+        public new static string DeviceName => "HF52-EX";
+        public new static string IxlaViaId => "H59";
+        public new static int FirmwareId => 1013;
+    }
+}

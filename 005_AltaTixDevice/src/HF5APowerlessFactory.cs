@@ -1,0 +1,10 @@
+using AltaTix.Device;
+using AltaTix.Devices.CommandBase;
+using AltaTix.Interfaces.Interface;
+
+namespace AltaTix.Device
+{
+    public class HF5APowerlessFactory:PowerlessFactoryPropertyBase
+    {
+    }
+}

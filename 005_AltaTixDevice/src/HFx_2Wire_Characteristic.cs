@@ -1,0 +1,9 @@
+using AltaTix.Interfaces.Ext;
+
+namespace AltaTix.Device
+{
+    public class HFx_2Wire_Characteristic : HC2Characteristic
+    {
+        public override bool Rs485Address => false;
+    }
+}

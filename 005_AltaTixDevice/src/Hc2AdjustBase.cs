@@ -1,0 +1,17 @@
+using IxlaVia.HMP;
+using AltaTix.Interfaces.Interface;
+using AltaTix.Interfaces.Enums;
+using AltaTix.Interfaces.Classes;
+using AltaTix.Interfaces.Common;
+
+namespace AltaTix.Device
+{
+    public abstract class Hc2AdjustBase: AdjustBase
+    {
+        protected virtual int ResetAdjustTimeout { get { return DefaultResetAdjustTimeout; } }
+        protected Hc2AdjustBase()
+            : base()
+        {
+        }
+    }
+}

@@ -1,0 +1,8 @@
+namespace AltaTix.Device
+{
+    public interface IAutoStartSettingsConverter
+    {
+        void DeSerializeAutoStart(ref string rx);
+        string[] SerializeAutoStart();
+    }
+}

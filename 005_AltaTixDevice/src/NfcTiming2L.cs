@@ -1,0 +1,7 @@
+namespace AltaTix.Device
+{
+    public class NfcTiming2L : NfcTiming
+    {
+        public override int ShortReceiveTimeout { get; set; } = 3200;
+    }
+}

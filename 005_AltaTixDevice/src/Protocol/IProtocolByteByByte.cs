@@ -1,0 +1,9 @@
+using System.Threading.Tasks;
+
+namespace AltaTix.Device.Protocol
+{
+    public interface IProtocolByteByByte
+    {
+        Task TransceiveByteByByteAsync(AltaTix.Interfaces.Interface.IWriteable deviceData);
+    }
+}

@@ -1,0 +1,41 @@
+using System;
+using AltaTix.Interfaces.Ext;
+using AltaTix.Interfaces.Interface;
+using AltaTix.Interfaces.Log;
+using IxlaVia.DeviceBase;
+
+namespace AltaTix.Device
+{
+    /// <summary>
+    /// Oberflächenfühler
+    /// </summary>
+    public class TF5 : HC2Base
+    {
+        public new static string DeviceName
+        {
+            get { return "TF5"; }
+        }
+        public new static int Version
+        {
+            get { return 1; }
+        }
+        public new static int FirmwareId
+        {
+            get { return 1002; }
+        }
+        public new static string PortTypes
+        {
+            get { return "USB"; }
+        }
+        public new static string IxlaViaId
+        {
+            get { return "F105"; }
+        }
+        public new static int IxlaViaMinVersion
+        {
+            get { return 0; }
+        }
+
+        public override string HiddenProperties { get; } = "Relais,UserProtocol,EnableHumiLimit,";
+    }
+}

@@ -1,0 +1,18 @@
+using AltaTix.Interfaces.Ext;
+using AltaTix.Interfaces.Interface;
+using IxlaVia.DeviceBase;
+
+namespace AltaTix.Device
+{
+    public class XB32A : HF73A
+    {
+        public new static string DeviceName
+        {
+            get { return "XB32A"; }
+        }
+        public new static string IxlaViaId
+        {
+            get { return "F203"; }
+        }
+    }
+}

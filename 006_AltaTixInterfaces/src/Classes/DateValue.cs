@@ -1,0 +1,8 @@
+namespace AltaTix.Interfaces.Classes
+{
+    public class DateValue
+    {
+        public required DateTime Date { get; set; }
+        public required float Value { get; set; }
+    }
+}

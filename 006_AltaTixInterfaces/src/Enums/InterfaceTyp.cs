@@ -1,0 +1,20 @@
+namespace AltaTix.Interfaces.Enums
+{
+    /// <summary>
+    /// Interface selection to Port e.g. COM / USB or Wlan
+    /// </summary>
+    [Flags]
+    public enum InterfaceTyp : uint
+    {
+        None = 0,           
+        NFC = (1 << 0),         
+        USB = (1 << 1),         
+        TCP = (1 << 2),         
+        WiFi = (1 << 3),        
+        Rf868 = (1 << 4),       
+        Rf915 = (1 << 5),
+        RS232 = (1 << 6),       
+        NfcPowerless = (1 << 7), 
+        RMS = (1u << 31),
+    }
+}

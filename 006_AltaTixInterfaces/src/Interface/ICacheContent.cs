@@ -1,0 +1,7 @@
+namespace AltaTix.Interfaces.Interface
+{
+    public interface ICacheContent
+    {
+        int Version { get; set; }
+    }
+}

@@ -1,0 +1,8 @@
+namespace AltaTix.Interfaces.Interface
+{
+    public interface ILimitedReadable : IReadable
+    {
+        void InitReadCommands(int maxLength);
+    }
+
+}

@@ -1,0 +1,56 @@
+namespace ZaldaRo.Driver.HygroLog.HygroLogNT
+{
+    public partial class HLNT
+    {
+        public enum HLNTCommands
+        {
+            Empty = 0,
+            Identification = 1,
+            ReadProbes = 2,
+            ReadStatus = 3,
+            WriteLoggConfig = 4,
+            ReadLoggConfig = 5,
+            StopLogging = 6,
+            ReadOption = 7,
+            DeviceLock = 8,
+
+            WriteProperties = 10,
+            ReadProperties = 11,
+            WriteMFG = 12,
+            ReadMFG = 13,
+            ReadFDA = 14,
+            UpdateTime = 15,
+            ReadOptionFDA = 16,
+            WriteLogo = 17,
+            WriteLanguage = 18,
+            ReadFile = 20,
+            GetFileSize = 21,
+            ReadDirectory = 22,
+            GetCFInfo = 23,
+            WriteDigiInt = 24,
+            ReadDigiInt = 25,
+            WriteDigiIntMFG = 26,
+            ReadDigiIntMFG = 27,
+            DeleteFile = 30,
+            AdjustProbe = 31,
+            ReadServiceInfo = 33,
+            WriteServiceInfo = 34,
+            Test = 40,
+            SearchRS485Device = 41,
+            ProgramNewAdress = 42,
+            WriteAlarmCard = 50,
+            ReadAlarmCard = 51,
+            AlarmReadEvent = 52,
+            AlarmWriteMFG = 53,
+            AlarmReadMFG = 54,
+            SetVirtualKey = 57,
+            ReadAlarmCardStatus = 58,
+            AlarmNext = 59,
+            AlarmCardSetTime = 60,
+            WriteIMMFG = 61,
+            ReadIMMFG = 62,
+            WriteIMConfig = 63,
+            ReadIMConfig = 64,
+        }
+    }
+}
