@@ -1,4 +1,4 @@
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace DeviceSimulator;
 
@@ -6,7 +6,7 @@ public class HygroClipAquired : AquiredPoints
 {
     public HygroClipAquired()
     {
-        ReadMode = eReadMode.Calibrated;
+        ReadMode = eReadMode.AdjValues;
         RawValues = new short[100];
         AdjValues = new ushort[100];
         TempValues = new short[100];
@@ -26,7 +26,7 @@ public class HygroClipAquired : AquiredPoints
     public string Read()
     {
         var result = new System.Text.StringBuilder();
-        if (ReadMode == eReadMode.Raw)
+        if (ReadMode == eReadMode.RawValues)
         {
             for (int i = 0; i < Count; i++)
             {
@@ -35,7 +35,7 @@ public class HygroClipAquired : AquiredPoints
                 result.Append(value[1].ToString("D3")).Append(';');
             }
         }
-        else if (ReadMode == eReadMode.Calibrated)
+        else if (ReadMode == eReadMode.AdjValues)
         {
             for (int i = 0; i < Count; i++)
             {
@@ -44,7 +44,7 @@ public class HygroClipAquired : AquiredPoints
                 result.Append(value[1].ToString("D3")).Append(';');
             }
         }
-        else if (ReadMode == eReadMode.Temperature)
+        else if (ReadMode == eReadMode.TempValues)
         {
             for (int i = 0; i < Count; i++)
             {

@@ -1,4 +1,4 @@
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace DeviceSimulator;
 
@@ -14,6 +14,11 @@ public class HygroClipFactory : DeviceMFG
         FixedValues = true;
         HumiMeasure = true;
         TempMeasure = true;
+    }
+
+    public bool AddressValid(int address)
+    {
+        return address is >= 0 and <= 51;
     }
 
     public string Read()

@@ -1,4 +1,4 @@
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace DeviceSimulator;
 
@@ -12,13 +12,15 @@ public class HygroClipFda : DeviceFDAInfo
         [
             10,
             35,
-            80
+            80,
+            0, 0, 0, 0, 0, 0, 0
         ];
         OriginalTempDate = new DateTime(2022, 3, 29);
         OriginalTempCount = 1;
         OriginalTempPoints =
         [
-            23
+            23,
+            0
         ];
     }
 

@@ -1,4 +1,4 @@
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace DeviceSimulator;
 

@@ -1,7 +1,7 @@
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace DeviceSimulator;
 
@@ -98,19 +98,19 @@ public class IxlaViaSim
         else if (rx.Contains(DeviceAcquired.ReadCommand1))
         {
             // 補正点メモリ読み出し
-            DeviceAcquired.ReadMode = AquiredPoints.eReadMode.Raw;
+            DeviceAcquired.ReadMode = AquiredPoints.eReadMode.RawValues;
             result = "{F" + BusAddressString + "erd " + DeviceAcquired.Read() + "}\r";
         }
         else if (rx.Contains(DeviceAcquired.ReadCommand2))
         {
             // 補正点メモリ読み出し
-            DeviceAcquired.ReadMode = AquiredPoints.eReadMode.Calibrated;
+            DeviceAcquired.ReadMode = AquiredPoints.eReadMode.AdjValues;
             result = "{F" + BusAddressString + "erd " + DeviceAcquired.Read() + "}\r";
         }
         else if (rx.Contains(DeviceAcquired.ReadCommand3))
         {
             // 補正点メモリ読み出し
-            DeviceAcquired.ReadMode = AquiredPoints.eReadMode.Temperature;
+            DeviceAcquired.ReadMode = AquiredPoints.eReadMode.TempValues;
             result = "{F" + BusAddressString + "erd " + DeviceAcquired.Read() + "}\r";
         }
         else if (rx.Contains(DeviceStatus.ReadCommand))
@@ -145,8 +145,8 @@ public class IxlaViaSim
         }
         else if (rx.Contains("ERD"))
         {
-            // メモリ読み出し(addressは全て同じと仮定。）
-            result = "{F" + BusAddressString + "erd 000;000;}\r";
+            // メモリ読み出し(ブロックの一部）
+            result = "{F" + BusAddressString + "erd " + ReadPart(rx) + "}\r";
         }
         else if (rx.Contains("REN"))
         {
@@ -162,7 +162,18 @@ public class IxlaViaSim
         return result;
     }
 
-    private byte ParseBusAddress(string receiveString)
+    private string ReadPart(string rx)
+    {
+        string[] items = rx.Split(';');
+        int address = int.Parse(items[1]);
+        (int start, string data) block = DeviceProperty.AddressValid(address) ? (52, DeviceProperty.Read())
+            : DeviceFda.AddressValid(address) ? (1698, DeviceFda.Read())
+            : DeviceFactory.AddressValid(address) ? (0, DeviceFactory.Read()) : (address, "000;000;");
+        return string.Concat(block.data.Split(';', StringSplitOptions.RemoveEmptyEntries)
+            .Skip(address - block.start).Take(int.Parse(items[2])).Select(b => b + ";"));
+    }
+
+        private byte ParseBusAddress(string receiveString)
     {
         byte busAddress = BusAddressError;
         string[] items = receiveString.Split(';');
@@ -199,6 +210,10 @@ public class IxlaViaSim
         {
             DeviceAcquired.Write(rx);
             DeviceStatus.SetAcquired(DeviceAcquired.Count);
+        }
+        else if (DeviceFactory.AddressValid(address))
+        {
+            DeviceFactory.Write(rx);
         }
         else
         {
@@ -285,6 +300,7 @@ public class IxlaViaSim
 
     public void Stop()
     {
+        Abort = true;
         if (_Server != null)
         {
             _Server.Stop();
@@ -330,7 +346,7 @@ public class IxlaViaSim
                         string sendString = ReceiveData(receiveString);
                         // Process the data sent by the client.
 
-                        byte[] msg = System.Text.Encoding.ASCII.GetBytes(sendString);
+                        byte[] msg = System.Text.Encoding.UTF8.GetBytes(sendString);
 
                         // Send back a response.
                         stream.Write(msg, 0, msg.Length);

@@ -118,7 +118,7 @@ Partial Public Class DeviceBase
                                 ' first address, and its length field grows by 16.
                                 Line = Line.Remove(0, 6)
                                 StringList(StringList.Count - 1) = StringList(StringList.Count - 1).Remove(0, 2)
-                                StringList(StringList.Count - 1) = Format(lastLineLength + 16, "X2") & StringList(StringList.Count - 1) & Line
+                                StringList(StringList.Count - 1) = FormatHex(lastLineLength + 16, "X2") & StringList(StringList.Count - 1) & Line
                                 StartAddr += 16
                             Else
                                 StringList.Add(Line)
@@ -134,7 +134,7 @@ Partial Public Class DeviceBase
                 ' the total is kept to 16 bits.
                 CheckSum = (CheckSum + ((flashAddrChecksum - flashAddrCode) - LineLength) * 255) Mod 65536
                 ' The last record writes 4 bytes at the checksum address: the checksum, then FFFF.
-                StringList.Add("04" & Format(flashAddrChecksum And 65535, "X") & Format(CheckSum Mod 65536, "X").PadLeft(4, "0"c) & "FFFF")   'Die neu berechnete Checksumme speichern
+                StringList.Add("04" & FormatHex(flashAddrChecksum And 65535, "X") & FormatHex(CheckSum Mod 65536, "X").PadLeft(4, "0"c) & "FFFF")   'Die neu berechnete Checksumme speichern
 
             Catch ex As Exception
                 If reader IsNot Nothing Then

@@ -16,6 +16,11 @@ Partial Public MustInherit Class LimitedReadPropertyBase
     Public MustOverride Sub SetData(ByRef DataString As String) Implements IReadProperty.SetData
 
     ''' <summary>
+    ''' read command of the whole property; InitReadCommands splits it
+    ''' </summary>
+    Public MustOverride ReadOnly Property ReadCommand As String
+
+    ''' <summary>
     ''' List of read commands if the desired property is to big and will cause overflow in the device
     ''' </summary>
     <Browsable(False)> Public Property ReadCommands As List(Of String) Implements ILimitedReadLength.ReadCommands

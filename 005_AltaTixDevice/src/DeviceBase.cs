@@ -385,7 +385,7 @@ public abstract class DeviceBase : IDevice
 
                     if (_Abort)
                     {
-                        throw new PortException(ErrorCode.ErrorAbort, "Read aborted");
+                        throw new PortException(ErrorCode.Abort, "Read aborted");
                     }
 
                     if (deviceData.ReadPartsCount > 1 && Timing.MultipartDelay> 0)
@@ -401,7 +401,7 @@ public abstract class DeviceBase : IDevice
             }
             catch (TimeoutException e)
             {
-                result = $"Error {(int)ErrorCode.ErrorTimeout}: {e.Message}";
+                result = $"Error {(int)ErrorCode.Timeout}: {e.Message}";
             }
             catch (PortException e)
             {
@@ -419,7 +419,7 @@ public abstract class DeviceBase : IDevice
         }
         else
         {
-            result = $"Error {(int)ErrorCode.ErrorComOccupied}: Resource {PortDriver.Address} not available";
+            result = $"Error {(int)ErrorCode.ResourceLocked}: Resource {PortDriver.Address} not available";
         }
 
         return result;
@@ -500,7 +500,7 @@ public abstract class DeviceBase : IDevice
 
                     if (_Abort)
                     {
-                        throw new PortException(ErrorCode.ErrorAbort, "Read aborted");
+                        throw new PortException(ErrorCode.Abort, "Read aborted");
                     }
 
                     if (deviceData.ReadPartsCount > 1 && timing.MultipartDelay > 0)
@@ -516,7 +516,7 @@ public abstract class DeviceBase : IDevice
             }
             catch (TimeoutException e)
             {
-                result = $"Error {(int)ErrorCode.ErrorTimeout}: {e.Message}";
+                result = $"Error {(int)ErrorCode.Timeout}: {e.Message}";
             }
             catch (PortException e)
             {
@@ -534,7 +534,7 @@ public abstract class DeviceBase : IDevice
         }
         else
         {
-            result = $"Error {(int)ErrorCode.ErrorComOccupied}: Resource {PortDriver.Address} not available";
+            result = $"Error {(int)ErrorCode.ResourceLocked}: Resource {PortDriver.Address} not available";
         }
 
         return result;
@@ -597,7 +597,7 @@ public abstract class DeviceBase : IDevice
 
                     if (_Abort)
                     {
-                        throw new PortException(ErrorCode.ErrorAbort, "Write aborted");
+                        throw new PortException(ErrorCode.Abort, "Write aborted");
                     }
 
                     if (deviceData.WritePartsCount > 1 && Timing.MultipartDelay > 0)
@@ -613,7 +613,7 @@ public abstract class DeviceBase : IDevice
             }
             catch (TimeoutException e)
             {
-                result = $"Error {(int)ErrorCode.ErrorTimeout}: {e.Message}";
+                result = $"Error {(int)ErrorCode.Timeout}: {e.Message}";
             }
             catch (PortException e)
             {
@@ -631,7 +631,7 @@ public abstract class DeviceBase : IDevice
         }
         else
         {
-            result = $"Error {(int)ErrorCode.ErrorComOccupied}: Resource {PortDriver.Address} not available";
+            result = $"Error {(int)ErrorCode.ResourceLocked}: Resource {PortDriver.Address} not available";
         }
 
         return result;
@@ -690,7 +690,7 @@ public abstract class DeviceBase : IDevice
 
                     if (_Abort)
                     {
-                        throw new PortException(ErrorCode.ErrorAbort, "Write aborted");
+                        throw new PortException(ErrorCode.Abort, "Write aborted");
                     }
 
                     if (deviceData.WritePartsCount > 1 && Timing.MultipartDelay > 0)
@@ -706,7 +706,7 @@ public abstract class DeviceBase : IDevice
             }
             catch (TimeoutException e)
             {
-                result = $"Error {(int)ErrorCode.ErrorTimeout}: {e.Message}";
+                result = $"Error {(int)ErrorCode.Timeout}: {e.Message}";
             }
             catch (PortException e)
             {
@@ -724,7 +724,7 @@ public abstract class DeviceBase : IDevice
         }
         else
         {
-            result = $"Error {(int)ErrorCode.ErrorComOccupied}: Resource {PortDriver.Address} not available";
+            result = $"Error {(int)ErrorCode.ResourceLocked}: Resource {PortDriver.Address} not available";
         }
 
         return result;

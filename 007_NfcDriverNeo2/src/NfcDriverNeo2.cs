@@ -118,7 +118,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PERIPHERAL_COM_CTOR_ERROR, "NFC-NEO2: Ctor Error, " + ex.Message);
+                throw new PortException(ErrorCode.UnknownPortError, "NFC-NEO2: Ctor Error, " + ex.Message);
             }
         }
 
@@ -157,7 +157,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PERIPHERAL_COM_WRITE_FAIL, "NFC: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "NFC: Write Error, " + ex.Message);
             }
         }
         public async Task WriteAsync(MemoryStream data)
@@ -175,7 +175,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PERIPHERAL_COM_WRITE_FAIL, "NFC: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "NFC: Write Error, " + ex.Message);
             }
         }
 
@@ -217,7 +217,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PERIPHERAL_COM_WRITE_FAIL, "NFC: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "NFC: Read Error, " + ex.Message);
             }
 
         }
@@ -301,7 +301,7 @@ namespace NfcDriverNeo2
             }
             catch (PortException ex)
             {
-                if (ex.ResultCode == ErrorCode.PERIPHERAL_COM_READ_FAIL) // com data exchange occurs a timeout.
+                if (ex.ResultCode == ErrorCode.Timeout) // com data exchange occurs a timeout.
                 {
                     //Put the reader awake by sending invenotry command
                     Task.Delay(100).Wait();
@@ -558,7 +558,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PERIPHERAL_COM_CTOR_ERROR, "NFC-NEO2: Ctor Error, " + ex.Message);
+                throw new PortException(ErrorCode.UnknownPortError, "NFC-NEO2: Ctor Error, " + ex.Message);
             }
         }
 
@@ -616,7 +616,7 @@ namespace NfcDriverNeo2
 
                 if (writeResult.IsWriteError)
                 {
-                    throw new PortException(ErrorCode.PERIPHERAL_COM_WRITE_FAIL, 
+                    throw new PortException(ErrorCode.PortError, 
                         "NFC Error: Writing block error!");
                 }
 
@@ -628,7 +628,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PERIPHERAL_COM_WRITE_FAIL, "NFC: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "NFC: Write Error, " + ex.Message);
             }
         }
 

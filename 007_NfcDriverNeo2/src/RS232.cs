@@ -124,7 +124,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.EXCEPTION, "RS232: Ctor Error, " + ex.Message);
+                throw new PortException(ErrorCode.UnknownPortError, "RS232: Ctor Error, " + ex.Message);
             }
         }
         #endregion
@@ -145,7 +145,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.EXCEPTION, "RS232: GetPortAdresses Error, " + ex.Message);
+                throw new PortException(ErrorCode.UnknownPortError, "RS232: GetPortAdresses Error, " + ex.Message);
             }
         }
 
@@ -160,7 +160,7 @@ namespace NfcDriverNeo2
             {
                 if (!this.Open())
                 {
-                    throw new PortException(ErrorCode.PORTERROR, "RS232: Port Open Error - Write");
+                    throw new PortException(ErrorCode.PortError, "RS232: Port Open Error - Write");
                 }
 
                 this._SerialPort.DiscardInBuffer();
@@ -173,7 +173,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PORTERROR, "RS232: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "RS232: Write Error, " + ex.Message);
             }
         }
 
@@ -198,7 +198,7 @@ namespace NfcDriverNeo2
             {
                 if (!this.Open())
                 {
-                    throw new PortException(ErrorCode.PORTERROR, "RS232: Port Open Error - Read");
+                    throw new PortException(ErrorCode.PortError, "RS232: Port Open Error - Read");
                 }
 
                 MemoryStream returnData = this.ReadAvailable();
@@ -212,7 +212,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PORTERROR, "RS232: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "RS232: Read Error, " + ex.Message);
             }
         }
 
@@ -237,7 +237,7 @@ namespace NfcDriverNeo2
             {
                 if (!this.Open())
                 {
-                    throw new PortException(ErrorCode.PORTERROR, $"RS232: Port Open Error - Read(count = {count})");
+                    throw new PortException(ErrorCode.PortError, $"RS232: Port Open Error - Read(count = {count})");
                 }
 
                 byte[] buffer = this.ReadBytes(count);
@@ -250,7 +250,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PORTERROR, "RS232: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "RS232: Read Error, " + ex.Message);
             }
         }
 
@@ -356,7 +356,7 @@ namespace NfcDriverNeo2
 
             if (result < count)
             {
-                throw new PortException(ErrorCode.TIMEOUT, "RS232: Read Timeout");
+                throw new PortException(ErrorCode.Timeout, "RS232: Read Timeout");
             }
 
             return byteArray;
@@ -426,7 +426,7 @@ namespace NfcDriverNeo2
             }
             catch (Exception ex)
             {
-                throw new PortException(ErrorCode.PORTERROR, "RS232: Port open error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "RS232: Port open error, " + ex.Message);
             }
 
             return this.IsOpen;

@@ -184,7 +184,7 @@ namespace WinUsbFtdi
             }
             catch (Exception e)
             {
-                throw new PortException(ErrorCode.PortCommError, "USB: Write Error, " + e.Message);
+                throw new PortException(ErrorCode.PortError, "USB: Write Error, " + e.Message);
             }
         }
         public Task WriteAsync(MemoryStream data)
@@ -207,7 +207,7 @@ namespace WinUsbFtdi
             }
             catch (Exception e)
             {
-                throw new PortException(ErrorCode.PortCommError, "USB: Read Error, " + e.Message);
+                throw new PortException(ErrorCode.PortError, "USB: Read Error, " + e.Message);
             }
         }
         public Task<MemoryStream> ReadAsync()
@@ -227,7 +227,7 @@ namespace WinUsbFtdi
             }
             catch (Exception e)
             {
-                throw new PortException(ErrorCode.PortCommError, "USB: Read Error, " + e.Message);
+                throw new PortException(ErrorCode.PortError, "USB: Read Error, " + e.Message);
             }
         }
         public Task<MemoryStream> ReadAsync(int count)
@@ -240,7 +240,7 @@ namespace WinUsbFtdi
         {
             if (_PortLocationID == null && _PortSerial == null)
             {
-                throw new PortException(ErrorCode.PortCommError, "USB: Port not defined");
+                throw new PortException(ErrorCode.PortError, "USB: Port not defined");
             }
 
             if (!IsOpen)
@@ -259,7 +259,7 @@ namespace WinUsbFtdi
                 if (status != 0)
                 {
                     _FtHandle = IntPtr.Zero;
-                    throw new PortException(ErrorCode.PortCommError, "USB: Port open error");
+                    throw new PortException(ErrorCode.PortError, "USB: Port open error");
                 }
 
                 SetConfig(Settings);
@@ -475,7 +475,7 @@ namespace WinUsbFtdi
             var read = ReadBytes(count, ref ret, ReceiveTimeout1 + TimeoutOffset);
             if (read < count)
             {
-                throw new PortException(ErrorCode.PortCommTimeout, "USB: Read Timeout");
+                throw new PortException(ErrorCode.Timeout, "USB: Read Timeout");
             }
             return ret;
         }

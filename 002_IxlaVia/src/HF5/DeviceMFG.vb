@@ -359,6 +359,12 @@ Public Class DeviceMFG
         End Set
     End Property
 
+    ''' <summary>
+    ''' page and write command that DeviceProperties uses for its part of the same memory
+    ''' </summary>
+    Public Const Read_Page As String = "0"
+    Public Const Write_Page As String = "EWR"
+
     Public ReadOnly Property ReadCommand As String
         Get
             ' 042 equals the size of Data, which is the block SetData expects back.

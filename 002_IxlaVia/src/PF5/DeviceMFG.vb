@@ -2,9 +2,6 @@ Imports System.ComponentModel
 Imports System.Net.NetworkInformation
 Imports System.Text
 Imports System.Xml.Serialization
-Imports IxlaVia.Common.Ethernet
-Imports IxlaVia.Common.Device
-Imports IxlaVia.Common.BaseClass
 
 Namespace PF5
 ''' <summary>

@@ -17,6 +17,7 @@ namespace AltaTix.Interfaces.Enums
         Abort                           = 102,     // Transceive was Aborted, newx received
         NfcNotFoundError                = 103,     // Kein Device gefunden
         UnknownPortError                = 104,
+        PERIPHAL_POWER_SUPPLY_ABNORMAL  = 105,     // NFC reader: field power supply abnormal
         HeaderTypeError                 = 200,     // Wrong header type returned
         HeaderVersionNotSupported       = 201,     // Wrong header version des devices
         CommandNumberError              = 202,     // command_no not accepted / Wrong cmd returned

@@ -92,7 +92,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP: Write Error, " + ex.Message);
             }
         }
 
@@ -110,7 +110,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP: Write Error, " + ex.Message);
             }
         }
 
@@ -145,7 +145,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP: Read Error, " + ex.Message);
             }
         }
 
@@ -192,7 +192,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP: Read Error, " + ex.Message);
             }
         }
 
@@ -264,7 +264,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP: Read Error, " + ex.Message);
             }
         }
 
@@ -310,7 +310,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP: Read Error, " + ex.Message);
             }
         }
 
@@ -330,11 +330,11 @@ namespace AltaTix.PortDriver
             }
             catch (SocketException ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP " + this.IpAddress + ": " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP " + this.IpAddress + ": " + ex.Message);
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.OpenFailed, "TCP " + this.IpAddress + ": " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP " + this.IpAddress + ": " + ex.Message);
             }
 
         }
@@ -357,15 +357,15 @@ namespace AltaTix.PortDriver
             }
             catch (OperationCanceledException)
             {
-                throw new PortException(ErrorCode.IoError, "TCP: Port Open Timeout");
+                throw new PortException(ErrorCode.PortError, "TCP: Port Open Timeout");
             }
             catch (SocketException ex)
             {
-                throw new PortException(ErrorCode.IoError, "TCP " + this.IpAddress + ": " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP " + this.IpAddress + ": " + ex.Message);
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.OpenFailed, "TCP " + this.IpAddress + ": " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "TCP " + this.IpAddress + ": " + ex.Message);
             }
 
         }

@@ -100,7 +100,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "UDP: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP: Write Error, " + ex.Message);
             }
 
         }
@@ -131,7 +131,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "UDP: Write Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP: Write Error, " + ex.Message);
             }
 
         }
@@ -159,7 +159,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "UDP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP: Read Error, " + ex.Message);
             }
         }
 
@@ -187,7 +187,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "UDP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP: Read Error, " + ex.Message);
             }
         }
 
@@ -216,7 +216,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "UDP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP: Read Error, " + ex.Message);
             }
         }
 
@@ -245,7 +245,7 @@ namespace AltaTix.PortDriver
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.IoError, "UDP: Read Error, " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP: Read Error, " + ex.Message);
             }
         }
 
@@ -274,11 +274,11 @@ namespace AltaTix.PortDriver
             }
             catch (SocketException ex)
             {
-                throw new PortException(ErrorCode.IoError, "UDP " + this.IpAddress + ": " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP " + this.IpAddress + ": " + ex.Message);
             }
             catch (System.Exception ex)
             {
-                throw new PortException(ErrorCode.OpenFailed, "UDP " + this.IpAddress + ": " + ex.Message);
+                throw new PortException(ErrorCode.PortError, "UDP " + this.IpAddress + ": " + ex.Message);
             }
         }
 

@@ -1,0 +1,24 @@
+using AltaTix.Interfaces.Classes;
+using AltaTix.Interfaces.Enums;
+using NfcDriverNeo2;
+using WinUsbFtdi;
+
+namespace AltaTix.Tests;
+
+public class PortDriverTests
+{
+    [Fact]
+    public void UsbPortNames_WithoutFtdiLibrary_AreEmpty()
+    {
+        Assert.Empty(USB.GetPortNames());
+    }
+
+    [Fact]
+    public void Rs232Write_ToMissingPort_RaisesPortError()
+    {
+        var port = new RS232 { Address = "/dev/ttyNONE9" };
+
+        var ex = Assert.Throws<PortException>(() => port.Write(new MemoryStream([0x7b])));
+        Assert.Equal(ErrorCode.PortError, ex.ResultCode);
+    }
+}

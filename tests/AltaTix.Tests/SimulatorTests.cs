@@ -1,0 +1,57 @@
+namespace AltaTix.Tests;
+
+public class SimulatorTests : IClassFixture<SimulatorFixture>
+{
+    private readonly SimulatorFixture _Sim;
+
+    public SimulatorTests(SimulatorFixture sim) => _Sim = sim;
+
+    [Fact]
+    public void Rdd_ReturnsHumidityTemperatureAndSerial()
+    {
+        var reply = _Sim.Send("RDD");
+
+        Assert.StartsWith("{F" + _Sim.Sim.BusAddressString + "rdd 001;", reply);
+        Assert.Contains($";{_Sim.Sim.Humi:0.00};%rh;", reply);
+        Assert.Contains($";{_Sim.Sim.Temp:0.00};°C;", reply);
+        Assert.Contains($";{_Sim.Sim.Serial};HC2ASim;", reply);
+    }
+
+    [Fact]
+    public void Ewr_IntoEachBlock_IsReadBackByWholeAndPartErd()
+    {
+        Assert.EndsWith("ewr OK}\r", _Sim.Send("EWR 0;0060;011;022;"));
+        Assert.EndsWith("ewr OK}\r", _Sim.Send("EWR 0;0010;033;"));
+
+        var props = _Sim.Send("ERD 0;052;155;").Split(' ')[1].Split(';');
+        Assert.Equal(["011", "022"], props[8..10]);
+        Assert.Equal("erd 011;022;000;}\r", _Sim.Send("ERD 0;060;003;")[4..]);
+        Assert.Contains("erd 033;", _Sim.Send("ERD 0;010;001;"));
+        Assert.True(_Sim.Sim.Running);
+    }
+
+    [Fact]
+    public void FdaBlock_HoldsTheOriginalAdjustPoints()
+    {
+        var fda = _Sim.Send("ERD 0;1698;123;").Split(' ')[1].Split(';');
+        // points are little-endian hundredths from byte 10: 10.00, 35.00, 80.00
+        Assert.Equal(["232", "003", "172", "013", "064", "031"], fda[10..16]);
+    }
+
+    [Fact]
+    public void HcaAcquireAndAdjust_ShiftsTheHumidity()
+    {
+        var before = _Sim.Sim.Humi;
+        _Sim.Send("HCA 1;1;0;" + (before + 5).ToString("0.00") + ";");
+        _Sim.Send("HCA 1;1;1;0.00;");
+
+        Assert.Contains($";{before + 5:0.00};%rh;", _Sim.Send("RDD"));
+    }
+
+    [Fact]
+    public void Ren_ChangesTheBusAddressOfReplies()
+    {
+        Assert.Equal("{F42ren OK}\r", _Sim.Send("REN 0;42;"));
+        Assert.StartsWith("{F42rdd", _Sim.Send("RDD"));
+    }
+}
