@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Classes;
-using AltaTix.Interfaces.Common;
 
 namespace AltaTix.Device
 {

@@ -1,6 +1,6 @@
 using AltaTix.Interfaces.Interface;
-using IxlaVia.DeviceBase;
-using IxlaVia.HygroClip;
+using static IxlaVia.DeviceBase;
+using static IxlaVia.HygroClip;
 using System;
 using System.Threading.Tasks;
 

@@ -2,11 +2,9 @@ namespace AltaTix.Device;
 
 using AltaTix.Interfaces.Interface;
 using AltaTix.Interfaces.Classes;
-using AltaTix.Interfaces.Utility;
 using IxlaVia.HL1;
 using AltaTix.Device.Protocol;
 
-using AltaTix.Device.Utility;
 using Microsoft.Extensions.Logging;
 
 public abstract class AzLogging : LoggingBase

@@ -6,7 +6,6 @@ using IxlaVia.HL1;
 using System.ComponentModel;
 using System.Text;
 using System.Text.Json.Serialization;
-using AltaTix.Device.Utility;
 
 public class AzMultiProperties : PropertyBase, IAutoStartSettingsConverter
 {

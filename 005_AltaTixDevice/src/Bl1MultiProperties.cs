@@ -3,8 +3,6 @@ using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 using IxlaVia;
-using IxlaVia.Command;
-using IxlaVia.HK1;
 using IxlaVia.HL1;
 using System.ComponentModel;
 

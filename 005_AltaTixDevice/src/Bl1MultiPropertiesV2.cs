@@ -3,7 +3,6 @@ using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 using IxlaVia;
-using IxlaVia.Command;
 using System;
 using System.ComponentModel;
 

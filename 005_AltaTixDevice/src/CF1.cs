@@ -1,10 +1,8 @@
-using AzDevice;
 using AzDevice.CF1;
 using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using IxlaVia.Command;
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;

@@ -1,10 +1,8 @@
-using AzDevice;
 using AzDevice.CL11;
 using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using AltaTix.Interfaces.Serial;
 using System;
 using System.IO;
 using System.Linq;

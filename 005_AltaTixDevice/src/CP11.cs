@@ -1,11 +1,9 @@
-using AzDevice;
 using AzDevice.CL11;
 using AzDevice.CP11;
 using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using IxlaVia.Command;
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;

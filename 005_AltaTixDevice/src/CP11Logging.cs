@@ -1,4 +1,3 @@
-using AzDevice;
 using AzDevice.CP11;
 using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;

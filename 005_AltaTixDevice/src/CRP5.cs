@@ -3,12 +3,10 @@ using System.Collections.Generic;
 using System.Threading.Tasks;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Interfaces.Enums;
-using AltaTix.Device.Exeptions;
 using AltaTix.Device.RMS;
 using AltaTix.Device.Protocol;
 using IxlaVia.CRP5;
 using Microsoft.Extensions.Logging;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

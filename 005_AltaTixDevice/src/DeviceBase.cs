@@ -1,6 +1,5 @@
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
-using AltaTix.Interfaces.Extensions;
 using AltaTix.Interfaces.Interface;
 using System.Reflection;
 
@@ -441,7 +440,7 @@ public abstract class DeviceBase : IDevice
 
     protected void CloseDriver()
     {
-        PortDriver.Close();
+        PortDriver.Close(Timing.CloseDelay);
     }
 
     private void Transceive(IReadable deviceData)
@@ -841,4 +840,6 @@ public abstract class DeviceBase : IDevice
     {
         return true;
     }
+
+    public virtual IEnumerable<Attribute> GetAdditionalPropertyAttributes(string propertyName, object? propertyData = null) => [];
 }

@@ -115,5 +115,24 @@ namespace AltaTix.Device
             T VARIABLE = _IxlaViaObject;
             VARIABLE.InitReadCommands(220);
         }
+
+        public override void SerializeReadParameter(MemoryStream data)
+        {
+            T VARIABLE = _IxlaViaObject;
+            byte[] COMMAND_ARRAY = VARIABLE.ReadCommand;
+
+            MemoryStream PAYLOAD = new();
+            VARIABLE.SerializeReadParameter(PAYLOAD);
+
+            _Protocol.GetProtocollStream(COMMAND_ARRAY, PAYLOAD).WriteTo(data);
+        }
+
+        public override void DeSerialize(MemoryStream data)
+        {
+            MemoryStream PAYLOAD = _Protocol.GetPayload(data);
+
+            T VARIABLE = _IxlaViaObject;
+            VARIABLE.DeSerialize(PAYLOAD);
+        }
     }
 }

@@ -2,12 +2,10 @@ using System;
 using System.Threading.Tasks;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Interfaces.Enums;
-using AltaTix.Device.Exeptions;
 using AltaTix.Device.RMS;
 using AltaTix.Device.Protocol;
 using Microsoft.Extensions.Logging;
 using IxlaVia.DralaRix;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

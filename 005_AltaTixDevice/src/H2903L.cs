@@ -2,12 +2,7 @@ using AltaTix.Device.RMS;
 using System;
 using AltaTix.Device;
 using AltaTix.Enums;
-using IxlaVia.DeviceBase;
-using IxlaVia.HygroClip;
 using Microsoft.Extensions.Logging;
-using wDevicePortable.Driver.OutputUnit;
-using AltaTix.Device.Exeptions;
-using IxlaVia.EWHSx;
 
 namespace AltaTix.Device
 {

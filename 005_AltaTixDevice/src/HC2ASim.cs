@@ -3,11 +3,10 @@ using AltaTix.Enums;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 using Microsoft.Extensions.Logging;
-using IxlaVia.DeviceBase;
-using IxlaVia.HygroClip;
+using static IxlaVia.DeviceBase;
+using static IxlaVia.HygroClip;
 using System;
 using System.Collections.Generic;
-using wDevicePortable.Driver.OutputUnit;
 
 namespace AltaTix.Device
 {

@@ -3,10 +3,6 @@ using System.Collections.Generic;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Device.RMS;
 using AltaTix.Enums;
-using IxlaVia.DeviceBase;
-using IxlaVia.HygroClip;
-using wDevicePortable.Driver.OutputUnit;
-using AltaTix.Device.Exeptions;
 
 namespace AltaTix.Device
 {

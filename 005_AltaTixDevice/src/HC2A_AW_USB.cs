@@ -3,11 +3,7 @@ using System;
 using System.Collections.Generic;
 using AltaTix.Device;
 using AltaTix.Enums;
-using IxlaVia.DeviceBase;
-using IxlaVia.HygroClip;
 using Microsoft.Extensions.Logging;
-using wDevicePortable.Driver.OutputUnit;
-using AltaTix.Device.Exeptions;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 

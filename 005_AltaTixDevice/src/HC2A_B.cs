@@ -1,5 +1,5 @@
 using AltaTix.Interfaces.Interface;
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel.DataAnnotations;

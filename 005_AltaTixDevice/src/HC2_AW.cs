@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
-using AltaTix.Interfaces.Ext;
 using AltaTix.Interfaces.Interface;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

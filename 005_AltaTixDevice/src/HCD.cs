@@ -1,14 +1,9 @@
 using System;
 using System.Collections.Generic;
-using wDevicePortable.Driver.Measurement;
 using wDevicePortable.Driver.Properties;
 using AltaTix.Enums;
 using AltaTix.Device.RMS;
 using AltaTix.Interfaces.Interface;
-using wDevicePortable.Driver.OutputUnit;
-using wDevicePortable.Driver.Logging;
-using wDevicePortable.Driver.StandardSetPoint;
-using wDevicePortable.Driver.DeviceBase;
 
 namespace AltaTix.Device
 {

@@ -1,7 +1,5 @@
 using System;
-using AltaTix.Interfaces.Ext;
 using AltaTix.Interfaces.Interface;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

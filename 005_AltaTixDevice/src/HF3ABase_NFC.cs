@@ -1,6 +1,5 @@
 using AltaTix.Interfaces.Interface;
 using AltaTix.Devices;
-using HF3A.Interface;
 using System.Collections.Generic;
 
 namespace AltaTix.Device

@@ -1,7 +1,6 @@
 using System.Collections.Generic;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Device.RMS;
-using HF3A.Interface;
 
 namespace AltaTix.Device
 {

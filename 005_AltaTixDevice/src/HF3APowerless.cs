@@ -1,4 +1,3 @@
-using HF5A.Interface;
 using AltaTix.Device;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Devices;

@@ -1,7 +1,5 @@
 using AltaTix.Devices.Enums;
-using AltaTix.Devices.Extensions;
 using AltaTix.Devices.ZalroTro.CommandBase;
-using AltaTix.Interfaces.Attributes;
 using System.ComponentModel;
 using System.Xml.Serialization;
 

@@ -1,4 +1,3 @@
-using wDevicePortable;
 
 namespace AltaTix.Device
 {

@@ -1,13 +1,5 @@
 using AltaTix.Device.RMS;
-using AltaTix.Devices.Commands;
-using AltaTix.Devices.Commands.Eeprom;
-using AltaTix.Devices.Commands.Info;
-using AltaTix.Devices.Commands.Manipulation;
-using AltaTix.Devices.Commands.Measurements;
-using AltaTix.Devices.Commands.WriteMeasureData;
 using AltaTix.Interfaces.Enums;
-using AltaTix.Tool.Commands.Shared;
-using wDevicePortable.Driver.PlugAndPlay;
 using wDevicePortable.Driver.Properties;
 
 namespace AltaTix.Device

@@ -1,5 +1,4 @@
 using AltaTix.Devices.ZalroTro.CommandBase;
-using AltaTix.Devices.IxlaVia;
 using System.ComponentModel;
 
 namespace AltaTix.Device;

@@ -1,6 +1,4 @@
-using AltaTix.Interfaces.Ext;
 using AltaTix.Interfaces.Interface;
-using IxlaVia.Adjust;
 
 namespace AltaTix.Device
 {

@@ -1,4 +1,3 @@
-using AltaTix.Interfaces.Ext;
 using AltaTix.Interfaces.Interface;
 
 namespace AltaTix.Device

@@ -1,3 +1,4 @@
+using AltaTix.Devices.ZalroTro.CommandBase;
 using System.IO;
 using System.ComponentModel;
 using AltaTix.Device;

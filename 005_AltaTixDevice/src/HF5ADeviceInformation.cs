@@ -29,6 +29,10 @@ namespace AltaTix.Device
 
         public override byte[] WriteCommand => new byte[] { 0x07, 0x01 };
 
+        public override void Serialize(MemoryStream ms)
+        {
+        }
+
         public override void DeSerialize(MemoryStream ms)
         {
             FirmwareVersion = ms.ReadUShort();

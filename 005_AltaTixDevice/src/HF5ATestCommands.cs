@@ -19,6 +19,14 @@ namespace AltaTix.Device
         public override byte[] WriteCommand => _writeCommand;
 
         public override byte[] ReadCommand => _readCommand;
+
+        public override void Serialize(MemoryStream ms)
+        {
+        }
+
+        public override void DeSerialize(MemoryStream ms)
+        {
+        }
     }
 
     public class HF5ATestCommands : PropertyBase

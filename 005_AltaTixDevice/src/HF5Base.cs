@@ -1,10 +1,9 @@
 using AltaTix.Interfaces.Interface;
-using AltaTix.Interfaces.Ext;
 using AltaTix.Interfaces.Enums;
 using System;
 using System.Collections.Generic;
 using System.Threading.Tasks;
-using IxlaVia.DeviceBase;
+using static IxlaVia.DeviceBase;
 using IxlaVia.HF5;
 
 namespace AltaTix.Device

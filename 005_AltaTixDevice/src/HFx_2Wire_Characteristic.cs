@@ -1,4 +1,3 @@
-using AltaTix.Interfaces.Ext;
 
 namespace AltaTix.Device
 {

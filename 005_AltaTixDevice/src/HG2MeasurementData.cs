@@ -1,6 +1,5 @@
 using System.Text;
 using AltaTix.Interfaces.Classes;
-using AltaTix.Interfaces.Devices;
 using AltaTix.Interfaces.Enums;
 
 namespace AltaTix.Device;

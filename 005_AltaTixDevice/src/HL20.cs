@@ -1,4 +1,3 @@
-using AltaTix.Interfaces.Adapters;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 

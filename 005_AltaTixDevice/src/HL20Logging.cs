@@ -2,7 +2,7 @@ using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 using IxlaVia.HL20;
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace AltaTix.Device;
 

@@ -2,9 +2,8 @@ using System.ComponentModel;
 using System.Text;
 using System.Text.Json.Serialization;
 using AltaTix.Interfaces;
-using AltaTix.Interfaces.Adapters;
 using IxlaVia.HL20;
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace AltaTix.Device;
 

@@ -1,8 +1,6 @@
-using AltaTix.Interfaces.Base;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using AltaTix.Interfaces.Properties;
 using System;
 
 namespace AltaTix.Device

@@ -3,15 +3,9 @@ using System;
 
 using System.Linq;
 using System.Threading.Tasks;
-using AltaTix.Common;
-using AltaTix.Interfaces.Base;
 using AltaTix.Interfaces.Classes;
-using AltaTix.Interfaces.Constants;
-using AltaTix.Interfaces.Entities;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using AltaTix.Lib;
-using AltaTix.IxlaVia;
 
 namespace AltaTix.Device
 {

@@ -1,8 +1,6 @@
-using IxlaVia.HMP;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Classes;
-using AltaTix.Interfaces.Common;
 
 namespace AltaTix.Device
 {

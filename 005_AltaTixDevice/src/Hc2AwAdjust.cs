@@ -1,9 +1,7 @@
 using System;
-using IxlaVia.HMP;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Classes;
-using AltaTix.Interfaces.Common;
 
 namespace AltaTix.Device
 {

@@ -1,6 +1,5 @@
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using AzDevice.HF1;
 using System;
 using System.Threading.Tasks;
 

@@ -1,11 +1,7 @@
 using AltaTix.Device.RMS;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using AltaTix.Devices.Profiles;
 using wDevicePortable.Driver.AdjustInfo;
-using wDevicePortable.Driver.AdjustUser;
-using wDevicePortable.Driver.DeleteAcquiredUser;
-using wDevicePortable.Driver.ResetAdjustUser;
 using AcquiredItem = AltaTix.Interfaces.Interface.AcquiredItem;
 
 namespace AltaTix.Device

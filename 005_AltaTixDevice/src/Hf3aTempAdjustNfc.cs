@@ -3,8 +3,6 @@ using AltaTix.Interfaces.Interface;
 using System;
 using System.Linq;
 using System.Threading.Tasks;
-using T = AltaTix.Interfaces.Interface.IMeasurePoint<
-    AltaTix.Interfaces.Enums.MeasurePointType>;
 
 namespace AltaTix.Device
 {

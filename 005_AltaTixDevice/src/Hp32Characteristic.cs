@@ -1,4 +1,3 @@
-using AltaTix.Interfaces.Base;
 
 namespace AltaTix.Device
 {

@@ -2,7 +2,7 @@ using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Interface;
 using IxlaVia;
-using IxlaVia.DeviceBase;
+using static IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

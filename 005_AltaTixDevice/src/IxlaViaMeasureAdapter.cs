@@ -7,7 +7,7 @@ using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 
 using IxlaVia;
-using IxlaVia.DeviceBase;
+using static IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

@@ -3,10 +3,8 @@ using AltaTix.Interfaces.Interface;
 using System;
 using System.Linq;
 using System.Threading.Tasks;
-using T = AltaTix.Interfaces.Interface.IMeasurePoint<AltaTix.Interfaces.Enums.MeasurePointType>;
 // References for LDP
 using IxlaVia.LowDp;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

@@ -2,12 +2,9 @@ using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 using System;
 using System.Threading.Tasks;
-using T = AltaTix.Interfaces.Interface.IMeasurePoint<
-    AltaTix.Interfaces.Enums.MeasurePointType>;
 
 // References for LDP
 using IxlaVia.LowDp;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

@@ -4,9 +4,7 @@ using System.Text.Json;
 using System.Globalization;
 using IxlaVia.PF5; // For PF4 and PF5 devices
 using AltaTix.Interfaces.Interface; // For IReadable, IWriteable, ICommand
-using AltaTix.Device.Extentions;
 using AltaTix.Interfaces.Enums;
-using AltaTix.ServiceDiscoveryProtocol;
 
 
 namespace AltaTix.Device

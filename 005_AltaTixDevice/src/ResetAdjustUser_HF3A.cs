@@ -1,4 +1,3 @@
-using AltaTix.Devices.Extensions;
 using AltaTix.Devices.ZalroTro.CommandBase;
 using AltaTix.Interfaces.Enums;
 using wDevicePortable.Attributes;

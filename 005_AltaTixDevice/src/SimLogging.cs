@@ -6,7 +6,7 @@ using System.Threading.Tasks;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace AltaTix.Device
 {

@@ -1,8 +1,5 @@
 using System;
-using AltaTix.Interfaces.Ext;
 using AltaTix.Interfaces.Interface;
-using AltaTix.Interfaces.Log;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

@@ -1,6 +1,6 @@
 using AltaTix.Interfaces.Classes;
 using System;
-using IxlaVia.HygroClip;
+using static IxlaVia.HygroClip;
 
 namespace AltaTix.Device
 {

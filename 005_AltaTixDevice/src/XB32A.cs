@@ -1,6 +1,4 @@
-using AltaTix.Interfaces.Ext;
 using AltaTix.Interfaces.Interface;
-using IxlaVia.DeviceBase;
 
 namespace AltaTix.Device
 {

@@ -1,6 +1,5 @@
 using System.ComponentModel;
 using System.IO;
-using wDevicePortable;
 using wDevicePortable.Attributes;
 
 namespace AltaTix.Device.CommandBase

@@ -1,7 +1,6 @@
 using System.Text;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Interface;
-using AltaTix.Interfaces.Interface.Communication;
 using IReadable = AltaTix.Interfaces.Interface.IReadable;
 
 namespace AltaTix.Device.Protocol;

@@ -1,9 +1,5 @@
-using AltaTix.Device.RMS.Commands;
-using AltaTix.Device.RMS.Drivers;
 using AltaTix.Interfaces.Interface;
 using System.Threading.Tasks;
-using wDevicePortable;
-using wDevicePortable.Driver;
 
 namespace AltaTix.Device.RMS
 {

@@ -1,9 +1,5 @@
-using wDevicePortable;
 using wDevicePortable.Driver.Measurement;
-using wDevicePortable.Attributes;
-using AltaTix.Device.RMS.Commands;
 using AltaTix.Interfaces.Interface;
-using AltaTix.Device.RMS.Drivers;
 using AltaTix.Interfaces.Enums;
 
 namespace AltaTix.Device.RMS

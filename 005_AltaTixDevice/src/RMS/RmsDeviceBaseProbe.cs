@@ -5,10 +5,6 @@ using System.IO;
 using System.Threading.Tasks;
 using wDevicePortable.Driver.Status;
 using AltaTix.Interfaces.Interface;
-using wDevicePortable.Driver;
-using wDevicePortable.Driver.Version;
-using wDevicePortable.Driver.Ids;
-using wDevicePortable.Driver.Serial;
 
 namespace AltaTix.Device.RMS
 {

@@ -1,7 +1,4 @@
 using wDevicePortable.Attributes;
-using wDevicePortable.Driver.Modbus.Commands;
-using wDevicePortable.Driver;
-using wDevicePortable;
 using wDevicePortable.Interfaces;
 
 namespace AltaTix.Device.RMS

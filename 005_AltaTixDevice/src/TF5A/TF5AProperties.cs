@@ -1,4 +1,3 @@
-using AltaTix.Devices.Attributes;
 using AltaTix.Devices.ZalroTro.CommandBase;
 
 using System.ComponentModel;

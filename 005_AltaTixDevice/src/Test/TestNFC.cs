@@ -5,8 +5,6 @@ using System.ComponentModel.DataAnnotations;
 using AltaTix.Device;
 using wDevicePortable.Attributes;
 using AltaTix.Device.RMS;
-using AltaTix.Device.HcdDevice.DataFiles;
-using wDevicePortable.TypeConverter;
 
 namespace AltaTix.Device.Test
 {

@@ -1,6 +1,5 @@
 using System.ComponentModel;
 using System.IO;
-using AltaTix.Device.HF3A;
 using AltaTix.Device;
 using wDevicePortable.Attributes;
 

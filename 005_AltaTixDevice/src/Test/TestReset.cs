@@ -1,7 +1,6 @@
 using AltaTix.Device.HF5AEnums;
 using System.ComponentModel;
 using wDevicePortable.Attributes;
-using wDevicePortable;
 
 namespace AltaTix.Device.Test
 {

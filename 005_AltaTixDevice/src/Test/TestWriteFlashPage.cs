@@ -2,8 +2,6 @@ using AltaTix.Device.HF5AEnums;
 using System.ComponentModel;
 using System.IO;
 using wDevicePortable.Attributes;
-using wDevicePortable;
-using wDevicePortable.Driver;
 
 namespace AltaTix.Device.Test
 {

@@ -1,3 +1,4 @@
+using AltaTix.Device;
 using System.IO;
 using System.Threading.Tasks;
 using AltaTix.Interfaces.Classes;

@@ -1,3 +1,4 @@
+using AltaTix.Device;
 using System;
 using System.ComponentModel;
 using System.Diagnostics.CodeAnalysis;

@@ -1,3 +1,4 @@
+using AltaTix.Device;
 using wDevicePortable.Attributes;
 
 namespace AltaTix.Devices.ZalroTro.CommandBase

@@ -1,12 +1,12 @@
 using System.ComponentModel;
+using AltaTix.Device;
 using wDevicePortable.Attributes;
 using AltaTix.Devices.Attributes;
-using AltaTix.Devices.Converter;
 
 namespace AltaTix.Devices.ZalroTro.CommandBase
 {
     [ClassNiceName("Properties")]
-    public abstract class NfcPropertyBase : PropertyBase
+    public abstract partial class NfcPropertyBase : PropertyBase
     {
         [Category("Serial Number")]
         public uint SerialNumber { get; set; }

@@ -1,10 +1,8 @@
 using AltaTix.Device;
-using wDevicePortable.Attributes;
 
 namespace AltaTix.Devices.ZalroTro.CommandBase;
 
-[ClassNiceName("Properties")]
-public abstract class NfcPropertyBase : PropertyBase
+public abstract partial class NfcPropertyBase : PropertyBase
 {
     #region Methods
 
