@@ -123,7 +123,7 @@ Partial Public Class DeviceBase
         End Property
 #End Region
 
-        Public ReadOnly Property ReadCommand As String
+        Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
             Get
                 Return "RDD"
             End Get
@@ -397,6 +397,12 @@ Partial Public Class DeviceBase
                 PROC_PRES = 25
                 PROC_TEMP = 26
                 OP_TIME = 27
+                Temperature = 28
+                Conductivity = 29
+                LeafWetness = 30
+                GrowingReach = 31
+                WindSpeed = 32
+                Radiation = 33
             End Enum
 
 

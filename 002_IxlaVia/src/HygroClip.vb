@@ -222,7 +222,7 @@ Public Class HygroClip
             End Get
         End Property
 
-        Public ReadOnly Property ReadCommand() As String
+        Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
             Get
                 Dim Retval As String
 
@@ -1149,7 +1149,7 @@ Public Class HygroClip
 #End Region
 
 #Region "ICommandSet"
-        Public ReadOnly Property ReadCommand() As String
+        Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
             Get
                 Return "ERD 0;" & Format(ADDRESS, "000") & ";" & Format(LENGTH, "000") & ";"
             End Get
@@ -1869,7 +1869,7 @@ Public Class HygroClip
             End Get
         End Property
 
-        Public ReadOnly Property ReadCommand As String
+        Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
             Get
                 Return "LGC"
             End Get
@@ -2036,7 +2036,7 @@ Public Class HygroClip
         End Property
 
 
-        Public Overridable ReadOnly Property ReadCommand() As String
+        Public Overridable ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
             Get
                 Dim i As Integer
 
@@ -2467,7 +2467,7 @@ Public Class HygroClip
 
         Public Property ReadCommands As List(Of String) Implements ILimitedReadLength.ReadCommands
 
-        Public ReadOnly Property ReadCommand() As String
+        Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
             Get
                 Return "ERD 0;1278;029;"
             End Get
@@ -3631,7 +3631,7 @@ Public Class HygroClip
         ' B(8) = Daten verschlüsselt/Passwort
         Protected Data() As String
 
-        Public ReadOnly Property ReadCommand As String
+        Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
             Get
                 Return "RDSX"
             End Get
@@ -4028,7 +4028,7 @@ Public Class HygroClip
         End Property
 
 #Region "ICommandset"
-        Public ReadOnly Property ReadCommand() As String
+        Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
             Get
                 Return "ERD 0;" & Format(ADDRESS, "000") & ";" & Format(LENGTH, "000") & ";"
             End Get

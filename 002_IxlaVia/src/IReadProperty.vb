@@ -7,4 +7,8 @@ Public Interface IReadProperty
     ''' </summary>
     ''' <param name="DataString">data of the device</param>
     Sub SetData(ByRef DataString As String)
+    ''' <summary>
+    ''' command that reads the property from the device
+    ''' </summary>
+    ReadOnly Property ReadCommand As String
 End Interface

@@ -18,7 +18,7 @@ Partial Public MustInherit Class LimitedReadPropertyBase
     ''' <summary>
     ''' read command of the whole property; InitReadCommands splits it
     ''' </summary>
-    Public MustOverride ReadOnly Property ReadCommand As String
+    Public MustOverride ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
 
     ''' <summary>
     ''' List of read commands if the desired property is to big and will cause overflow in the device

@@ -57,7 +57,7 @@ namespace AltaTix.Device
             if (Status == "OK")
                 await ReadObject(new IxlaViaReadOnlyAdapter<DeviceFDAInfo>(_FDAInfo), Driver.Timing.MonitoringTimeout, 2);
             if (Status == "OK")
-                await ReadHumiAcquired(AquiredPoints.eReadMode.Unlimited);
+                await ReadHumiAcquired(AquiredPoints.eReadMode.AdjValues);
             ApplyAdjustInfo();
             ApplyAcquireInfo();
         }
@@ -80,7 +80,7 @@ namespace AltaTix.Device
                 _Adjust.Parameter = DeviceAdjust.eAdjParameter.Humi;
                 _Adjust.ProbeNumber = 0;
                 _Adjust.RefValue = referenceValue;
-                _Adjust.Action = DeviceAdjust.eAdjAction.Acquire;
+                _Adjust.Action = DeviceAdjust.eAdjAction.Aquire;
                 await WriteObject(new IxlaViaWriteOnlyAdapter<DeviceAdjust>(_Adjust));
                 if (Status == "OK")
                 {
@@ -128,7 +128,7 @@ namespace AltaTix.Device
             {
                 _Adjust.Parameter = DeviceAdjust.eAdjParameter.Humi;
                 _Adjust.ProbeNumber = 0;
-                _Adjust.Action = DeviceAdjust.eAdjAction.Reset;
+                _Adjust.Action = DeviceAdjust.eAdjAction.SetFactoryDefaults;
                 await WriteObject(new IxlaViaWriteOnlyAdapter<DeviceAdjust>(_Adjust), ResetAdjustTimeout);
                 if (Status == "OK")
                 {
@@ -151,12 +151,12 @@ namespace AltaTix.Device
                 {
                     if (index == _HumiAcquired.Count - 1)
                     {                  
-                        _HumiAcquired.WriteMode = AquiredPoints.eWriteMode.LastPoint;
+                        _HumiAcquired.WriteMode = AquiredPoints.eWriteMode.CountOnly;
                         _HumiAcquired.Count--;
                     }
                     else if (index < _HumiAcquired.Count - 1)
                     {
-                        _HumiAcquired.WriteMode = AquiredPoints.eWriteMode.InsertLast;
+                        _HumiAcquired.WriteMode = AquiredPoints.eWriteMode.All;
                         _HumiAcquired.DeletePoint(index);
                     }
                     await WriteObject(new IxlaViaWriteOnlyAdapter<AquiredPoints>(_HumiAcquired));
@@ -177,7 +177,7 @@ namespace AltaTix.Device
             {
                 _Adjust.Parameter = DeviceAdjust.eAdjParameter.Humi;
                 _Adjust.ProbeNumber = 0;
-                _Adjust.Action = DeviceAdjust.eAdjAction.Delete;
+                _Adjust.Action = DeviceAdjust.eAdjAction.ClearAquired;
                 await WriteObject(new IxlaViaWriteOnlyAdapter<DeviceAdjust>(_Adjust));
                 if (Status == "OK")
                     await ReadAdjustInfoAsyncInternal();

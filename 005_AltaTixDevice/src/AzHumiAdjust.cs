@@ -10,7 +10,7 @@ namespace AltaTix.Device
     {
         private HL1HumiAdjust _Adjust;
 
-        public override Interfaces.Enums.MeasurePointType ValueType => global::AltaTix.Interfaces.Enums.MeasurePointType.HUMI;
+        public override Interfaces.Enums.MeasurePointType ValueType => global::AltaTix.Interfaces.Enums.MeasurePointType.Humi;
 
         public override IDevice Driver { get; set; }
 

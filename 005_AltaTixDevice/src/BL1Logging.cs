@@ -55,7 +55,7 @@ public class BL1Logging : AzLogging
 		data.Position = 0;
 		var lm_RH = new LoggDataSet { Parameter = MeasurePointType.HumiCorr };
 		var lm_TC = new LoggDataSet { Parameter = MeasurePointType.TempCorr };
-		var lm_P = new LoggDataSet { Parameter = MeasurePointType.AirPress };
+		var lm_P = new LoggDataSet { Parameter = MeasurePointType.Pressure };
 
 		while (data.Position < data.Length)
 		{
@@ -104,7 +104,7 @@ public class BL1Logging : AzLogging
             tempData.AlarmHigh = config.Alarm2Hi;
         }
 
-        var airPressData = LoggData.Where(x => x.Parameter == MeasurePointType.AirPress).FirstOrDefault();
+        var airPressData = LoggData.Where(x => x.Parameter == MeasurePointType.Pressure).FirstOrDefault();
         if (airPressData is not null)
         {
             airPressData.AlarmEnable = config.Alarm4Enable;

@@ -30,7 +30,7 @@ namespace AltaTix.Device
         {
             Characteristic = new HF1Characteristic();
             PortSettings = "9600,n,8,1";
-            PortType = InterfaceTyp.USBSERIAL;
+            PortType = InterfaceTyp.RS232;
             Timing = new HL1BaseTiming();
         }
 

@@ -42,9 +42,9 @@ public class CF1DeviceMeasureAdapter<T> : MeasureDataBase where T : CF1MeasureDa
 
         MeasureValues.Clear();
 
-        MeasureValues.Add(new MeasureValue() { MeasurePointType = MeasurePointType.Temperature, Flag = 0, Value = _AzMeasureData.TempCelsius, Sensor = _Sensor });
-        MeasureValues.Add(new MeasureValue() { MeasurePointType = MeasurePointType.RelativeHumidity, Flag = 0, Value = _AzMeasureData.Humi, Sensor = _Sensor });
-        MeasureValues.Add(new MeasureValue() { MeasurePointType = MeasurePointType.Co2, Flag = 0, Value = _AzMeasureData.CO2, Sensor = _Sensor });
+        MeasureValues.Add(new MeasureValue() { MeasurePointType = MeasurePointType.Temp, Flag = 0, Value = _AzMeasureData.TempCelsius, Sensor = _Sensor });
+        MeasureValues.Add(new MeasureValue() { MeasurePointType = MeasurePointType.Humi, Flag = 0, Value = _AzMeasureData.Humi, Sensor = _Sensor });
+        MeasureValues.Add(new MeasureValue() { MeasurePointType = MeasurePointType.CO2, Flag = 0, Value = _AzMeasureData.CO2, Sensor = _Sensor });
     }
 
     public override void SerializeReadParameter(MemoryStream ms)

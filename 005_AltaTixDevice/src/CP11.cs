@@ -29,7 +29,7 @@ namespace AltaTix.Device
         {
             Characteristic = new CP11Characteristic();
             PortSettings = "19200,n,8,1";
-            PortType = InterfaceTyp.USBSERIAL;
+            PortType = InterfaceTyp.RS232;
             Timing = new HL1BaseTiming();
         }
 

@@ -26,7 +26,7 @@ namespace AltaTix.Device
 		public CRP5()
 		{
 			Characteristic = new Crp5Characteristic();
-			PortType = InterfaceTyp.LAN;
+			PortType = InterfaceTyp.TCP;
 			Timing.ReceiveTimeout2 = 500;
 		}
 
@@ -44,7 +44,7 @@ namespace AltaTix.Device
 			string s = state ? "1" : "0";
 
 			IxlaViaReadOnlyAdapter<DeviceTest> mtank = new IxlaViaReadOnlyAdapter<DeviceTest>(
-				 new DeviceTest() { Test = DeviceTest.eTest.SwitchRelay, Parameter = $"{index};{s};" });
+				 new DeviceTest() { Test = DeviceTest.eTest.SetRelays, Parameter = $"{index};{s};" });
 			return await ReadAsync(mtank);
 		}
 
@@ -66,7 +66,7 @@ namespace AltaTix.Device
 		{
 			string s = state ? "1" : "0";
 			IxlaViaReadOnlyAdapter<DeviceTest> mtank = new IxlaViaReadOnlyAdapter<DeviceTest>(
-				 new DeviceTest() { Test = DeviceTest.eTest.SetMaintenanceMode, Parameter = $"{s};"});
+				 new DeviceTest() { Test = DeviceTest.eTest.StartStopMaintenance, Parameter = $"{s};"});
 			return await ReadAsync(mtank);
 		}
 		public override async Task<bool?> GetSwitchLockAsync()

@@ -70,7 +70,7 @@ namespace AltaTix.Device
 
 		public string WriteSetpoint(float temp)
 		{
-			DralaRixSetpoint setpoint = new DralaRixSetpoint() { TempSetpoint = temp, TempUnit = DralaRixInfo.eTempUnit.C };
+			DralaRixSetpoint setpoint = new DralaRixSetpoint() { TempSetpoint = temp, TempUnit = DralaRixInfo.eTempUnit.Celcius };
 			return Write(new IxlaViaWriteOnlyAdapter<DralaRixSetpoint>(setpoint));
 		}
 

@@ -30,7 +30,7 @@ namespace AltaTix.Device
 		public HC2ASim()
 		{
 			Characteristic = new HC2SimCharacteristic();
-			PortType = InterfaceTyp.LAN;
+			PortType = InterfaceTyp.TCP;
 		}
 
 		public override void InitAdjust()

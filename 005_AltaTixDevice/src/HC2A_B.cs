@@ -88,12 +88,12 @@ namespace AltaTix.Device
             if (propertyData is DeviceProperties props)
             {
                 bool isTempOutput = (propertyName == nameof(DeviceProperties.Out1Low) || propertyName == nameof(DeviceProperties.Out1Hi))
-                    && props.Out1Select == DeviceProperties.eDataSelect.SELECT_HUMI_TEMP;
+                    && props.Out1Select == DeviceProperties.eDataSelect.Temp;
                 
                 if (!isTempOutput)
                 {
                     isTempOutput = (propertyName == nameof(DeviceProperties.Out2Low) || propertyName == nameof(DeviceProperties.Out2Hi))
-                        && props.Out2Select == DeviceProperties.eDataSelect.SELECT_HUMI_TEMP;
+                        && props.Out2Select == DeviceProperties.eDataSelect.Temp;
                 }
 
                 if (isTempOutput)
@@ -102,7 +102,7 @@ namespace AltaTix.Device
                     const int maxCelsius = 80;
                     const int maxFahrenheit = 176;
 
-                    int max = props.UnitTemp == DeviceProperties.eTempUnit.UNIT_DEG_F ? maxFahrenheit : maxCelsius;
+                    int max = props.UnitTemp == DeviceProperties.eTempUnit.Farenheit ? maxFahrenheit : maxCelsius;
 
                     return new[] { new RangeAttribute(minCelsius, max) };
                 }

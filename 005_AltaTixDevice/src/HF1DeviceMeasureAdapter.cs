@@ -44,7 +44,7 @@ namespace AltaTix.Device
             MeasureValues.Clear();
             MeasureValues.Add(new MeasureValue
             {
-                MeasurePointType = MeasurePointType.Temperature,
+                MeasurePointType = MeasurePointType.Temp,
                 Flag = (byte)AltaTix.Interfaces.Classes.ValueFlags.ok,
                 Value = _AzMeasureData.Temp,
                 Sensor = _Sensor
@@ -52,7 +52,7 @@ namespace AltaTix.Device
 
             MeasureValues.Add(new MeasureValue
             {
-                MeasurePointType = MeasurePointType.rFeuchte,
+                MeasurePointType = MeasurePointType.Humi,
                 Flag = (byte)AltaTix.Interfaces.Classes.ValueFlags.ok,
                 Value = _AzMeasureData.Humi,
                 Sensor = _Sensor

@@ -12,7 +12,7 @@ namespace AltaTix.Device
 
         public override MeasurePointType ValueType {
             get {
-                return MeasurePointType.TEMPERATURE;
+                return MeasurePointType.Temp;
             }
         }
 

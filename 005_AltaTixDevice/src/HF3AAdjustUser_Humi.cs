@@ -23,7 +23,7 @@ namespace AltaTix.Device
     {
         public override MeasurePointType ValueType {
             get {
-                return MeasurePointType.HUMIDITY;
+                return MeasurePointType.Humi;
             }
         }
 
@@ -42,7 +42,7 @@ namespace AltaTix.Device
     {
         public override MeasurePointType ValueType {
             get {
-                return MeasurePointType.TEMPERATURE;
+                return MeasurePointType.Temp;
             }
         }
 

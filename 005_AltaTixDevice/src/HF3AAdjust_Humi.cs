@@ -14,7 +14,7 @@ namespace AltaTix.Device
 
         public override MeasurePointType ValueType {
             get {
-                return MeasurePointType.HUMIDITY;
+                return MeasurePointType.Humi;
             }
         }
 

@@ -18,7 +18,7 @@ namespace AltaTix.Device
     {
         public override MeasurePointType ValueType {
             get {
-                return MeasurePointType.HUMIDITY;
+                return MeasurePointType.Humi;
             }
         }
 
@@ -36,7 +36,7 @@ namespace AltaTix.Device
     {
         public override MeasurePointType ValueType {
             get {
-                return MeasurePointType.TEMPERATURE;
+                return MeasurePointType.Temp;
             }
         }
         public override void Serialize(System.IO.MemoryStream ms)

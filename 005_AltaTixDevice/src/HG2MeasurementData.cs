@@ -53,12 +53,12 @@ public class HG2MeasurementData : MeasureDataBase
         else if (_ReadPartIndex == 2)
         {
             MeasureValues.Add(new MeasureValue()
-                { MeasurePointType = MeasurePointType.Temperature, Value = ParseMeasureValue(s), Sensor = _Sensor });
+                { MeasurePointType = MeasurePointType.Temp, Value = ParseMeasureValue(s), Sensor = _Sensor });
 }
         else if (_ReadPartIndex == 3)
         {
             MeasureValues.Add(new MeasureValue()
-                { MeasurePointType = MeasurePointType.Humidity, Value = ParseMeasureValue(s), Sensor = _Sensor });
+                { MeasurePointType = MeasurePointType.Humi, Value = ParseMeasureValue(s), Sensor = _Sensor });
         }
     }
 

@@ -53,7 +53,7 @@ namespace AltaTix.Device
 
                 MeasureValues.Add(new MeasureValue
                 {
-                    MeasurePointType = MeasurePointType.Temperature,
+                    MeasurePointType = MeasurePointType.Temp,
                     Flag = (byte)AltaTix.Interfaces.Classes.ValueFlags.ok,
                     Value = probe.Temp,
                     Sensor = _Sensor
@@ -63,7 +63,7 @@ namespace AltaTix.Device
                 {
                     MeasureValues.Add(new MeasureValue
                     {
-                        MeasurePointType = MeasurePointType.rFeuchte,
+                        MeasurePointType = MeasurePointType.Humi,
                         Flag = (byte)AltaTix.Interfaces.Classes.ValueFlags.ok,
                         Value = probe.Humi,
                         Sensor = _Sensor

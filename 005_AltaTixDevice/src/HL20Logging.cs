@@ -69,7 +69,7 @@ public class HL20Logging : LoggingBase
             var loggSettings = (HL20LogSettings)LogSettings.ReadObject;
 
             loggSettings.StartTime = DateTime.Now;
-                loggSettings.Status = DeviceLogSettings.eLogStatus.Running;
+                loggSettings.Status = DeviceLogSettings.eLogStatus.Started;
             
             Status = await Driver.WriteAsync(LogSettings);
 
@@ -88,14 +88,14 @@ public class HL20Logging : LoggingBase
         {
             var loggSettings = (HL20LogSettings)LogSettings.ReadObject;
 
-            if (loggSettings.Status == DeviceLogSettings.eLogStatus.Running)
+            if (loggSettings.Status == DeviceLogSettings.eLogStatus.Started)
             {
                 loggSettings.Status = DeviceLogSettings.eLogStatus.Stopped;
             }
 
-            if (loggSettings.Status == DeviceLogSettings.eLogStatus.Start_Mode_2)
+            if (loggSettings.Status == DeviceLogSettings.eLogStatus.StartedAndOverflow)
             {
-                loggSettings.Status = DeviceLogSettings.eLogStatus.Start_Mode_3;
+                loggSettings.Status = DeviceLogSettings.eLogStatus.StoppedAndOverflow;
             }
 
 
@@ -134,8 +134,8 @@ public class HL20Logging : LoggingBase
             {
                 LoggData.Clear();
 
-                var tLogg = new LoggDataSet { Parameter = MeasurePointType.Temperature};
-                var hLogg = new LoggDataSet { Parameter = MeasurePointType.Humidity };
+                var tLogg = new LoggDataSet { Parameter = MeasurePointType.Temp};
+                var hLogg = new LoggDataSet { Parameter = MeasurePointType.Humi };
 
                 foreach (var entry in logfile.LoggData)
                 {

@@ -164,11 +164,11 @@ public class HL20MultiProperties : PropertyBase
 
         Description = _Properties.Description;
         EnableHumiLimit = _Properties.EnableHumiLimit;
-        Calculation = _Properties.Calculation;
+        Calculation = (HL20Properties.eHl20Calculation)_Properties.Calculation;
         DisplayMode = _Properties.DisplayMode;
         DisplayAccuracy = (HL20Properties.eDisplayAccuracy)_Properties.DisplayAccuracy;
         DisplayKontrast = _Properties.DisplayKontrast;
-        BacklightMode = _Properties.BacklightMode;
+        BacklightMode = (HL20Properties.eHl20Backlight)_Properties.BacklightMode;
         DisplayTimeout = _Properties.DisplayTimeout;
         UnitTemp = _Properties.UnitTemp;
         HumiUnit = _Properties.HumiUnit;
@@ -234,8 +234,8 @@ public class HL20MultiProperties : PropertyBase
     {
         _Properties.Description = Description;
         _Properties.EnableHumiLimit = EnableHumiLimit;
-        _Properties.Calculation = Calculation;
-        _Properties.BacklightMode = BacklightMode;
+        _Properties.Calculation = (DeviceProperties.eCalculation)Calculation;
+        _Properties.BacklightMode = (DeviceProperties.eBacklight)BacklightMode;
         _Properties.DisplayTimeout = DisplayTimeout;
         _Properties.DisplayMode = DisplayMode;
         _Properties.DisplayAccuracy = (byte)DisplayAccuracy;

@@ -257,8 +257,8 @@ namespace AltaTix.Device
             if (Status == "OK")
             {
                 LoggData.Clear();
-                LoggDataSet set1 = new LoggDataSet() { Parameter = MeasurePointType.Humidity };
-                LoggDataSet set2 = new LoggDataSet() { Parameter = MeasurePointType.Temperature };
+                LoggDataSet set1 = new LoggDataSet() { Parameter = MeasurePointType.Humi };
+                LoggDataSet set2 = new LoggDataSet() { Parameter = MeasurePointType.Temp };
                 foreach (IxlaVia.HP32.LogFileEntry e in logfile.LogFileEntries)
                 {
                     set1.Values.Add(new DateValue() { Date = e.Time, Value = e.Value1 });
@@ -278,8 +278,8 @@ namespace AltaTix.Device
             if (Status == "OK")
             {
                 LoggData.Clear();
-                LoggDataSet set1 = new LoggDataSet() { Parameter = MeasurePointType.Humidity };
-                LoggDataSet set2 = new LoggDataSet() { Parameter = MeasurePointType.Temperature };
+                LoggDataSet set1 = new LoggDataSet() { Parameter = MeasurePointType.Humi };
+                LoggDataSet set2 = new LoggDataSet() { Parameter = MeasurePointType.Temp };
                 foreach (IxlaVia.HP32.BatchEntry e in logfile.BatchEntries)
                 {
                     set1.Values.Add(new DateValue() { Date = e.Time, Value = e.Value1 });

@@ -7,7 +7,7 @@ namespace AltaTix.Device
 {
     public class Hc2AwAdjust:Hc2HumiAdjust
     {
-        public override MeasurePointType ValueType {   get { return MeasurePointType.WaterActivity; } }
+        public override MeasurePointType ValueType {   get { return MeasurePointType.Aw; } }
         public Hc2AwAdjust()
         {
             _Adjust.RefValueResolution = 4;

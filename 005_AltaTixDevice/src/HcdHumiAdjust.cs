@@ -17,7 +17,7 @@ namespace AltaTix.Device
         
         private AdjustInfoDataHumi_Probe _HumiAdjustInfo;
         
-        public override MeasurePointType ValueType => MeasurePointType.RelativeHumidity;
+        public override MeasurePointType ValueType => MeasurePointType.Humi;
 
         public override IDevice Driver { get; set; }
 

@@ -16,7 +16,7 @@ namespace AltaTix.Device
         private const int LongerTempAdjustTimeout = 1500;
         
         private readonly AdjustInfoDataTemp_Probe _TempAdjustInfo;
-        public override MeasurePointType ValueType => MeasurePointType.Temperature;
+        public override MeasurePointType ValueType => MeasurePointType.Temp;
 
         public override IDevice Driver { get; set; }
 

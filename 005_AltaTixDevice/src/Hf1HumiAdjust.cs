@@ -9,7 +9,7 @@ namespace AltaTix.Device
     {
         AzDevice.HF1.HF1HumiAdjust _Adjust;
 
-        public override MeasurePointType ValueType => MeasurePointType.HumidityRh;
+        public override MeasurePointType ValueType => MeasurePointType.Humi;
 
         public override IDevice? Driver { get; set; }
 

@@ -14,7 +14,7 @@ namespace AltaTix.Device
     public class Hf3aHumiAdjustNfc : AdjustBase
     {
         private HF3AAdjustInfoHumiWithTemp _HumiAdjustInfo;
-        public override MeasurePointType ValueType => MeasurePointType.RelativeHumidity;
+        public override MeasurePointType ValueType => MeasurePointType.Humi;
 
         public override IDevice Driver { get; set; }
 

@@ -15,7 +15,7 @@ namespace AltaTix.Device
         private readonly HF3AAdjustInfoTemp _TempAdjustInfo;
 
         /// <summary>Temperature measure point type.</summary>
-        public override MeasurePointType ValueType => MeasurePointType.LowDpTemp;
+        public override MeasurePointType ValueType => MeasurePointType.Temp;
 
         public override IDevice Driver { get; set; }
 

@@ -32,7 +32,7 @@ namespace AltaTix.Device
         public IxlaViaBase()
         {
             PortSettings = "19200,n,8,1";
-            PortType = Interfaces.Enums.InterfaceTyp.UsbMsc;
+            PortType = Interfaces.Enums.InterfaceTyp.USB;
             Timing = new IxlaViaBaseTiming();
         }
 

@@ -59,7 +59,7 @@ namespace AltaTix.Device
 
                 switch (probe.Type)
                 {
-                    case DeviceMeasurement.ProbeData.eProbeType.LDP:
+                    case DeviceMeasurement.ProbeData.eProbeType.DIGITAL:
                         if (this.SensorName == "LDP")
                         {
                             AddLdp(probe, sensor);
@@ -71,34 +71,34 @@ namespace AltaTix.Device
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.Temperature:
-                        AddValue(MeasurePointType.Konduktivität, probe.Humi, sensor);
+                        AddTemp(probe.Humi, probe.HumiUnit, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.Conductivity:
-                        AddValue(MeasurePointType.Pressure, probe.Humi, sensor);
+                        AddValue(MeasurePointType.Conductivity, probe.Humi, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.LeafWetness:
-                        AddValue(MeasurePointType.Blattnässe, probe.Humi, sensor);
+                        AddValue(MeasurePointType.LeafWetness, probe.Humi, sensor);
                         break;
 
-                    case DeviceMeasurement.ProbeData.eProbeType.Pressure:
+                    case DeviceMeasurement.ProbeData.eProbeType.PRESSURE:
                         AddValue(MeasurePointType.Pressure, probe.Humi, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.GrowingReach:
                         //Gärkraft
                         AddTemp(probe.Temp, probe.TempUnit, sensor);
-                        AddValue(MeasurePointType.rFeuchte, probe.Humi, sensor);
+                        AddValue(MeasurePointType.Humi, probe.Humi, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.WindSpeed:
-                        AddValue(MeasurePointType.WindSpeed, probe.Humi, sensor);
+                        AddValue(MeasurePointType.FlowVelocity, probe.Humi, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.Radiation:
                         //Global radiation
-                        AddValue(MeasurePointType.Radiation, probe.Humi, sensor);
+                        AddValue(MeasurePointType.Light, probe.Humi, sensor);
                         break;
                 }
             }
@@ -111,11 +111,11 @@ namespace AltaTix.Device
         {
             if (probe.CalcType == "Dp")
             {
-                AddValue(MeasurePointType.Taupunkt, probe.Calc, sensor);
+                AddValue(MeasurePointType.DewPoint, probe.Calc, sensor);
             }
             else if (probe.CalcType == "Fp")
             {
-                AddValue(MeasurePointType.Frostpunkt, probe.Calc, sensor);
+                AddValue(MeasurePointType.FrostPoint, probe.Calc, sensor);
             }
 
             AddTemp(probe.Temp, probe.TempUnit, sensor);
@@ -125,11 +125,11 @@ namespace AltaTix.Device
         {
             if (!string.IsNullOrEmpty(probe.HumiUnit) && probe.HumiUnit.ToLower() == "aw")
             {
-                AddValue(MeasurePointType.taw, probe.Humi, sensor);
+                AddValue(MeasurePointType.Aw, probe.Humi, sensor);
             }
             else
             {
-                AddValue(MeasurePointType.rFeuchte, probe.Humi, sensor);
+                AddValue(MeasurePointType.Humi, probe.Humi, sensor);
             }
 
             AddTemp(probe.Temp, probe.TempUnit, sensor);
@@ -142,7 +142,7 @@ namespace AltaTix.Device
                 foreach (DeviceMeasurement.RelaisData relais in _RoMeasureData.Relais)
                 {
                     MeasureSensor sensor = new MeasureSensor { SensorName = relais.Description, Serial = 0 };
-                    AddValue(MeasurePointType.Relaisstatus, relais.Value, sensor);
+                    AddValue(MeasurePointType.LogicOutput, relais.Value, sensor);
                 }
             }
         }
@@ -154,7 +154,7 @@ namespace AltaTix.Device
                 foreach (DeviceMeasurement.DigitalInputData input in _RoMeasureData.DigitalInputs)
                 {
                     MeasureSensor sensor = new MeasureSensor { SensorName = input.Description, Serial = 0 };
-                    AddValue(MeasurePointType.DigitalInputstatus, input.Value, sensor);
+                    AddValue(MeasurePointType.LogicInput, input.Value, sensor);
                 }
             }
         }
@@ -166,7 +166,7 @@ namespace AltaTix.Device
                 value = (float)((value - 32) / 1.8);
             }
 
-            AddValue(MeasurePointType.Temperature, value, sensor);
+            AddValue(MeasurePointType.Temp, value, sensor);
         }
 
         private void AddValue(MeasurePointType type, float value, MeasureSensor sensor)

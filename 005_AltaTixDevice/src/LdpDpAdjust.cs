@@ -17,7 +17,7 @@ namespace AltaTix.Device
         private IxlaVia.DeviceBase.DeviceAdjust _Adjust;
 
         /// <summary>Measure point value type.</summary>
-        public override MeasurePointType ValueType => MeasurePointType.LowDp;
+        public override MeasurePointType ValueType => MeasurePointType.DewPoint;
 
         public override IDevice Driver { get; set; }
 
@@ -84,8 +84,8 @@ namespace AltaTix.Device
             try
             {
                 float humiAcq = LdpCalculator.CalcHumi(_TemperatureValue, referenceValue, IsFrostPoint);
-                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.ADJUST_ACTION_ACQUIRE;
-                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.PARAM_HUMI;
+                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.Aquire;
+                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.Humi;
                 _Adjust.RefValue = humiAcq;
                 _Adjust.RefValueResolution = 3;
                 _Adjust.ProbeNumber = 0;
@@ -108,8 +108,8 @@ namespace AltaTix.Device
             Driver.Lock.LockMonitoring = true;
             try
             {
-                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.ADJUST_ACTION_SAVE;
-                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.PARAM_HUMI;
+                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.Adjust;
+                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.Humi;
                 _Adjust.ProbeNumber = 0;
 
                 int timeout = GetAdjustTimeout(Acquired.Count);
@@ -142,9 +142,9 @@ namespace AltaTix.Device
             Driver.Lock.LockMonitoring = true;
             try
             {
-                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.PARAM_HUMI;
+                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.Humi;
                 _Adjust.ProbeNumber = 0;
-                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.ADJUST_ACTION_RESET;
+                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.SetFactoryDefaults;
                 await WriteObject(new IxlaViaWriteOnlyAdapter<IxlaVia.DeviceBase.DeviceAdjust>(_Adjust), DefaultResetAdjustTimeout).ConfigureAwait(false);
                 if (Status == "OK")
                 {
@@ -186,9 +186,9 @@ namespace AltaTix.Device
             Driver.Lock.LockMonitoring = true;
             try
             {
-                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.PARAM_HUMI;
+                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.Humi;
                 _Adjust.ProbeNumber = 0;
-                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.ADJUST_ACTION_DELETE_ACQUISITION;
+                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.ClearAquired;
                 await WriteObject(new IxlaViaWriteOnlyAdapter<IxlaVia.DeviceBase.DeviceAdjust>(_Adjust)).ConfigureAwait(false);
                 if (Status == "OK")
                 {

@@ -6,7 +6,7 @@ namespace AltaTix.Device
     {
 
         /// <summary>Measure point value type.</summary>
-        public override MeasurePointType ValueType => MeasurePointType.LowDpFP;
+        public override MeasurePointType ValueType => MeasurePointType.FrostPoint;
 
         protected override bool IsFrostPoint { get => true; }
     }

@@ -15,7 +15,7 @@ namespace AltaTix.Device
         private IxlaVia.DeviceBase.DeviceAdjust _Adjust;
 
         /// <summary>Temperature measure point type.</summary>
-        public override MeasurePointType ValueType => MeasurePointType.LowDpTemp;
+        public override MeasurePointType ValueType => MeasurePointType.Temp;
 
         public override IDevice Driver { get; set; }
 
@@ -65,8 +65,8 @@ namespace AltaTix.Device
             Driver.Lock.LockMonitoring = true;
             try
             {
-                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.ADJUST_ACTION_SAVE;
-                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.PARAM_TEMP;
+                _Adjust.Action = IxlaVia.DeviceBase.DeviceAdjust.eAdjAction.Adjust;
+                _Adjust.Parameter = IxlaVia.DeviceBase.DeviceAdjust.eAdjParameter.Temp;
                 _Adjust.RefValue = referenceValue;
                 _Adjust.ProbeNumber = 0;
                 await WriteObject(new IxlaViaWriteOnlyAdapter<IxlaVia.DeviceBase.DeviceAdjust>(_Adjust), 4000).ConfigureAwait(false);

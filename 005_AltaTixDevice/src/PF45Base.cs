@@ -39,7 +39,7 @@ namespace AltaTix.Device
             var testAdapter = new IxlaViaReadOnlyAdapter<DeviceTest>(
                 new DeviceTest()
                 {
-                    Test = DeviceTest.eTest.OpenCloseRelaisAlarm1,
+                    Test = DeviceTest.eTest.SetRelays,
                     Parameter = (state == false ? "0;" : "1;")
                 }
                 );

@@ -22,7 +22,7 @@ namespace AltaTix.Device
         /// <summary>
         /// Temperature
         /// </summary>
-        public override MeasurePointType ValueType => MeasurePointType.Temperature;
+        public override MeasurePointType ValueType => MeasurePointType.Temp;
         
 
 

@@ -20,7 +20,7 @@ namespace AltaTix.Device
         /// <summary>
         /// 关联的目标类型，背后值类型的指json文件中“MeasureValueName”值中包含的类型，将在Startup时根据类型创建TargetDevice
         /// </summary>
-        public override MeasurePointType ValueType => MeasurePointType.Diff_PRESSURE;
+        public override MeasurePointType ValueType => MeasurePointType.DiffPressure;
 
         public override IDevice Driver { get; set; }
 

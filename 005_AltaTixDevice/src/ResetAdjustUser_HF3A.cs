@@ -12,7 +12,7 @@ namespace AltaTix.Device
     [ClassNiceName("Reset user adjust: humi")]
     public class HF3AResetAdjustUserHumi : ResetAdjustUser_HF3A
     {
-        public override MeasurePointType ValueType => MeasurePointType.humi;
+        public override MeasurePointType ValueType => MeasurePointType.Humi;
 
         public override void Serialize(MemoryStream ms)
         {
@@ -26,7 +26,7 @@ namespace AltaTix.Device
     [ClassNiceName("Reset user adjust: temp")]
     public class HF3AResetAdjustUserTemp : ResetAdjustUser_HF3A
     {
-        public override MeasurePointType ValueType => MeasurePointType.temp;
+        public override MeasurePointType ValueType => MeasurePointType.Temp;
 
         public override void Serialize(MemoryStream ms)
         {

@@ -114,14 +114,14 @@ namespace AltaTix.Device
         private void ApplyAlarmSettings()
         {
             var p = (DeviceProperties)Properties.ReadObject;
-            var x1 = LoggData.Where((x) => x.Parameter == MeasurePointType.Humidity).FirstOrDefault();
+            var x1 = LoggData.Where((x) => x.Parameter == MeasurePointType.Humi).FirstOrDefault();
             if (x1 != null)
             {
                 x1.AlarmEnable = p.Alarm1Enable;
                 x1.AlarmLow = p.Alarm1Low;
                 x1.AlarmHigh = p.Alarm1Hi;
             }
-            var x2 = LoggData.Where((x) => x.Parameter == MeasurePointType.Temperature).FirstOrDefault();
+            var x2 = LoggData.Where((x) => x.Parameter == MeasurePointType.Temp).FirstOrDefault();
             if (x2 != null)
             {
                 x2.AlarmEnable = p.Alarm2Enable;
@@ -166,8 +166,8 @@ namespace AltaTix.Device
         public List<LoggDataSet> LoggData { get; set; } = new();
         public SimLoggData()
         {
-            LoggData.Add(new() { Parameter = MeasurePointType.Humidity, Values = new() });
-            LoggData.Add(new() { Parameter = MeasurePointType.Temperature, Values = new() });
+            LoggData.Add(new() { Parameter = MeasurePointType.Humi, Values = new() });
+            LoggData.Add(new() { Parameter = MeasurePointType.Temp, Values = new() });
         }
         public void Clear()
         {

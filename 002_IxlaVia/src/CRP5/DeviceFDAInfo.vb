@@ -106,7 +106,7 @@ Namespace CRP5
 #End Region
 
 #Region "IReadProperty"
-      Public ReadOnly Property ReadCommand As String
+      Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
          Get
             ' With the 256-byte block this reads "ERD 0;00512;256;".
             Return String.Format("ERD 0;{0:00000};{1:000};", Address, Data.Length)

@@ -2041,7 +2041,7 @@ Public Class DeviceProperties
     ''' Requests the whole image in one read, with start address and length both 1024: 'ERD
     ''' 0;01024;1024;'. {1:000} only sets a minimum width, so the four-digit length is not cut.
     ''' </summary>
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             Return String.Format("ERD 0;{0:00000};{1:000};", Address, Data.Length)
         End Get

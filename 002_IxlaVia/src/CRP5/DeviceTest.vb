@@ -149,7 +149,7 @@ Namespace CRP5
     ''' </summary>
     ''' <value>Kommando</value>
     ''' <returns>String</returns>
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
         Get
             ' D2 pads to at least two digits: Reset gives "01" and GainAdjust gives "45".
             Dim horg As String = Me.TestNumber.ToString("D2")

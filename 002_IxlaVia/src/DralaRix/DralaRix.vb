@@ -25,7 +25,7 @@ Namespace DralaRix
 #End Region
 
 #Region "IReadProperty"
-      Public ReadOnly Property ReadCommand As String
+      Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
          Get
             Return "01"
          End Get

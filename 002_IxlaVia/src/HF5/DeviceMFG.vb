@@ -365,7 +365,7 @@ Public Class DeviceMFG
     Public Const Read_Page As String = "0"
     Public Const Write_Page As String = "EWR"
 
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             ' 042 equals the size of Data, which is the block SetData expects back.
             Return "ERD 0;000;042;"

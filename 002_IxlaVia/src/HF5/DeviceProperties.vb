@@ -1003,7 +1003,7 @@ Namespace HF5
       End Set
     End Property
 
-    ReadOnly Property ReadCommand As String
+    ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
       Get
         ' Requests READLENGTH (143) bytes starting at device address ADDRESS (42), both formatted
         ' to three digits: "...;042;143;".

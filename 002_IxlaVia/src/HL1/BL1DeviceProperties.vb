@@ -300,7 +300,7 @@ Public Class BL1DeviceProperties
     Private m_AutoSwitchDisplayPeriod As UInteger
 
 
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
         Get
             Return "RPR"
         End Get

@@ -53,7 +53,7 @@ Public Class HL1DeviceLogAutoStartStopConfig
     End Property
     Private m_AutoStopTime As Date
 
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
         Get
             Return "LGA"
         End Get

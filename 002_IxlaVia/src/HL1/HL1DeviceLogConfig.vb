@@ -70,7 +70,7 @@ Public Class HL1DeviceLogConfig
         End Get
     End Property
 
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
         Get
             Return "LGC"
         End Get

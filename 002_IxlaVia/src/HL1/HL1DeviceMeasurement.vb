@@ -328,7 +328,7 @@ Public Class HL1DeviceMeasurement
         End Get
     End Property
 
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
         Get
             Return "RDD"
         End Get

@@ -180,7 +180,7 @@ Namespace HL1
             End Set
         End Property
 
-        Public ReadOnly Property ReadCommand As String
+        Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
             Get
                 Return "RPR"
             End Get

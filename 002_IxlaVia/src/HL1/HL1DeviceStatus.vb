@@ -7,7 +7,7 @@ Namespace HL1
         Property LoggingEnabled As Boolean
         Property DeviceProtectionEnabled As Boolean
 
-        Public ReadOnly Property ReadCommand As String
+        Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
             Get
                 Return "RDS"
             End Get

@@ -681,7 +681,7 @@ Public Class DeviceAlarms
         End Set
     End Property
 
-    ReadOnly Property ReadCommand As String
+    ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             ' With the 108-byte block this gives "ERD 0;0063;108;". The formats pad the address to
             ' four digits and the length to three.

@@ -14,7 +14,7 @@ Public Class DeviceBatch
         BatchEntries = New List(Of BatchEntry)
     End Sub
 
-    ReadOnly Property ReadCommand As String
+    ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             Return $"BRD {BatchIndex};"
         End Get

@@ -5,7 +5,7 @@ Public Class DeviceBatchStatusInfo
     Public Property BatchIndex As Integer
     Public Property BatchVolume As Integer
 
-    ReadOnly Property ReadCommand As String
+    ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             Return $"RDSB {BatchIndex};"
         End Get

@@ -180,7 +180,7 @@ Public Class DeviceLogSettings
 
 #Region "IRead"
     <System.ComponentModel.Browsable(False)>
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             ' e.g. "ERD 0;0000;018;" asks for all 18 bytes from address 0.
             Return String.Format("ERD 0;{0:0000};{1:000};", Address, Data.Length)

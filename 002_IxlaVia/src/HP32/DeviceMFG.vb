@@ -59,7 +59,7 @@ Public Class DeviceMFG
 
 #Region "IRead"
     <System.ComponentModel.Browsable(False)>
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             Return String.Format("ERD 0;{0:0000};{1:000};", Address, Data.Length)
         End Get

@@ -186,7 +186,7 @@ Public Class DeviceProperties
 
 #Region "IRead"
     <Browsable(False)>
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             ' e.g. "ERD 0;0018;025;".
             Return String.Format("ERD 0;{0:0000};{1:000};", Address, Data.Length)

@@ -10,7 +10,7 @@ Public Class DeviceStatusInfo
     Public Property Battery As String
 
     <System.ComponentModel.Browsable(False)>
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             Return String.Format("RDS")
         End Get

@@ -451,7 +451,7 @@ Public Class DeviceFDAInfo
         End Set
     End Property
 
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
         Get
             ' Gives "ERD 0;1985;123;". "000" only sets a minimum width, so the four-digit address
             ' is not cut.

@@ -605,7 +605,7 @@ Public Class DeviceProperties
         End Set
     End Property
 
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
         Get
             ' Yields "ERD 0;043;099;", with address and length as three-digit fields.
             Return "ERD 0;" & Format(CSng(ADDRESS), "000") & ";" & Format(CDbl(LENGTH), "000") & ";"

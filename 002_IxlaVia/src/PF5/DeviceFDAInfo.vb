@@ -35,7 +35,7 @@ Namespace PF5
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
       Get
         ' Gives "ERD 0;19456;513;".
         Return String.Format("ERD 0;{0:00000};{1:000};", Address, Data.Length)
@@ -409,7 +409,7 @@ Namespace PF5
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public ReadOnly Property ReadCommand() As String
+    Public ReadOnly Property ReadCommand() As String Implements IReadProperty.ReadCommand
       Get
         ' Gives "ERD 0;00512;256;".
         Return String.Format("ERD 0;{0:00000};{1:000};", Address, Data.Length)

@@ -343,7 +343,7 @@ Public Class DeviceMFG
     ''' Build Readcommand
     ''' In this case the complete dataarray of manufacturing 0
     ''' </summary>
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             ' Reads the whole block at once, e.g. "ERD 0;00000;256;".
             Return String.Format("ERD {0:0};{1:00000};{2:000};", 0, CInt(Address), Data.Length)

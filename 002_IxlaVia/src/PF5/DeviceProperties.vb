@@ -2072,7 +2072,7 @@ Namespace PF5
         End Property
 
         <Browsable(False)>
-        ReadOnly Property ReadCommand As String
+        ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
             Get
                 ' With a 1024-byte image at address 1024 this gives "ERD 0;01024;1024;". The "000"
                 ' format only sets a minimum width, so the length keeps all four digits.

@@ -107,7 +107,7 @@ Public Class DeviceTest
         End Set
     End Property
 
-    Public ReadOnly Property ReadCommand As String
+    Public ReadOnly Property ReadCommand As String Implements IReadProperty.ReadCommand
         Get
             ' D2 pads to two digits: GetMeasurand with parameter 2 gives "TST 31;2;", and Reset
             ' with no parameter gives "TST 01;;".

@@ -14,7 +14,7 @@ namespace AltaTix.Device.RMS
         public LanIdentify()
         {
             this.IdentifyFormat = 1;
-            this.FirmwareId = FirmwareId.HC2x;
+            this.FirmwareId = FirmwareId.HC2;
             this.PropertyId = 1;
             this.FactoryId = 1;
             this.StatusId = 1;

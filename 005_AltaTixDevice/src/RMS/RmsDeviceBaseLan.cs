@@ -20,7 +20,7 @@ namespace AltaTix.Device.RMS
     public RmsDeviceBaseLan() : base()
     {
       Timing = new RmsLanDeviceTiming();
-      PortType = InterfaceTyp.Lan;
+      PortType = InterfaceTyp.TCP;
     }
 
     public override IMeasureData ReadMeasureData()

@@ -15,6 +15,7 @@ namespace AltaTix.Interfaces.Enums
         Rf915 = (1 << 5),
         RS232 = (1 << 6),       
         NfcPowerless = (1 << 7), 
+        RAW_HID = (1 << 8),     // USB HID device without a serial adapter
         RMS = (1u << 31),
     }
 }

@@ -55,6 +55,8 @@ namespace AltaTix.Interfaces.Enums
         /// Volumenstrom
         /// </summary>
         FlowVolume = 0x0033,    // Flow Volume in m3/h or other unit
+        Conductivity = 0x0034,  // electrical conductivity
+        LeafWetness = 0x0035,   // leaf wetness
         /// <summary>
         /// Logikeingang
         /// </summary>
@@ -114,6 +116,8 @@ namespace AltaTix.Interfaces.Enums
         VolumeMixingRatio = 0x006f,
 
         Humidex = 112, // Comfort
+        HumiCorr = 0x0071,      // corrected relative humidity of a logger
+        TempCorr = 0x0072,      // corrected temperature of a logger
 
         /// <summary>
         /// Differenz

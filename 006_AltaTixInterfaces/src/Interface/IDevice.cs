@@ -20,6 +20,8 @@ namespace AltaTix.Interfaces.Interface
         /// 
         /// </summary>
         public static string PortTypes { get; } = "";
+        public static string IxlaViaId { get; } = "";
+        public static int IxlaViaMinVersion { get; }
         /// <summary>
         /// Primary key, DatabaseID
         /// </summary>

@@ -25,7 +25,7 @@ namespace AltaTix.Devices
 
         public HG2() : base()
         {
-            this.PortType = InterfaceTyp.LAN;
+            this.PortType = InterfaceTyp.TCP;
             this.Timing = new Hg2Timing();
             this.Characteristic = new Hg2Characteristic();
 
