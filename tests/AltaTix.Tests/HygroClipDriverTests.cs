@@ -58,6 +58,8 @@ public class HygroClipDriverTests : IClassFixture<SimulatorFixture>, IDisposable
         var device = Open();
         var properties = device.GetProperty<IReadable>("Properties");
         Assert.Equal("OK", await device.ReadAsync(properties));
+        // the factory block read as the second part hides what the probe lacks
+        Assert.Contains("Relais,", ((PropertyBase)properties).HiddenCategories);
         ((DeviceProperties)properties.ReadObject).Description = "ROOM 7";
 
         Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
@@ -123,5 +125,85 @@ public class HygroClipDriverTests : IClassFixture<SimulatorFixture>, IDisposable
         Assert.Equal("OK", await device.ReadIdentifyAsync());
         Assert.Equal(33, device.GetRs485Address());
         Assert.Equal("InvalidAddress", await device.SetRs485AddressAsync(64));
+    }
+
+    [Fact]
+    public async Task TestCommand_IsSentAsTstAndItsResultKept()
+    {
+        var device = Open();
+        var test = device.GetProperty<IReadable>("DeviceTest");
+        ((DeviceTest)test.ReadObject).TestNumber = (int)DeviceTest.eTest.ReadADC;
+
+        Assert.Equal("OK", await device.ReadAsync(test));
+        Assert.Equal("OK", ((DeviceTest)test.ReadObject).Result[0].Trim(' ', '}', '\r'));
+    }
+
+    [Fact]
+    public async Task UpdateFirmware_SendsTheFlaSequenceWithProgress()
+    {
+        var file = Path.GetTempFileName();
+        IxlaVia.FirmwareContainer.SaveToFile(file, new IxlaVia.FirmwareContainer
+        {
+            StartChar = "S",
+            FirmwareData = ":100800000102030405060708090A0B0C0D0E0F1000\r\n:00000001FF\r\n"
+        });
+        var device = Open();
+        var progress = new List<int>();
+        device.ProgressEvent += (_, e) => progress.Add(e.Progress);
+
+        Assert.Equal("OK", await device.UpdateFirmware(File.ReadAllBytes(file)));
+        Assert.Equal([0, 1, 2, 3, 4, 5], progress);
+        File.Delete(file);
+    }
+
+    [Fact]
+    public async Task SimLogging_StatusStartStopDownload()
+    {
+        var device = Open();
+        var logging = device.GetProperty<IDataLogging>("Logging");
+        logging.Driver = device;
+
+        await logging.ReadStatus();
+        Assert.Equal("OK", logging.Status);
+        Assert.False(logging.IsLogging);
+        await logging.StartAsync();
+        Assert.True(logging.IsLogging);
+        await Task.Delay(1100);
+        await logging.StopAsync();
+        await logging.DownloadAsync();
+        Assert.Equal("OK", logging.Status);
+        Assert.Contains(logging.LoggData, set => set.Parameter == Interfaces.Enums.MeasurePointType.Humi && set.Values.Count > 0);
+    }
+
+    [Fact]
+    public async Task ResourceLocker_SecondTransferOnAPortWaitsForTheFirst()
+    {
+        var locker = ResourceLocker.GetInstance();
+        var port = "TCP/" + Address;
+        Assert.True(await locker.RequestResourceAsync(port, 100));
+
+        var device = Open();
+        Assert.StartsWith("Error 1:", await device.ReadAsync(device.GetProperty<IReadable>("Properties"), new HC2ASim.HC2ATiming { ResourceTimeout = 100 }));
+        var waiting = device.ReadIdentifyAsync();
+        await Task.Delay(200);
+        Assert.False(waiting.IsCompleted);
+        locker.ReleaseResource(port);
+        Assert.Equal("OK", await waiting);
+    }
+
+    [Fact]
+    public async Task ErrorPaths_NoAnswerWrongChecksumWrongCommand()
+    {
+        using var silent = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+        silent.Start();
+        var mute = new DriverFactory().InitDeviceDriver("HC2ASim", 1, "TCP", $"127.0.0.1:{((System.Net.IPEndPoint)silent.LocalEndpoint).Port}");
+        Assert.StartsWith($"Error {(int)Interfaces.Enums.ErrorCode.Timeout}:", await mute.ReadIdentifyAsync());
+
+        var protocol = new Device.Protocol.AsciiProtocol();
+        protocol.GetProtocollStream("RDD"u8.ToArray(), new MemoryStream());
+        var badSum = new MemoryStream("{F55rdd 001;X\r"u8.ToArray());
+        Assert.Equal(303, Assert.Throws<Interfaces.Classes.ProtocolException>(() => protocol.GetPayload(badSum)).ResultCode);
+        var otherCommand = new MemoryStream("{F55erd 001;}\r"u8.ToArray());
+        Assert.Equal(305, Assert.Throws<Interfaces.Classes.ProtocolException>(() => protocol.GetPayload(otherCommand)).ResultCode);
     }
 }
