@@ -5,6 +5,7 @@ using WinUsbFtdi;
 
 namespace AltaTix.Tests;
 
+[Collection("FTDI stand-in")]
 public class PortDriverTests
 {
     [Fact]
