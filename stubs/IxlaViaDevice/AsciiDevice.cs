@@ -1,0 +1,152 @@
+// Stand-in for the instruments that speak the ASCII protocol (transmitters, probes, loggers):
+// it keeps a byte memory and the values of its probes and answers the commands the drivers
+// send. It is a test device, not a rebuilt instrument.
+using System.Globalization;
+using System.Text;
+
+namespace IxlaViaDevice;
+
+public class Probe
+{
+    public float Humi { get; set; } = 45.0f;
+    public float Temp { get; set; } = 21.5f;
+    public float Calc { get; set; } = 9.1f;
+    public string CalcType { get; set; } = "Dp";
+}
+
+public class AsciiDevice
+{
+    private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
+    private static readonly DateTime Epoch2000 = new(2000, 1, 1);
+
+    public char IdChar { get; set; } = 'F';
+    public int Type { get; set; } = 19;
+    public int Serial { get; set; } = 1234567;
+    public string Version { get; set; } = "V1.4-2";
+    public string Name { get; set; } = "DEVICE";
+    public int BusAddress { get; set; } = 1;
+    public byte[] Memory { get; } = new byte[65536];
+    public List<Probe> Probes { get; } = [new()];
+    /// <summary>Blocks of 6 fields (type;value;unit;alarm;trend;description) after the probes, e.g. a pressure.</summary>
+    public List<string> ExtraBlocks { get; } = [];
+    /// <summary>HC2 probes behind a transmitter, reached with HCC.</summary>
+    public List<AsciiDevice> HccProbes { get; } = [];
+    public DateTime Time { get; set; } = DateTime.Now;
+    public List<string> Received { get; } = [];
+
+    /// <summary>Answers one request frame ("{" id addr CMD [" " data] checksum CR) with a reply frame.</summary>
+    public string Handle(string frame)
+    {
+        var body = frame.TrimEnd('\r');
+        if (body.Length < 7 || body[0] != '{')
+            return "";
+        body = body.Substring(4, body.Length - 5); // drop "{", id, address and the checksum
+        lock (Received)
+            Received.Add(body);
+        var space = body.IndexOf(' ');
+        var command = space < 0 ? body : body[..space];
+        var data = space < 0 ? "" : body[(space + 1)..];
+        if (command == "HCC")
+            return Hcc(data);
+        var answer = Answer(command, data);
+        return Reply(answer.Command ?? command, answer.Data);
+    }
+
+    protected string Reply(string command, string data) =>
+        "{" + IdChar + BusAddress.ToString("00") + command.ToLowerInvariant()[..Math.Min(3, command.Length)] + " " + data + "}\r";
+
+    protected virtual (string? Command, string Data) Answer(string command, string data)
+    {
+        var items = data.Split(';');
+        switch (command)
+        {
+            case "RDD":
+                return (null, Measurement());
+            case "ERD":
+                return (null, Read(int.Parse(items[1]), int.Parse(items[2])));
+            case "EWR":
+                var address = int.Parse(items[1]);
+                for (int i = 2; i < items.Length && items[i].Length > 0; i++)
+                    Memory[address + i - 2] = byte.Parse(items[i]);
+                return (null, "OK");
+            case "REN":
+                BusAddress = int.Parse(items[1]);
+                return (null, "OK");
+            case "TID":
+                if (data.Length > 0)
+                    Time = Epoch2000.AddSeconds(uint.Parse(items[0]));
+                return (null, data.Length > 0 ? "OK" : Seconds(Time) + ";");
+            case "HCA":
+                return (null, Adjust(int.Parse(items[1]), int.Parse(items[2]), float.Parse(items[3], Inv)));
+            case "RDSX":
+            case "RDS":
+                return ("rds", $"0;0;{Memory[AcquiredCount]};0;0;0;?;0;?;");
+            case "TST":
+            case "FLA":
+                return (null, "OK");
+            default:
+                return ("xxx", "ERR");
+        }
+    }
+
+    protected static string Seconds(DateTime time) => ((uint)(time - Epoch2000).TotalSeconds).ToString("D10");
+
+    protected string Read(int address, int length)
+    {
+        var sb = new StringBuilder();
+        for (int i = 0; i < length; i++)
+            sb.Append(Memory[address + i].ToString("D3")).Append(';');
+        return sb.ToString();
+    }
+
+    protected virtual string Measurement()
+    {
+        var sb = new StringBuilder();
+        foreach (var p in HccProbes.Count > 0 ? HccProbes.Select(h => h.Probes[0]) : Probes)
+            sb.Append(string.Create(Inv, $"001;{p.Humi:0.00};%rh;0;=;{p.Temp:0.00};°C;0;=;{p.CalcType};{p.Calc:0.00};°C;0;=;{Type};{Version};{Serial};{Name};0;"));
+        foreach (var block in ExtraBlocks)
+            sb.Append(block);
+        if (HccProbes.Count > 0 || ExtraBlocks.Count > 0)
+            sb.Append($"006;{Type};{Version};{Serial};{Name};0;");
+        return sb.ToString();
+    }
+
+    // HygroClip memory: acquired raw / reference / temperature tables and their count
+    private const int AcquiredRaw = 678, AcquiredRef = 878, AcquiredTemp = 1078, AcquiredCount = 1282;
+
+    /// <summary>HCA probe;parameter;action;value: humidity (1) acquire, adjust, factory defaults, clear.</summary>
+    private string Adjust(int parameter, int action, float value)
+    {
+        if (parameter != 1)
+            return "OK";
+        var probe = Probes[0];
+        int count = Memory[AcquiredCount];
+        switch (action)
+        {
+            case 0:
+                BitConverter.GetBytes((short)(probe.Humi * 100)).CopyTo(Memory, AcquiredRaw + count * 2);
+                BitConverter.GetBytes((ushort)(value * 100)).CopyTo(Memory, AcquiredRef + count * 2);
+                BitConverter.GetBytes((short)(probe.Temp * 100)).CopyTo(Memory, AcquiredTemp + count * 2);
+                Memory[AcquiredCount] = (byte)(count + 1);
+                break;
+            case 1 when count > 0:
+                probe.Humi += (BitConverter.ToUInt16(Memory, AcquiredRef) - BitConverter.ToInt16(Memory, AcquiredRaw)) / 100f;
+                Memory[AcquiredCount] = 0;
+                break;
+            case 3:
+                Memory[AcquiredCount] = 0;
+                break;
+        }
+        return "OK";
+    }
+
+    /// <summary>HCC n;COMMAND data: the command goes to probe n ('0'.. or 'A'..), which answers itself.</summary>
+    private string Hcc(string data)
+    {
+        var index = data[0] >= 'A' ? data[0] - 'A' : data[0] - '0';
+        if (index >= HccProbes.Count)
+            return Reply("hcc", "ERR");
+        var probe = HccProbes[index];
+        return probe.Handle("{" + probe.IdChar + "99" + data[2..] + "}\r");
+    }
+}
