@@ -25,10 +25,14 @@ public class AsciiDevice
     public string Version { get; set; } = "V1.4-2";
     public string Name { get; set; } = "DEVICE";
     public int BusAddress { get; set; } = 1;
-    public byte[] Memory { get; } = new byte[65536];
+    public byte[] Memory { get; } = new byte[0x30000];
     public List<Probe> Probes { get; } = [new()];
-    /// <summary>Blocks of 6 fields (type;value;unit;alarm;trend;description) after the probes, e.g. a pressure.</summary>
+    /// <summary>Blocks of 6 fields (type;value;unit;alarm;trend;description) after the probes.</summary>
     public List<string> ExtraBlocks { get; } = [];
+    /// <summary>Pressure of a pressure transmitter (a pressure block in RDD), adjusted by its TST commands.</summary>
+    public float? Pressure { get; set; }
+    /// <summary>Relay states set by TST 21.</summary>
+    public string Relays { get; private set; } = "";
     /// <summary>HC2 probes behind a transmitter, reached with HCC.</summary>
     public List<AsciiDevice> HccProbes { get; } = [];
     public DateTime Time { get; set; } = DateTime.Now;
@@ -82,6 +86,7 @@ public class AsciiDevice
             case "RDS":
                 return ("rds", $"0;0;{Memory[AcquiredCount]};0;0;0;?;0;?;");
             case "TST":
+                return (null, Test(int.Parse(items[0]), items));
             case "FLA":
                 return (null, "OK");
             default:
@@ -104,9 +109,11 @@ public class AsciiDevice
         var sb = new StringBuilder();
         foreach (var p in HccProbes.Count > 0 ? HccProbes.Select(h => h.Probes[0]) : Probes)
             sb.Append(string.Create(Inv, $"001;{p.Humi:0.00};%rh;0;=;{p.Temp:0.00};°C;0;=;{p.CalcType};{p.Calc:0.00};°C;0;=;{Type};{Version};{Serial};{Name};0;"));
+        if (Pressure is float pressure)
+            sb.Append(string.Create(Inv, $"003;{pressure:0.00};Pa;0;=;DP;"));
         foreach (var block in ExtraBlocks)
             sb.Append(block);
-        if (HccProbes.Count > 0 || ExtraBlocks.Count > 0)
+        if (HccProbes.Count > 0 || ExtraBlocks.Count > 0 || Pressure is not null)
             sb.Append($"006;{Type};{Version};{Serial};{Name};0;");
         return sb.ToString();
     }
@@ -138,6 +145,54 @@ public class AsciiDevice
                 break;
         }
         return "OK";
+    }
+
+    // Acquired pressure points of a pressure transmitter: count (ushort), then per point the raw,
+    // measured, reference and ambient pressure as floats
+    private const int PressurePoints = 19456;
+
+    /// <summary>TST number;parameters: the pressure adjust and relay tests; any other test answers OK.</summary>
+    private string Test(int number, string[] items)
+    {
+        int count = BitConverter.ToUInt16(Memory, PressurePoints);
+        switch (number)
+        {
+            case 21:
+                Relays = items[1];
+                break;
+            case 41 or 42:
+                Pressure = 0;
+                break;
+            case 45:
+                Probes[0].Temp = float.Parse(items[2], Inv);
+                break;
+            case 51:
+                var point = PressurePoints + 2 + count * 16;
+                BitConverter.GetBytes(Pressure ?? 0).CopyTo(Memory, point);
+                BitConverter.GetBytes(Pressure ?? 0).CopyTo(Memory, point + 4);
+                BitConverter.GetBytes(float.Parse(items[2], Inv)).CopyTo(Memory, point + 8);
+                BitConverter.GetBytes((ushort)(count + 1)).CopyTo(Memory, PressurePoints);
+                break;
+            case 52 when count > 0:
+                var offset = 0f;
+                for (int i = 0; i < count; i++)
+                    offset += BitConverter.ToSingle(Memory, PressurePoints + 2 + i * 16 + 8) - BitConverter.ToSingle(Memory, PressurePoints + 2 + i * 16 + 4);
+                Pressure += offset / count;
+                BitConverter.GetBytes((ushort)0).CopyTo(Memory, PressurePoints);
+                break;
+            case 53:
+                var index = int.Parse(items[1]);
+                if (index == 255 || index >= count)
+                    count = index == 255 ? 0 : count;
+                else
+                {
+                    Array.Copy(Memory, PressurePoints + 2 + (index + 1) * 16, Memory, PressurePoints + 2 + index * 16, (count - index - 1) * 16);
+                    count--;
+                }
+                BitConverter.GetBytes((ushort)count).CopyTo(Memory, PressurePoints);
+                break;
+        }
+        return "OK;";
     }
 
     /// <summary>HCC n;COMMAND data: the command goes to probe n ('0'.. or 'A'..), which answers itself.</summary>

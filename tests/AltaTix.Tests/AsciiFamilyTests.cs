@@ -87,4 +87,61 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("PasswordError", await device.WriteAsync((IWriteable)properties, "wrong"));
         Assert.Equal("OK", await device.WriteAsync((IWriteable)properties, "secret"));
     }
+
+    [Fact]
+    public async Task Pf5_SettingsRelaysSwitchLockAdjustFirmware()
+    {
+        var standIn = new AsciiDevice { IdChar = 'C', Type = 30, Serial = 3000001, Name = "PF5", Version = "V1.0-0", Pressure = 12.5f };
+        var device = Open(standIn, "PF5");
+
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.Equal(typeof(PF5), new DriverFactory().GetIxlaViaDriver("C30", device.Identify.FirmwareVersion));
+        Assert.Contains((await device.ReadMeasureDataAsync()).MeasureValues, v => v.MeasurePointType == Interfaces.Enums.MeasurePointType.Pressure && v.Value == 12.5f);
+
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        ((IxlaVia.PF5.DeviceProperties)properties.ReadObject).Description = "DUCT 2";
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        Assert.Equal("OK", await device.SwitchRelaisAsync(1, true));
+        Assert.Equal("1", standIn.Relays);
+
+        Assert.Equal("PasswordInvalid", await device.SetSwitchLockAsync(true, "abc"));
+        Assert.Equal("OK", await device.SetSwitchLockAsync(true, "1234"));
+        Assert.True(await device.GetSwitchLockAsync());
+        Assert.Equal("PasswordError", await device.SetSwitchLockAsync(false, "4321"));
+
+        device.InitAdjust();
+        var pressure = device.Adjust[0];
+        await pressure.AcquireAsync(15f, 12.5f);
+        Assert.Equal(1, pressure.AcquiredCount);
+        await pressure.AdjustAsync();
+        Assert.Equal("OK", pressure.Status);
+        Assert.Equal(15f, standIn.Pressure);
+
+        var progress = 0;
+        device.ProgressEvent += (_, e) => progress = e.Progress;
+        Assert.Equal("OK", await device.UpdateFirmware(Rof("S")));
+        Assert.True(progress > 0);
+    }
+
+    [Fact]
+    public async Task Pf5Pt100V2_SettingsAndTemperatureAdjust()
+    {
+        var standIn = new AsciiDevice { IdChar = 'C', Type = 33, Serial = 3300001, Name = "PF5-PT100", Pressure = 1.0f };
+        var device = Open(standIn, "PF5-PT100", version: 2);
+
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        var settings = (IxlaVia.PF5.DevicePropertiesPt100V2)properties.ReadObject;
+        settings.ExponentialEnable = true;
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        Assert.True(((IxlaVia.PF5.DevicePropertiesPt100V2)properties.ReadObject).ExponentialEnable);
+
+        device.InitAdjust();
+        var temp = device.Adjust[1];
+        await temp.AdjustAsync(25.5f);
+        Assert.Equal("OK", temp.Status);
+        Assert.Equal(25.5f, standIn.Probes[0].Temp);
+    }
 }
