@@ -32,7 +32,9 @@ public class AsciiDevice
     /// <summary>Pressure of a pressure transmitter (a pressure block in RDD), adjusted by its TST commands.</summary>
     public float? Pressure { get; set; }
     /// <summary>Relay states set by TST 21.</summary>
-    public string Relays { get; private set; } = "";
+    public string Relays { get; protected set; } = "";
+    /// <summary>Device alarm bits of the RDD device block (8: maintenance).</summary>
+    public int Alarm { get; set; }
     /// <summary>HC2 probes behind a transmitter, reached with HCC.</summary>
     public List<AsciiDevice> HccProbes { get; } = [];
     public DateTime Time { get; set; } = DateTime.Now;
@@ -114,7 +116,7 @@ public class AsciiDevice
         foreach (var block in ExtraBlocks)
             sb.Append(block);
         if (HccProbes.Count > 0 || ExtraBlocks.Count > 0 || Pressure is not null)
-            sb.Append($"006;{Type};{Version};{Serial};{Name};0;");
+            sb.Append($"006;{Type};{Version};{Serial};{Name};{Alarm};");
         return sb.ToString();
     }
 
@@ -152,7 +154,7 @@ public class AsciiDevice
     private const int PressurePoints = 19456;
 
     /// <summary>TST number;parameters: the pressure adjust and relay tests; any other test answers OK.</summary>
-    private string Test(int number, string[] items)
+    protected virtual string Test(int number, string[] items)
     {
         int count = BitConverter.ToUInt16(Memory, PressurePoints);
         switch (number)
@@ -203,5 +205,29 @@ public class AsciiDevice
             return Reply("hcc", "ERR");
         var probe = HccProbes[index];
         return probe.Handle("{" + probe.IdChar + "99" + data[2..] + "}\r");
+    }
+}
+
+/// <summary>A CRP5: its own numbering of the relay, maintenance and pressure adjust tests.</summary>
+public class Crp5Device : AsciiDevice
+{
+    protected override string Test(int number, string[] items)
+    {
+        switch (number)
+        {
+            case 5:
+                Alarm = items[1] == "1" ? Alarm | 8 : Alarm & ~8;
+                break;
+            case 21:
+                Relays = items[1] + ";" + items[2];
+                break;
+            case 45:
+                Pressure = float.Parse(items[3], CultureInfo.InvariantCulture);
+                break;
+            case 46:
+                Pressure = 0;
+                break;
+        }
+        return "OK;";
     }
 }

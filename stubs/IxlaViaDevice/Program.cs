@@ -1,6 +1,7 @@
 // Starts the ASCII device stand-in on 127.0.0.1.
 // Usage: IxlaViaDevice --port 13100 --id H --type 52 --serial 1234567 --version V1.4-2 --name HF52
-//        [--probes 2] [--hcc-probes 2] [--block "007;12.50;Pa;0;=;DP;"]
+//        [--family crp5] [--probes 2] [--hcc-probes 2] [--pressure 12.5] [--block "004;22.10;°C;0;=;PT100;"]
+using System.Globalization;
 using IxlaViaDevice;
 
 var options = new Dictionary<string, List<string>>();
@@ -12,14 +13,14 @@ for (int i = 0; i + 1 < args.Length; i += 2)
 }
 string Option(string name, string fallback) => options.TryGetValue(name, out var v) ? v[^1] : fallback;
 
-var device = new AsciiDevice
-{
-    IdChar = Option("--id", "F")[0],
-    Type = int.Parse(Option("--type", "19")),
-    Serial = int.Parse(Option("--serial", "1234567")),
-    Version = Option("--version", "V1.4-2"),
-    Name = Option("--name", "DEVICE"),
-};
+AsciiDevice device = Option("--family", "") == "crp5" ? new Crp5Device() : new AsciiDevice();
+device.IdChar = Option("--id", "F")[0];
+device.Type = int.Parse(Option("--type", "19"));
+device.Serial = int.Parse(Option("--serial", "1234567"));
+device.Version = Option("--version", "V1.4-2");
+device.Name = Option("--name", "DEVICE");
+if (options.ContainsKey("--pressure"))
+    device.Pressure = float.Parse(Option("--pressure", "0"), CultureInfo.InvariantCulture);
 for (int i = 1; i < int.Parse(Option("--probes", "1")); i++)
     device.Probes.Add(new Probe());
 for (int i = 0; i < int.Parse(Option("--hcc-probes", "0")); i++)

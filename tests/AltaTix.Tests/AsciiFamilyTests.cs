@@ -144,4 +144,35 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", temp.Status);
         Assert.Equal(25.5f, standIn.Probes[0].Temp);
     }
+
+    [Fact]
+    public async Task Crp5_SettingsRelaysSwitchLockMaintenanceAdjust()
+    {
+        var standIn = new Crp5Device { IdChar = 'C', Type = 10, Serial = 1000001, Name = "CRP5", Pressure = 3.5f };
+        var device = Open(standIn, "CRP5", "TCP");
+
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.Equal(typeof(CRP5), new DriverFactory().GetIxlaViaDriver("C10", device.Identify.FirmwareVersion));
+        Assert.Contains((await device.ReadMeasureDataAsync()).MeasureValues, v => v.MeasurePointType == Interfaces.Enums.MeasurePointType.Pressure && v.Value == 3.5f);
+
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        ((IxlaVia.CRP5.DeviceProperties)properties.ReadObject).Description = "ROOM A";
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        Assert.Equal("OK", await device.SwitchRelaisAsync(2, true));
+        Assert.Equal("2;1", standIn.Relays);
+
+        Assert.Equal("OK", await device.SetSwitchLockAsync(true, "7777"));
+        Assert.True(await device.GetSwitchLockAsync());
+        Assert.Equal("PasswordError", await device.SetSwitchLockAsync(false, "0000"));
+
+        Assert.Equal("OK", await device.SetMaintenanceModeAsync(true));
+        await device.ReadMeasureDataAsync();
+        Assert.True(await device.GetMaintenanceModeAsync());
+
+        device.InitAdjust();
+        await device.Adjust[0].AdjustAsync(4.0f);
+        Assert.Equal("OK", device.Adjust[0].Status);
+        Assert.Equal(4.0f, standIn.Pressure);
+    }
 }
