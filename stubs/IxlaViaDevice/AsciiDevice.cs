@@ -120,30 +120,38 @@ public class AsciiDevice
         return sb.ToString();
     }
 
-    // HygroClip memory: acquired raw / reference / temperature tables and their count
-    private const int AcquiredRaw = 678, AcquiredRef = 878, AcquiredTemp = 1078, AcquiredCount = 1282;
+    /// <summary>Acquired humidity points in memory: count, then raw, reference and temperature tables.</summary>
+    protected virtual (int Count, int Raw, int Ref, int Temp) Acquired => (1282, 678, 878, 1078);
 
-    /// <summary>HCA probe;parameter;action;value: humidity (1) acquire, adjust, factory defaults, clear.</summary>
+    /// <summary>Reference humidity as stored in the acquired table (hundredths).</summary>
+    protected virtual ushort EncodeReference(float humi) => (ushort)(humi * 100);
+
+    protected virtual float DecodeReference(ushort value) => value / 100f;
+    private int AcquiredCount => Acquired.Count;
+
+    /// <summary>HCA probe;parameter;action;value: humidity (1) acquire, adjust, clear; temperature (2) adjust.</summary>
     private string Adjust(int parameter, int action, float value)
     {
-        if (parameter != 1)
-            return "OK";
         var probe = Probes[0];
-        int count = Memory[AcquiredCount];
-        switch (action)
+        var (countAddress, raw, reference, temp) = Acquired;
+        int count = Memory[countAddress];
+        switch (parameter, action)
         {
-            case 0:
-                BitConverter.GetBytes((short)(probe.Humi * 100)).CopyTo(Memory, AcquiredRaw + count * 2);
-                BitConverter.GetBytes((ushort)(value * 100)).CopyTo(Memory, AcquiredRef + count * 2);
-                BitConverter.GetBytes((short)(probe.Temp * 100)).CopyTo(Memory, AcquiredTemp + count * 2);
-                Memory[AcquiredCount] = (byte)(count + 1);
+            case (1, 0):
+                BitConverter.GetBytes((short)(probe.Humi * 100)).CopyTo(Memory, raw + count * 2);
+                BitConverter.GetBytes(EncodeReference(value)).CopyTo(Memory, reference + count * 2);
+                BitConverter.GetBytes((short)(probe.Temp * 100)).CopyTo(Memory, temp + count * 2);
+                Memory[countAddress] = (byte)(count + 1);
                 break;
-            case 1 when count > 0:
-                probe.Humi += (BitConverter.ToUInt16(Memory, AcquiredRef) - BitConverter.ToInt16(Memory, AcquiredRaw)) / 100f;
-                Memory[AcquiredCount] = 0;
+            case (1, 1) when count > 0:
+                probe.Humi += DecodeReference(BitConverter.ToUInt16(Memory, reference)) - BitConverter.ToInt16(Memory, raw) / 100f;
+                Memory[countAddress] = 0;
                 break;
-            case 3:
-                Memory[AcquiredCount] = 0;
+            case (1, 3):
+                Memory[countAddress] = 0;
+                break;
+            case (2, 1):
+                probe.Temp = value;
                 break;
         }
         return "OK";
@@ -230,4 +238,17 @@ public class Crp5Device : AsciiDevice
         }
         return "OK;";
     }
+}
+
+/// <summary>
+/// An HC2-LDP: its acquired points lie at 270 (count), 305, 505 and 705; a reference below 10 %rh
+/// is stored in thousandths, from 10 %rh on as 10000 + hundredths.
+/// </summary>
+public class LowDpDevice : AsciiDevice
+{
+    protected override (int Count, int Raw, int Ref, int Temp) Acquired => (270, 305, 505, 705);
+
+    protected override ushort EncodeReference(float humi) => (ushort)(humi < 10 ? humi * 1000 : 10000 + humi * 100);
+
+    protected override float DecodeReference(ushort value) => value > 10000 ? (value - 10000) / 100f : value / 1000f;
 }

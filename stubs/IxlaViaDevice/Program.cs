@@ -1,6 +1,6 @@
 // Starts the ASCII device stand-in on 127.0.0.1.
 // Usage: IxlaViaDevice --port 13100 --id H --type 52 --serial 1234567 --version V1.4-2 --name HF52
-//        [--family crp5] [--probes 2] [--hcc-probes 2] [--pressure 12.5] [--block "004;22.10;°C;0;=;PT100;"]
+//        [--family crp5|ldp] [--probes 2] [--hcc-probes 2] [--pressure 12.5] [--block "004;22.10;°C;0;=;PT100;"]
 using System.Globalization;
 using IxlaViaDevice;
 
@@ -13,7 +13,12 @@ for (int i = 0; i + 1 < args.Length; i += 2)
 }
 string Option(string name, string fallback) => options.TryGetValue(name, out var v) ? v[^1] : fallback;
 
-AsciiDevice device = Option("--family", "") == "crp5" ? new Crp5Device() : new AsciiDevice();
+AsciiDevice device = Option("--family", "") switch
+{
+    "crp5" => new Crp5Device(),
+    "ldp" => new LowDpDevice(),
+    _ => new AsciiDevice(),
+};
 device.IdChar = Option("--id", "F")[0];
 device.Type = int.Parse(Option("--type", "19"));
 device.Serial = int.Parse(Option("--serial", "1234567"));

@@ -175,4 +175,42 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", device.Adjust[0].Status);
         Assert.Equal(4.0f, standIn.Pressure);
     }
+
+    [Fact]
+    public async Task LowDp_SettingsAndDewFrostTemperatureAdjust()
+    {
+        var standIn = new LowDpDevice { IdChar = 'f', Type = 1, Serial = 1100001, Name = "HC2-LDP" };
+        standIn.Probes[0].Calc = -40.5f;
+        var device = Open(standIn, "HC2-LDP");
+
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.Equal(typeof(LowDp), new DriverFactory().GetIxlaViaDriver("f1", device.Identify.FirmwareVersion));
+        Assert.Contains((await device.ReadMeasureDataAsync()).MeasureValues, v => v.MeasurePointType == Interfaces.Enums.MeasurePointType.DewPoint && v.Value == -40.5f);
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+
+        device.InitAdjust();
+        var (dewPoint, frostPoint, temp) = (device.Adjust[0], device.Adjust[1], device.Adjust[2]);
+        await dewPoint.ReadAdjustInfoAsync();
+        dewPoint.SetTemperature(21.5f);
+        await dewPoint.AcquireAsync(5f, 4.5f);
+        Assert.Equal("OK", dewPoint.Status);
+        Assert.Equal(1, dewPoint.AcquiredCount);
+        Assert.Equal(5f, dewPoint.Acquired[0].Reference, 1f);
+        await dewPoint.AdjustAsync();
+        Assert.Equal("OK", dewPoint.Status);
+        Assert.Equal(0, dewPoint.AcquiredCount);
+
+        await frostPoint.ReadAdjustInfoAsync();
+        frostPoint.SetTemperature(21.5f);
+        await frostPoint.AcquireAsync(-5f, -5.5f);
+        Assert.Equal(-5f, frostPoint.Acquired[0].Reference, 1f);
+        await frostPoint.DeleteAcquiredAsync(0);
+        Assert.Equal(0, frostPoint.AcquiredCount);
+
+        await temp.AdjustAsync(22.0f);
+        Assert.Equal("OK", temp.Status);
+        Assert.Equal(22.0f, standIn.Probes[0].Temp);
+    }
 }
