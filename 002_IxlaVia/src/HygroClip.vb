@@ -1958,7 +1958,7 @@ Public Class HygroClip
             ' Interval and start are sent in whole 5-second units, and any remainder is dropped.
             ' So 62 seconds is written as 12 and reads back as 60.
             Retval(0) &= Format(m_Intervall.TotalSeconds \ 5, "0") & ";"
-            Retval(0) &= Format(DateDiff(DateInterval.Second, New Date(2000, 1, 1, 0, 0, 0), m_StartTime) \ 5, "0") & ";"
+            Retval(0) &= (DateDiff(DateInterval.Second, New Date(2000, 1, 1, 0, 0, 0), m_StartTime) \ 5).ToString("0") & ";"
             Return Retval
         End Function
 

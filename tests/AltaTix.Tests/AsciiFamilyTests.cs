@@ -213,4 +213,41 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", temp.Status);
         Assert.Equal(22.0f, standIn.Probes[0].Temp);
     }
+
+    [Fact]
+    public async Task Hl20_SettingsAndLoggingStatusTimeStartStopDownload()
+    {
+        var standIn = new Hl20Device { IdChar = 'F', Type = 120, Serial = 1200001, Name = "HL20", Time = DateTime.Now.AddHours(-1) };
+        standIn.Log.AddRange([(40.5f, 22.1f), (41.0f, 22.3f), (41.5f, 22.4f)]);
+        var device = Open(standIn, "HL20");
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.Equal(typeof(HL20), new DriverFactory().GetIxlaViaDriver("F120", device.Identify.FirmwareVersion));
+
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        ((HL20MultiProperties)properties).Description = "STORE 1";
+        ((HL20MultiProperties)properties).Alarm1Hi = 70;
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        var reread = new HL20MultiProperties();
+        Assert.Equal("OK", await device.ReadAsync(reread));
+        Assert.Equal(("STORE 1", 70f), (reread.Description, reread.Alarm1Hi));
+
+        var logging = device.GetProperty<IDataLogging>("Logging");
+        logging.Driver = device;
+        await logging.ReadStatus();
+        Assert.Equal("OK", logging.Status);
+        Assert.True(logging.TimeDeviation < TimeSpan.FromMinutes(-59));
+        await logging.SetTimeAsync();
+        // the status gives the device time through the single-precision Val: to about a minute
+        Assert.True(logging.TimeDeviation.Duration() < TimeSpan.FromMinutes(2));
+        await logging.StartAsync();
+        Assert.Equal(1, standIn.LogStatus);
+        await logging.StopAsync();
+        Assert.Equal(0, standIn.LogStatus);
+        await logging.DownloadAsync();
+        Assert.Equal("OK", logging.Status);
+        Assert.Equal([40.5f, 41.0f, 41.5f], logging.LoggData.Single(d => d.Parameter == Interfaces.Enums.MeasurePointType.Humi).Values.Select(v => v.Value));
+        Assert.Equal(22.3f, logging.LoggData.Single(d => d.Parameter == Interfaces.Enums.MeasurePointType.Temp).Values[1].Value, 0.01f);
+        Assert.False(logging.CanDelete);
+    }
 }

@@ -34,7 +34,7 @@ Namespace HL20
             tmpTime = DateDiff(DateInterval.Second, New DateTime(2000, 1, 1, 0, 0, 0), m_Time)
             ' Always ten digits plus a semicolon, for example "0000000090;". UInt32.MaxValue,
             ' 4294967295, has ten digits, so it always fits.
-            DatenArray(0) = Format(tmpTime, "0000000000") & ";" 'Epochtime (Sekunden seit 2000) uint32
+            DatenArray(0) = tmpTime.ToString("0000000000") & ";" 'Epochtime (Sekunden seit 2000) uint32
 
             Return DatenArray
         End Function
