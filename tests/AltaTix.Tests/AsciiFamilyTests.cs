@@ -250,4 +250,43 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal(22.3f, logging.LoggData.Single(d => d.Parameter == Interfaces.Enums.MeasurePointType.Temp).Values[1].Value, 0.01f);
         Assert.False(logging.CanDelete);
     }
+
+    [Fact]
+    public async Task Hp32_SettingsAndLogFilesBatchesListedDownloadedDeleted()
+    {
+        var standIn = new Hp32Device { IdChar = 'J', Type = 56, Serial = 5600001, Name = "HP32" };
+        var start = new DateTime(2026, 5, 4, 10, 0, 0);
+        standIn.LogFiles[1].AddRange([(start, 40f, 20f), (start.AddMinutes(1), 41f, 20.5f)]);
+        standIn.Batches[0].Add((start, 55f, 19f));
+        var device = Open(standIn, "HP32");
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.Equal(typeof(HP32), new DriverFactory().GetIxlaViaDriver("J56", device.Identify.FirmwareVersion));
+
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        ((HP32MultiProperties)properties).LogName2 = "TRIP";
+        ((HP32MultiProperties)properties).CaptureName1 = "CHECK";
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+
+        var logging = (HP32Logging)device.GetProperty<IDataLogging>("Logging");
+        logging.Driver = device;
+        await logging.ReadStatus();
+        Assert.Equal("OK", logging.Status);
+        Assert.Equal(92, logging.Battery);
+        Assert.Equal([("TRIP", 1, 2), ("CHECK", 8, 1)], logging.LoggFiles.Select(f => (f.Name, f.Index, f.Size)));
+
+        logging.SelectedLoggFile = 1;
+        await logging.DownloadAsync();
+        Assert.Equal([40f, 41f], logging.LoggData[0].Values.Select(v => v.Value));
+        Assert.Equal(start.AddMinutes(1), logging.LoggData[1].Values[1].Date);
+        logging.SelectedLoggFile = 8;
+        await logging.DownloadAsync();
+        Assert.Equal(55f, logging.LoggData[0].Values.Single().Value);
+
+        await logging.DeleteAsync();
+        Assert.Empty(standIn.Batches[0]);
+        logging.SelectedLoggFile = 1;
+        await logging.DeleteAsync();
+        Assert.Empty(standIn.LogFiles[1]);
+    }
 }
