@@ -41,7 +41,7 @@ public class AsciiDevice
     public List<string> Received { get; } = [];
 
     /// <summary>Answers one request frame ("{" id addr CMD [" " data] checksum CR) with a reply frame.</summary>
-    public string Handle(string frame)
+    public virtual string Handle(string frame)
     {
         var body = frame.TrimEnd('\r');
         if (body.Length < 7 || body[0] != '{')

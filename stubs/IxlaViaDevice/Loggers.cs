@@ -91,3 +91,31 @@ public class Hp32Device : AsciiDevice
         }
     }
 }
+
+/// <summary>
+/// DralaRix: RDD in the ASCII frame, settings in its own frame "{Aw" + 2-digit command
+/// [";" data] "}" CR: 01 reads them, 02 (unit;setpoint) to 10 write one each.
+/// </summary>
+public class DralaRixDevice : AsciiDevice
+{
+    public string TempUnit { get; set; } = "C";
+    public string Setpoint { get; set; } = "021.5";
+    public string[] Settings { get; } = ["1", "0", "2", "050", "3", "", "", "1"];
+
+    public override string Handle(string frame)
+    {
+        if (!frame.StartsWith("{Aw"))
+            return base.Handle(frame);
+        var body = frame.TrimEnd('\r').TrimEnd('}')[3..];
+        var command = int.Parse(body[..2]);
+        var items = body.Length > 3 ? body[3..].Split(';') : [];
+        if (command == 1)
+            return "{Aw01;" + string.Join(";", [TempUnit, Setpoint, .. Settings[..5], Time.ToString("HH:mm:ss"),
+                Time.ToString("dd'/'MM'/'yy"), Settings[7], Serial.ToString(), Version.TrimStart('V')]) + "}\r";
+        if (command == 2)
+            (TempUnit, Setpoint) = (items[0], items[1]);
+        else if (command is >= 3 and <= 10)
+            Settings[command - 3] = items[0];
+        return $"{{Aw{command:00};OK}}\r";
+    }
+}

@@ -18,19 +18,35 @@ public class AsciiFamilyTests : IDisposable
     {
         _Opened.ForEach(d => d.PortDriver!.Close(0));
         _Owned.ForEach(o => o.Dispose());
+        _Owned.Clear();
         PortStandIns.SetUsbTarget(null);
     }
 
-    /// <summary>Starts the stand-in and opens the driver on USB (through the FTDI stand-in) or TCP.</summary>
+    /// <summary>Starts the stand-in and opens the driver on USB (FTDI stand-in), RS232 (serial stand-in) or TCP.</summary>
     private IDevice Open(AsciiDevice standIn, string driver, string port = "USB", int version = 1)
     {
         var listener = new Listener(standIn.Handle);
         _Owned.Add(listener);
         PortStandIns.SetUsbTarget(listener.Port);
-        var device = new PlatformDriverFactory().InitDeviceDriver(driver, version, port,
-            port == "USB" ? PortStandIns.UsbAddress : $"127.0.0.1:{listener.Port}");
+        const string serialLink = "/dev/ttyUSB78";
+        if (port == "RS232")
+        {
+            var socat = PortStandIns.StartSerial(serialLink, listener.Port);
+            _Owned.Add(new Stop(() => PortStandIns.StopSerial(socat, serialLink)));
+        }
+        var device = new PlatformDriverFactory().InitDeviceDriver(driver, version, port, port switch
+        {
+            "USB" => PortStandIns.UsbAddress,
+            "RS232" => serialLink,
+            _ => $"127.0.0.1:{listener.Port}",
+        });
         _Opened.Add(device);
         return device;
+    }
+
+    private sealed class Stop(Action stop) : IDisposable
+    {
+        public void Dispose() => stop();
     }
 
     private static byte[] Rof(string startChar)
@@ -288,5 +304,21 @@ public class AsciiFamilyTests : IDisposable
         logging.SelectedLoggFile = 1;
         await logging.DeleteAsync();
         Assert.Empty(standIn.LogFiles[1]);
+    }
+
+    [Fact]
+    public async Task DralaRix_IdentifyMeasurementsSetpoint()
+    {
+        var standIn = new DralaRixDevice { IdChar = 'F', Type = 110, Serial = 1100077, Name = "DralaRix" };
+        var device = (DralaRix)Open(standIn, "DralaRix", "RS232");
+
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.Equal(1100077, device.Identify.Serial);
+        Assert.Equal(0x0104, device.Identify.FirmwareVersion);
+        Assert.Equal(21.5f, ((IxlaVia.DralaRix.DralaRixInfo)device.Properties.ReadObject).TempSetpoint);
+        Assert.Contains((await device.ReadMeasureDataAsync()).MeasureValues, v => v.MeasurePointType == Interfaces.Enums.MeasurePointType.Temp);
+
+        Assert.Equal("OK", device.WriteSetpoint(37.5f));
+        Assert.Equal(("C", "037.5"), (standIn.TempUnit, standIn.Setpoint));
     }
 }
