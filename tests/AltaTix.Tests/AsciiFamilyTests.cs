@@ -222,6 +222,8 @@ public class AsciiFamilyTests : IDisposable
         frostPoint.SetTemperature(21.5f);
         await frostPoint.AcquireAsync(-5f, -5.5f);
         Assert.Equal(-5f, frostPoint.Acquired[0].Reference, 1f);
+        await frostPoint.DeleteAcquiredAsync(3);
+        Assert.Equal(1, frostPoint.AcquiredCount);
         await frostPoint.DeleteAcquiredAsync(0);
         Assert.Equal(0, frostPoint.AcquiredCount);
 
@@ -320,5 +322,41 @@ public class AsciiFamilyTests : IDisposable
 
         Assert.Equal("OK", device.WriteSetpoint(37.5f));
         Assert.Equal(("C", "037.5"), (standIn.TempUnit, standIn.Setpoint));
+    }
+
+    [Fact]
+    public async Task Hc2Aw_AdjustAndHc2AB_SettingsAttributes_AgainstTheSimulator()
+    {
+        using var sim = new SimulatorFixture();
+        PortStandIns.SetUsbTarget(sim.Sim.Port);
+        var factory = new PlatformDriverFactory();
+        var aw = factory.InitDeviceDriver("HC2A-AW", 1, "USB", PortStandIns.UsbAddress);
+        _Opened.Add(aw);
+        aw.InitAdjust();
+        var awAdjust = Assert.IsType<Hc2AwAdjust>(aw.Adjust[0]);
+        await awAdjust.ReadAdjustInfoAsync();
+        await awAdjust.AcquireAsync(0.753f, 0.75f);
+        Assert.Equal("OK", awAdjust.Status);
+        Assert.Equal(1, awAdjust.AcquiredCount);
+        // the reference went out with four decimals ("00.7530"); the simulator keeps hundredths
+        Assert.Equal(75, sim.Sim.DeviceAcquired.AdjValues[0]);
+        await awAdjust.ResetAdjustAsync();
+        Assert.Equal("OK", awAdjust.Status);
+        aw.PortDriver!.Close(0);
+
+        var b = factory.InitDeviceDriver("HC2A-B", 1, "USB", PortStandIns.UsbAddress);
+        _Opened.Add(b);
+        var properties = b.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await b.ReadAsync(properties));
+        var settings = (IxlaVia.HygroClip.DeviceProperties)properties.ReadObject;
+        settings.Out1Select = IxlaVia.HygroClip.DeviceProperties.eDataSelect.Temp;
+        settings.UnitTemp = IxlaVia.HygroClip.DeviceProperties.eTempUnit.Farenheit;
+        var range = Assert.IsType<System.ComponentModel.DataAnnotations.RangeAttribute>(
+            Assert.Single(((DeviceBase)b).GetAdditionalPropertyAttributes("Out1Hi", settings)));
+        Assert.Equal((-40, 176), ((int)range.Minimum, (int)range.Maximum));
+        Assert.Empty(((DeviceBase)b).GetAdditionalPropertyAttributes("Out2Hi", settings));
+        Assert.False(b.IsEnumValueSupported(typeof(IxlaVia.HygroClip.DeviceProperties.eCalculation), "CALC_ENTHALPY_H"));
+        Assert.Equal("NotSupported", await b.SetDeviceProtectionAsync(true, "pw"));
+        Assert.Equal("OK", await b.WriteAsync((IWriteable)properties));
     }
 }
