@@ -93,6 +93,11 @@ public class AsciiFamilyTests : IDisposable
         await humi.AdjustAsync();
         Assert.Equal("OK", humi.Status);
         Assert.Equal(50f, standIn.HccProbes[0].Probes[0].Humi);
+        var temp = device.Adjust[1];
+        await temp.ReadAdjustInfoAsync();
+        await temp.AcquireAsync(25f, 21.5f);
+        Assert.Equal("OK", temp.Status);
+        Assert.Equal(1, temp.AcquiredCount);
 
         var progress = 0;
         device.ProgressEvent += (_, e) => progress = e.Progress;
