@@ -62,7 +62,10 @@ namespace AltaTix.Device
             stream.Write(buffer);
         }
 
-        public static bool Bit(this byte value, int bitIndex) => (value & (1 << bitIndex)) != 0;
+        /// <summary>
+        /// True when any bit of mask (1, 2, 4, … 128) is set in value.
+        /// </summary>
+        public static bool Bit(this byte value, int mask) => (value & mask) != 0;
     }
 
     public static class DateTimeExtensions
