@@ -6,7 +6,12 @@ var options = args.ToList();
 string Option(string name, string fallback) => options.IndexOf(name) is int i and >= 0 && i + 1 < options.Count ? options[i + 1] : fallback;
 
 var reader = new Reader();
-if (!options.Contains("--powerless"))
+if (options.Contains("--powerless"))
+{
+    var version = Convert.ToUInt16(Option("--version", "0x0104"), 16);
+    reader.SetFactory(ushort.Parse(Option("--firmware-id", "33")), (byte)(version >> 8), (byte)version, 1, uint.Parse(Option("--serial", "20000001")));
+}
+else
 {
     reader.Device = new NfcDevice
     {

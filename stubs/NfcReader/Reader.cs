@@ -19,6 +19,18 @@ public class Reader
     /// <summary>Blocks that refuse writes (the reader answers them as an error).</summary>
     public HashSet<int> LockedBlocks { get; } = [];
 
+    /// <summary>
+    /// Writes the factory record of a powerless device at block 0: firmware id (ushort), minor and
+    /// major version, driver version, EEPROM version, device id, PCB number and version (ushort),
+    /// serial (uint).
+    /// </summary>
+    public void SetFactory(ushort firmwareId, byte major, byte minor, byte driverVersion, uint serial)
+    {
+        BitConverter.GetBytes(firmwareId).CopyTo(Eeprom, 0);
+        (Eeprom[2], Eeprom[3], Eeprom[4], Eeprom[5], Eeprom[6]) = (minor, major, driverVersion, 1, 1);
+        BitConverter.GetBytes(serial).CopyTo(Eeprom, 11);
+    }
+
     /// <summary>Answers one reader frame.</summary>
     public byte[] Handle(byte[] frame)
     {
