@@ -65,7 +65,7 @@ namespace AltaTix.Device
             }
         }
         
-        private static AcquiredItem GetAcquiredItem(wDevicePortable.Driver.AdjustInfo.AcquiredItem acquiredItem) {
+        private static AcquiredItem GetAcquiredItem(AcquiredItem acquiredItem) {
             return new AcquiredItem {
                 Time = acquiredItem.Time,
                 Reference = acquiredItem.Reference,

@@ -71,7 +71,7 @@ namespace AltaTix.Device
             }
         }
         
-        private AcquiredItem GetAcquiredItem(wDevicePortable.Driver.AdjustInfo.AcquiredItem acquiredItem) {
+        private AcquiredItem GetAcquiredItem(AcquiredItem acquiredItem) {
             return new AcquiredItem {
                 Time = acquiredItem.Time,
                 Reference = acquiredItem.Reference, 

@@ -202,7 +202,7 @@ namespace AltaTix.Device.RMS
                 this.PortDriver.Settings = normalSetting;
                 this.PortDriver.SetConfig(normalSetting);
                 var startCmd = new AltaTix.Devices.RmsProbeInitFirmwareUpdate();
-                await TransceiveAsync(startCmd);
+                await TransceiveAsync(startCmd, Timing.Retries);
                 if (startCmd.UpdateState != 0) //(8.8.6.1.1.3.1)
                     return "Firmware-update command failed";
 

@@ -16,6 +16,7 @@ namespace AltaTix.Interfaces.Enums
         RS232 = (1 << 6),       
         NfcPowerless = (1 << 7), 
         RAW_HID = (1 << 8),     // USB HID device without a serial adapter
+        RS485 = (1 << 9),       // Modbus bus of the RMS probes
         RMS = (1u << 31),
     }
 }
