@@ -176,7 +176,7 @@ namespace AltaTix.Device.Protocol
                 throw new ProtocolException(303, errMsg);
             }
 
-            if (dataLength < (long)payloadLength)
+            if (dataLength > 0 && dataLength < (long)payloadLength)
             {
                 var errMsg = $"Modbus: Response data to short {dataLength}";
                 throw new ProtocolException(304, errMsg);

@@ -9,11 +9,11 @@ namespace wDevicePortable.Driver.Status
         public bool WriteProtected { get; set; }
     }
 
-    /// <summary>Status of a probe: firmware version (ushort), RMS online, write protected.</summary>
+    /// <summary>Status of a probe: LAN firmware id (5 bytes), firmware version (ushort), RMS online, write protected.</summary>
     [ModbusReadCmd(ModBusCommand.ReadStatus)]
     public class StatusData_HC2A : StatusData, IDeserializeReadAnswer
     {
-        public void DeserializeReadAnswer(byte[] data) => WriteProtected = data[3] != 0;
+        public void DeserializeReadAnswer(byte[] data) => WriteProtected = data[8] != 0;
     }
 }
 

@@ -1,0 +1,137 @@
+// Loopback TCP listeners of the RMS stand-in: Modbus RTU frames (reached through the FTDI or the
+// serial stand-in) and Modbus TCP frames.
+using System.Net;
+using System.Net.Sockets;
+
+namespace RmsDevice;
+
+/// <summary>A wrong reply that the next answer carries, for the drivers' error paths.</summary>
+public enum Fault { None, WrongCrc, WrongFunction, WrongTransaction }
+
+public abstract class ModbusListener : IDisposable
+{
+    private readonly TcpListener _Listener;
+    protected readonly Device Device;
+    public Fault NextFault { get; set; }
+
+    public int Port => ((IPEndPoint)_Listener.LocalEndpoint).Port;
+
+    protected ModbusListener(Device device, int port)
+    {
+        Device = device;
+        _Listener = new TcpListener(IPAddress.Loopback, port);
+        _Listener.Start();
+        _ = AcceptAsync();
+    }
+
+    private async Task AcceptAsync()
+    {
+        while (true)
+        {
+            try
+            {
+                var client = await _Listener.AcceptTcpClientAsync();
+                _ = ServeAsync(client);
+            }
+            catch (Exception)
+            {
+                return;
+            }
+        }
+    }
+
+    private async Task ServeAsync(TcpClient client)
+    {
+        using var _ = client;
+        try
+        {
+            await Serve(client.GetStream());
+        }
+        catch (Exception e) when (e is IOException or EndOfStreamException)
+        {
+        }
+    }
+
+    protected abstract Task Serve(NetworkStream stream);
+
+    protected Fault TakeFault()
+    {
+        var fault = NextFault;
+        NextFault = Fault.None;
+        return fault;
+    }
+
+    public void Dispose() => _Listener.Stop();
+}
+
+/// <summary>RTU: address, function 100, length (big-endian), command, payload, CRC-16 (low byte first).</summary>
+public sealed class RtuListener(Device device, int port = 0) : ModbusListener(device, port)
+{
+    protected override async Task Serve(NetworkStream stream)
+    {
+        var buffer = new byte[1024];
+        while (true)
+        {
+            if (Device.Bootloader)
+            {
+                var size = await stream.ReadAsync(buffer);
+                if (size == 0)
+                    return;
+                await stream.WriteAsync(Device.Boot(buffer[..size]));
+                continue;
+            }
+            var header = new byte[4];
+            await stream.ReadExactlyAsync(header);
+            var rest = new byte[(header[2] << 8 | header[3]) + 3];
+            await stream.ReadExactlyAsync(rest);
+            byte[] frame = [.. header, .. rest];
+            if (Crc16(frame, frame.Length - 2) != BitConverter.ToUInt16(frame, frame.Length - 2))
+                continue;
+            var answer = Device.Answer(rest[0], rest[1..^2], out var error);
+            var fault = TakeFault();
+            byte[] reply = [header[0], fault == Fault.WrongFunction ? (byte)3 : header[1], (byte)(answer.Length >> 8), (byte)answer.Length,
+                (byte)(error ? rest[0] | 0x80 : rest[0]), .. answer, 0, 0];
+            BitConverter.GetBytes((ushort)(Crc16(reply, reply.Length - 2) ^ (fault == Fault.WrongCrc ? 1 : 0))).CopyTo(reply, reply.Length - 2);
+            await stream.WriteAsync(reply);
+        }
+    }
+
+    /// <summary>Modbus CRC-16: polynomial 0xA001 (reflected), initial value 0xFFFF.</summary>
+    private static ushort Crc16(byte[] data, int length)
+    {
+        int crc = 0xFFFF;
+        for (int i = 0; i < length; i++)
+        {
+            crc ^= data[i];
+            for (int bit = 0; bit < 8; bit++)
+                crc = (crc & 1) != 0 ? (crc >> 1) ^ 0xA001 : crc >> 1;
+        }
+        return (ushort)crc;
+    }
+}
+
+/// <summary>
+/// TCP: transaction id, protocol id 0, length (big-endian), address, function 100, payload length
+/// (big-endian in requests, little-endian in replies), command, payload (in replies followed by 2 bytes).
+/// </summary>
+public sealed class TcpModbusListener(Device device, int port = 0) : ModbusListener(device, port)
+{
+    protected override async Task Serve(NetworkStream stream)
+    {
+        while (true)
+        {
+            var header = new byte[6];
+            await stream.ReadExactlyAsync(header);
+            var rest = new byte[header[4] << 8 | header[5]];
+            await stream.ReadExactlyAsync(rest);
+            var answer = Device.Answer(rest[4], rest[5..], out var error);
+            var fault = TakeFault();
+            var transaction = (ushort)((header[0] << 8 | header[1]) + (fault == Fault.WrongTransaction ? 1 : 0));
+            var length = answer.Length + 5;
+            byte[] reply = [(byte)(transaction >> 8), (byte)transaction, 0, 0, (byte)(length >> 8), (byte)length,
+                rest[0], fault == Fault.WrongFunction ? (byte)3 : rest[1], (byte)answer.Length, (byte)(answer.Length >> 8),
+                (byte)(error ? rest[4] | 0x80 : rest[4]), .. answer, 0, 0];
+            await stream.WriteAsync(reply);
+        }
+    }
+}
