@@ -135,3 +135,52 @@ public sealed class TcpModbusListener(Device device, int port = 0) : ModbusListe
         }
     }
 }
+
+/// <summary>
+/// Answers the discovery request (Modbus TCP frame, command 0x65) that arrives on UDP port 502 with
+/// the device's type, serial and network settings.
+/// </summary>
+public sealed class DiscoveryResponder : IDisposable
+{
+    private readonly UdpClient _Udp;
+    private readonly Device _Device;
+    public byte DeviceType { get; set; } = 1;
+    public IPAddress Address { get; set; } = IPAddress.Parse("10.77.0.50");
+
+    public DiscoveryResponder(Device device, int port = 502)
+    {
+        _Device = device;
+        _Udp = new UdpClient(new IPEndPoint(IPAddress.Any, port)) { EnableBroadcast = true };
+        _ = ServeAsync();
+    }
+
+    private async Task ServeAsync()
+    {
+        while (true)
+        {
+            UdpReceiveResult request;
+            try
+            {
+                request = await _Udp.ReceiveAsync();
+            }
+            catch (Exception)
+            {
+                return;
+            }
+            var r = request.Buffer;
+            if (r.Length < 11 || r[10] != 0x65)
+                continue;
+            var ms = new MemoryStream();
+            var w = new BinaryWriter(ms);
+            w.Write(DeviceType); w.Write((uint)_Device.Serial); w.Write(false);
+            foreach (var address in new[] { Address, IPAddress.Parse("255.255.255.0"), IPAddress.Parse("10.77.0.254"), IPAddress.Parse("10.77.0.253"), IPAddress.Any })
+                w.Write(address.GetAddressBytes());
+            var answer = ms.ToArray();
+            var length = answer.Length + 5;
+            byte[] reply = [r[0], r[1], 0, 0, (byte)(length >> 8), (byte)length, r[6], r[7], (byte)answer.Length, (byte)(answer.Length >> 8), 0x65, .. answer];
+            await _Udp.SendAsync(reply, request.RemoteEndPoint);
+        }
+    }
+
+    public void Dispose() => _Udp.Dispose();
+}

@@ -158,4 +158,17 @@ public class RmsTests : IDisposable
         _Tcp.NextFault = Fault.WrongTransaction;
         Assert.StartsWith($"Error {(int)ErrorCode.WRONG_TRANSACTION_ID}:", (await logger.ReadMeasureDataAsync()).Status);
     }
+
+    [Fact]
+    public async Task UdpDiscovery_FindsTheStandInWithItsSettings()
+    {
+        // only on the test network that .ci/run makes (veth pair rms0/rms1 in its own namespace):
+        // discovery broadcasts on every Ethernet interface
+        Assert.Contains(System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces(), n => n.Name == "rms0");
+        using var responder = new DiscoveryResponder(_Device);
+
+        var found = Assert.Single(await new Device.Protocol.UdpDiscovery().DiscoverAsync(_Device.Serial));
+        Assert.Equal((Enums.DeviceType.HCD, 40000001u), (found.DeviceID, found.Serial));
+        Assert.Equal(("10.77.0.50", "255.255.255.0", "10.77.0.254"), (found.IP.ToString(), found.SubnetMask.ToString(), found.Gateway.ToString()));
+    }
 }
