@@ -30,6 +30,12 @@ public class NfcDevice
     /// <summary>The HC2 probe behind the device (ASCII commands in the NFC wrapper, command 0x1A).</summary>
     public AsciiDevice Probe { get; } = new() { Serial = 61000002, Name = "HC2-S" };
     public MemoryStream Firmware { get; } = new();
+    /// <summary>
+    /// The sensor of an HF3A/TF5A: its adjust commands (0x28 to 0x2C) carry the records of the RMS
+    /// probes, so the RMS stand-in's device answers them.
+    /// </summary>
+    public RmsDevice.Device Sensor { get; } = new();
+    private static readonly byte[] SensorCommands = [0x20, 0x21, 0x23, 0x24, 0x25];
 
     private byte _State;
 
@@ -139,6 +145,9 @@ public class NfcDevice
                 }
                 w.Write((ushort)0);
                 break;
+            case >= 0x28 and <= 0x2C:
+                var answer = Sensor.Answer(SensorCommands[command - 0x28], payload, out var error);
+                return error ? Fail(StateNotSupported) : answer;
             case 0x60:
                 return Test(payload);
             default:

@@ -202,4 +202,58 @@ public class NfcTests : IDisposable
         Assert.Equal("OK", await device.ReadAsync(reread));
         Assert.Equal("HANDHELD", reread.DeviceDescription);
     }
+
+    [Fact]
+    public async Task PoweredHf3A_SettingsFactoryAndSensorAdjust()
+    {
+        _Reader.Device = new NfcDevice { FirmwareId = 0x24 };
+        var device = Open("HF3A", 1, "NFC");
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.IsType<HF3A_NFC>(device);
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        ((HF3AProperties)properties).DeviceDescription = "COLD ROOM";
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        Assert.Equal("COLD ROOM", ((HF3AProperties)properties).DeviceDescription);
+        Assert.Equal("OK", await device.ReadAsync(device.GetProperty<IReadable>("Factory")));
+
+        device.InitAdjust();
+        var (humi, temp) = (device.Adjust[0], device.Adjust[1]);
+        await humi.ReadAdjustInfoAsync();
+        await humi.AcquireAsync(60f, 45f);
+        Assert.Equal((1, 60f), (humi.AcquiredCount, humi.Acquired[0].Reference));
+        await humi.AdjustAsync();
+        Assert.Equal(60f, _Reader.Device.Sensor.Values[1]);
+        await humi.AcquireAsync(70f, 60f);
+        await humi.DeleteAcquiredAsync(5);
+        Assert.Single(_Reader.Device.Sensor.Adjust[1].Acquired);
+        await humi.DeleteAcquiredAsync(0);
+        Assert.Empty(_Reader.Device.Sensor.Adjust[1].Acquired);
+        await humi.ResetAdjustAsync();
+        Assert.Equal(0, humi.UserAdjustCount);
+
+        await temp.ReadAdjustInfoAsync();
+        await temp.AcquireAsync(23f, 21f);
+        await temp.AdjustAsync();
+        Assert.Equal("OK", temp.Status);
+        Assert.Equal(23f, _Reader.Device.Sensor.Values[2]);
+    }
+
+    [Fact]
+    public async Task PoweredTf5AAndTf52A_Settings()
+    {
+        _Reader.Device = new NfcDevice { FirmwareId = 0x25 };
+        foreach (var (name, kind) in new[] { ("TF5A", typeof(Device.TF5A.TF5A_NFC)), ("TF5A-2L", typeof(Device.TF5A.TF52A_NFC)) })
+        {
+            var device = Open(name, 16, "NFC");
+            Assert.IsType(kind, device);
+            var properties = device.GetProperty<IReadable>("Properties");
+            Assert.Equal("OK", await device.ReadAsync(properties));
+            ((Device.TF5A.TF5AProperties)properties).DeviceDescription = name + " ROOM";
+            Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+            Assert.Equal("OK", await device.ReadAsync(properties));
+            Assert.Equal(name + " ROOM", ((Device.TF5A.TF5AProperties)properties).DeviceDescription);
+        }
+    }
 }
