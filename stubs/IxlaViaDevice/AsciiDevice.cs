@@ -40,6 +40,9 @@ public class AsciiDevice
     public DateTime Time { get; set; } = DateTime.Now;
     public List<string> Received { get; } = [];
 
+    /// <summary>The reply to a frame as the bytes that go out.</summary>
+    public virtual byte[] HandleBytes(string frame) => Encoding.UTF8.GetBytes(Handle(frame));
+
     /// <summary>Answers one request frame ("{" id addr CMD [" " data] checksum CR) with a reply frame.</summary>
     public virtual string Handle(string frame)
     {

@@ -8,11 +8,11 @@ namespace IxlaViaDevice;
 public sealed class Listener : IDisposable
 {
     private readonly TcpListener _Listener;
-    private readonly Func<string, string> _Handle;
+    private readonly Func<string, byte[]> _Handle;
 
     public int Port => ((IPEndPoint)_Listener.LocalEndpoint).Port;
 
-    public Listener(Func<string, string> handle, int port = 0)
+    public Listener(Func<string, byte[]> handle, int port = 0)
     {
         _Handle = handle;
         _Listener = new TcpListener(IPAddress.Loopback, port);
@@ -53,11 +53,11 @@ public sealed class Listener : IDisposable
                     frame.Add(buffer[i]);
                     if (buffer[i] != '\r')
                         continue;
-                    string reply;
+                    byte[] reply;
                     lock (_Handle)
                         reply = _Handle(Encoding.UTF8.GetString(frame.ToArray()));
                     frame.Clear();
-                    await stream.WriteAsync(Encoding.UTF8.GetBytes(reply));
+                    await stream.WriteAsync(reply);
                 }
             }
         }

@@ -119,3 +119,88 @@ public class DralaRixDevice : AsciiDevice
         return $"{{Aw{command:00};OK}}\r";
     }
 }
+
+/// <summary>
+/// BL-1D (HL1 family): RDD with humidity, temperature (°F) and pressure, settings (RPR/PPR), log
+/// configuration (LGC) and auto start/stop (LGA), status (RDS), clock (TID), humidity adjust (L),
+/// clear (CLR), and the log download (HRD) as raw 12-byte records (big-endian humidity,
+/// temperature, unused and pressure in tenths, then the time in seconds since 2000-01-01).
+/// </summary>
+public class Bl1dDevice : AsciiDevice
+{
+    private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
+    private const string TimeFormat = "yyyy-MM-dd-HH.mm.ss";
+
+    public float Humi { get; set; } = 45.0f;
+    public float TempF { get; set; } = 71.6f;
+    public float Pressure { get; set; } = 1013.2f;
+    public string Settings { get; set; } = "1;10.0;80.0;1.0;1;20.0;90.0;1.0;BL-1D;1;0;1;0000;0;0.0;0.0;1.0;1;900.0;1100.0;1.0;10;";
+    public string AutoStart { get; set; } = "0;0;0;0;";
+    public bool LoggingEnabled { get; set; }
+    public int LogMode { get; set; }
+    public int LogInterval { get; set; } = 60;
+    public DateTime LogStart { get; set; } = new(2026, 1, 1);
+    public List<(DateTime Time, float Humi, float TempF, float Pressure)> Log { get; } = [];
+    /// <summary>Bytes that the next download leaves out at its end, as a cut-off transfer.</summary>
+    public int CutNextDownload { get; set; }
+
+    private string Seconds(DateTime time) => ((uint)(time - new DateTime(2000, 1, 1)).TotalSeconds).ToString();
+
+    public override byte[] HandleBytes(string frame) =>
+        frame.Length > 7 && frame[4..7] == "HRD" ? Download() : base.HandleBytes(frame);
+
+    protected override (string? Command, string Data) Answer(string command, string data)
+    {
+        var items = data.Split(';');
+        switch (command)
+        {
+            case "RDD":
+                return (null, string.Create(Inv, $"001;{Humi:0.0};%rh;0;=;{TempF:0.0};°F;0;=;{TempF - 20:0.0};°F;0;=;{Pressure:0.0};hPa;0;=;{Type};{Version};S{Serial};{Name};{Type};"));
+            case "RPR":
+                return (null, Settings);
+            case "PPR":
+                Settings = data;
+                return (null, "OK");
+            case "LGC" when data.Length > 0:
+                (LoggingEnabled, LogMode, LogInterval) = (items[0] == "0", int.Parse(items[1]), int.Parse(items[2]));
+                return (null, "OK");
+            case "LGC":
+                return (null, $"{(LoggingEnabled ? 0 : 1)};{LogMode};{LogInterval};{LogStart.ToString(TimeFormat, Inv)};{Log.Count};");
+            case "LGA" when data.Length > 0:
+                AutoStart = data;
+                return (null, "OK");
+            case "LGA":
+                return (null, AutoStart);
+            case "RDS":
+                return (null, $"92%;{Time.ToString(TimeFormat, Inv)};{(LoggingEnabled ? 0 : 1)};1;");
+            case "L": // reference in tenths (2 bytes, high first), then the period
+                Humi = ((data[0] << 8) | data[1]) / 10f;
+                return ("l  ", "OK");
+            case "CLR":
+                Log.Clear();
+                return (null, "OK");
+            default:
+                return base.Answer(command, data);
+        }
+    }
+
+    private byte[] Download()
+    {
+        var ms = new MemoryStream();
+        foreach (var (time, humi, temp, pressure) in Log)
+        {
+            foreach (var value in new[] { humi, temp, 0f, pressure })
+            {
+                var tenths = (ushort)Math.Round(value * 10);
+                ms.WriteByte((byte)(tenths >> 8));
+                ms.WriteByte((byte)tenths);
+            }
+            var seconds = BitConverter.GetBytes((uint)(time - new DateTime(2000, 1, 1)).TotalSeconds);
+            Array.Reverse(seconds);
+            ms.Write(seconds);
+        }
+        var bytes = ms.ToArray()[..^CutNextDownload];
+        CutNextDownload = 0;
+        return bytes;
+    }
+}

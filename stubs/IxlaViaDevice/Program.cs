@@ -32,7 +32,7 @@ for (int i = 0; i < int.Parse(Option("--hcc-probes", "0")); i++)
     device.HccProbes.Add(new AsciiDevice { Serial = device.Serial + i + 1, Name = "HC2-S" });
 device.ExtraBlocks.AddRange(options.GetValueOrDefault("--block") ?? []);
 
-using var listener = new Listener(device.Handle, int.Parse(Option("--port", "13100")));
+using var listener = new Listener(device.HandleBytes, int.Parse(Option("--port", "13100")));
 Console.WriteLine($"{device.Name} ({device.IdChar}{device.Type}, serial {device.Serial}) on 127.0.0.1:{listener.Port}; Ctrl+C ends");
 var done = new ManualResetEventSlim();
 Console.CancelKeyPress += (_, e) => { e.Cancel = true; done.Set(); };

@@ -25,7 +25,7 @@ public class AsciiFamilyTests : IDisposable
     /// <summary>Starts the stand-in and opens the driver on USB (FTDI stand-in), RS232 (serial stand-in) or TCP.</summary>
     private IDevice Open(AsciiDevice standIn, string driver, string port = "USB", int version = 1)
     {
-        var listener = new Listener(standIn.Handle);
+        var listener = new Listener(standIn.HandleBytes);
         _Owned.Add(listener);
         PortStandIns.SetUsbTarget(listener.Port);
         const string serialLink = "/dev/ttyUSB78";
@@ -363,5 +363,64 @@ public class AsciiFamilyTests : IDisposable
         Assert.False(b.IsEnumValueSupported(typeof(IxlaVia.HygroClip.DeviceProperties.eCalculation), "CALC_ENTHALPY_H"));
         Assert.Equal("NotSupported", await b.SetDeviceProtectionAsync(true, "pw"));
         Assert.Equal("OK", await b.WriteAsync((IWriteable)properties));
+    }
+
+    [Fact]
+    public async Task Bl1d_IdentifySettingsAdjust()
+    {
+        var standIn = new Bl1dDevice { IdChar = 'A', Type = 2, Serial = 2000001, Name = "BL-1D", Version = "V1.2-0" };
+        var device = Open(standIn, "BL-1D", version: 2);
+
+        Assert.Equal("OK", await device.ReadIdentifyAsync());
+        Assert.Equal(typeof(BL1D_V2), new DriverFactory().GetIxlaViaDriver("A2", device.Identify.FirmwareVersion));
+        Assert.Equal((2000001, 0x0102), (device.Identify.Serial, device.Identify.FirmwareVersion));
+        Assert.Equal([(Interfaces.Enums.MeasurePointType.Temp, 71.6f), (Interfaces.Enums.MeasurePointType.Humi, 45f), (Interfaces.Enums.MeasurePointType.Pressure, 1013.2f)],
+            device.MeasureData.MeasureValues.Select(v => (v.MeasurePointType, v.Value)));
+
+        var properties = (Bl1MultiPropertiesV2)device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        Assert.Equal((80f, 1100f), (properties.Alarm1Hi, properties.Alarm4Hi));
+        (properties.Alarm1Hi, properties.Alarm4Low, properties.AutoStartEnable, properties.AutoStartTime) = (75f, 950f, true, new DateTime(2027, 1, 2, 3, 4, 5));
+        Assert.Equal("OK", await device.WriteAsync(properties));
+        var reread = new Bl1MultiPropertiesV2();
+        Assert.Equal("OK", await device.ReadAsync(reread));
+        Assert.Equal((75f, 950f, true, new DateTime(2027, 1, 2, 3, 4, 5)), (reread.Alarm1Hi, reread.Alarm4Low, reread.AutoStartEnable, reread.AutoStartTime));
+
+        device.InitAdjust();
+        await device.Adjust[0].AdjustAsync(35f);
+        Assert.Equal("OK", device.Adjust[0].Status);
+        Assert.Equal(35f, standIn.Humi);
+    }
+
+    [Fact]
+    public async Task Bl1dLogging_StatusTimeStartStopClearAndARetriedDownload()
+    {
+        var standIn = new Bl1dDevice { IdChar = 'A', Type = 2, Serial = 2000002, Name = "BL-1D", Version = "V1.0-0", Time = DateTime.Now.AddHours(-3) };
+        var start = new DateTime(2026, 12, 1, 10, 0, 0);
+        standIn.Log.AddRange(Enumerable.Range(0, 30).Select(i => (start.AddMinutes(i), 40f + i / 10f, 68f, 1000f + i)));
+        var device = Open(standIn, "BL-1D");
+        var logging = device.GetProperty<IDataLogging>("Logging");
+        logging.Driver = device;
+
+        await logging.ReadStatus();
+        Assert.Equal(("OK", 92), (logging.Status, logging.Battery));
+        Assert.True(logging.TimeDeviation < TimeSpan.FromHours(-2));
+        await logging.SetTimeAsync();
+        Assert.True(logging.TimeDeviation.Duration() < TimeSpan.FromSeconds(5));
+        await logging.StartAsync();
+        Assert.True(standIn.LoggingEnabled);
+        await logging.StopAsync();
+        Assert.False(standIn.LoggingEnabled);
+
+        standIn.CutNextDownload = 5;
+        await logging.DownloadAsync();
+        Assert.Equal("OK", logging.Status);
+        var humi = logging.LoggData.Single(d => d.Parameter == Interfaces.Enums.MeasurePointType.HumiCorr).Values;
+        Assert.Equal(30, humi.Count);
+        Assert.Equal((start.AddMinutes(29), 42.9f), (humi[29].Date, humi[29].Value));
+        Assert.Equal(20f, logging.LoggData.Single(d => d.Parameter == Interfaces.Enums.MeasurePointType.TempCorr).Values[0].Value);
+
+        await logging.DeleteAsync();
+        Assert.Empty(standIn.Log);
     }
 }
