@@ -3,7 +3,6 @@
 // letter, parameters, CR) with ASCII text ending in CR, keeps what is written, and sends its log
 // as raw blocks. It is a test device, not a rebuilt instrument.
 using System.Globalization;
-using System.Net;
 using System.Net.Sockets;
 using System.Text;
 
@@ -85,65 +84,26 @@ public class Instrument
 }
 
 /// <summary>Loopback TCP listener: requests end in CR.</summary>
-public sealed class InstrumentListener : IDisposable
+public sealed class InstrumentListener(Instrument instrument, int port = 0) : IxlaViaDevice.LoopbackListener(port)
 {
-    private readonly TcpListener _Listener;
-    private readonly Instrument _Instrument;
-
-    public int Port => ((IPEndPoint)_Listener.LocalEndpoint).Port;
-
-    public InstrumentListener(Instrument instrument, int port = 0)
+    protected override async Task Serve(NetworkStream stream)
     {
-        _Instrument = instrument;
-        _Listener = new TcpListener(IPAddress.Loopback, port);
-        _Listener.Start();
-        _ = AcceptAsync();
-    }
-
-    private async Task AcceptAsync()
-    {
-        while (true)
-        {
-            try
-            {
-                var client = await _Listener.AcceptTcpClientAsync();
-                _ = ServeAsync(client);
-            }
-            catch (Exception)
-            {
-                return;
-            }
-        }
-    }
-
-    private async Task ServeAsync(TcpClient client)
-    {
-        using var _ = client;
-        var stream = client.GetStream();
         var request = new StringBuilder();
         var buffer = new byte[256];
-        try
+        int size;
+        while ((size = await stream.ReadAsync(buffer)) > 0)
         {
-            int size;
-            while ((size = await stream.ReadAsync(buffer)) > 0)
+            foreach (var b in buffer[..size])
             {
-                foreach (var b in buffer[..size])
-                {
-                    request.Append((char)b);
-                    if (b != '\r')
-                        continue;
-                    byte[] reply;
-                    lock (_Instrument)
-                        reply = _Instrument.Handle(request.ToString());
-                    request.Clear();
-                    await stream.WriteAsync(reply);
-                }
+                request.Append((char)b);
+                if (b != '\r')
+                    continue;
+                byte[] reply;
+                lock (instrument)
+                    reply = instrument.Handle(request.ToString());
+                request.Clear();
+                await stream.WriteAsync(reply);
             }
         }
-        catch (IOException)
-        {
-        }
     }
-
-    public void Dispose() => _Listener.Stop();
 }

@@ -1,7 +1,6 @@
 // Stand-in for an HG2 humidity generator on a loopback TCP port: it answers the text requests of
 // the HG2 protocol ("Name?" … ending in CR LF) with a line ending in CR, and keeps the set points
 // and control switches written to it ("TempSP=21.5"). It is a test device, not a rebuilt one.
-using System.Net;
 using System.Net.Sockets;
 using System.Text;
 
@@ -42,70 +41,31 @@ public class Hg2
     }
 }
 
-public sealed class Hg2Listener : IDisposable
+public sealed class Hg2Listener(Hg2 device, int port = 0) : IxlaViaDevice.LoopbackListener(port)
 {
-    private readonly TcpListener _Listener;
-    private readonly Hg2 _Device;
-
-    public int Port => ((IPEndPoint)_Listener.LocalEndpoint).Port;
-
-    public Hg2Listener(Hg2 device, int port = 0)
+    protected override async Task Serve(NetworkStream stream)
     {
-        _Device = device;
-        _Listener = new TcpListener(IPAddress.Loopback, port);
-        _Listener.Start();
-        _ = AcceptAsync();
-    }
-
-    private async Task AcceptAsync()
-    {
-        while (true)
-        {
-            try
-            {
-                var client = await _Listener.AcceptTcpClientAsync();
-                _ = ServeAsync(client);
-            }
-            catch (Exception)
-            {
-                return;
-            }
-        }
-    }
-
-    private async Task ServeAsync(TcpClient client)
-    {
-        using var _ = client;
-        var stream = client.GetStream();
         var line = new StringBuilder();
         var buffer = new byte[256];
-        try
+        int size;
+        while ((size = await stream.ReadAsync(buffer)) > 0)
         {
-            int size;
-            while ((size = await stream.ReadAsync(buffer)) > 0)
+            foreach (var c in Encoding.ASCII.GetString(buffer, 0, size))
             {
-                foreach (var c in Encoding.ASCII.GetString(buffer, 0, size))
+                if (c == '\r')
+                    continue;
+                if (c != '\n')
                 {
-                    if (c == '\r')
-                        continue;
-                    if (c != '\n')
-                    {
-                        line.Append(c);
-                        continue;
-                    }
-                    string? reply;
-                    lock (_Device)
-                        reply = _Device.Handle(line.ToString());
-                    line.Clear();
-                    if (reply is not null)
-                        await stream.WriteAsync(Encoding.ASCII.GetBytes(reply));
+                    line.Append(c);
+                    continue;
                 }
+                string? reply;
+                lock (device)
+                    reply = device.Handle(line.ToString());
+                line.Clear();
+                if (reply is not null)
+                    await stream.WriteAsync(Encoding.ASCII.GetBytes(reply));
             }
         }
-        catch (IOException)
-        {
-        }
     }
-
-    public void Dispose() => _Listener.Stop();
 }

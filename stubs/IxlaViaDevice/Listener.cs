@@ -1,20 +1,19 @@
-// Loopback TCP listener of the ASCII device stand-in: every frame up to CR is answered by the device.
+// Loopback TCP listeners of the device stand-ins: a base that accepts the connections and serves
+// each on its own, and the ASCII device stand-in's listener, which answers every frame up to CR.
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
 
 namespace IxlaViaDevice;
 
-public sealed class Listener : IDisposable
+public abstract class LoopbackListener : IDisposable
 {
     private readonly TcpListener _Listener;
-    private readonly Func<string, byte[]> _Handle;
 
     public int Port => ((IPEndPoint)_Listener.LocalEndpoint).Port;
 
-    public Listener(Func<string, byte[]> handle, int port = 0)
+    protected LoopbackListener(int port)
     {
-        _Handle = handle;
         _Listener = new TcpListener(IPAddress.Loopback, port);
         _Listener.Start();
         _ = AcceptAsync();
@@ -40,31 +39,41 @@ public sealed class Listener : IDisposable
     private async Task ServeAsync(TcpClient client)
     {
         using var _ = client;
-        var stream = client.GetStream();
-        var frame = new List<byte>();
-        var buffer = new byte[4096];
         try
         {
-            int size;
-            while ((size = await stream.ReadAsync(buffer)) > 0)
-            {
-                for (int i = 0; i < size; i++)
-                {
-                    frame.Add(buffer[i]);
-                    if (buffer[i] != '\r')
-                        continue;
-                    byte[] reply;
-                    lock (_Handle)
-                        reply = _Handle(Encoding.UTF8.GetString(frame.ToArray()));
-                    frame.Clear();
-                    await stream.WriteAsync(reply);
-                }
-            }
+            await Serve(client.GetStream());
         }
-        catch (IOException)
+        catch (Exception e) when (e is IOException or EndOfStreamException)
         {
         }
     }
 
+    /// <summary>Serves one connection until it closes.</summary>
+    protected abstract Task Serve(NetworkStream stream);
+
     public void Dispose() => _Listener.Stop();
+}
+
+public sealed class Listener(Func<string, byte[]> handle, int port = 0) : LoopbackListener(port)
+{
+    protected override async Task Serve(NetworkStream stream)
+    {
+        var frame = new List<byte>();
+        var buffer = new byte[4096];
+        int size;
+        while ((size = await stream.ReadAsync(buffer)) > 0)
+        {
+            for (int i = 0; i < size; i++)
+            {
+                frame.Add(buffer[i]);
+                if (buffer[i] != '\r')
+                    continue;
+                byte[] reply;
+                lock (handle)
+                    reply = handle(Encoding.UTF8.GetString(frame.ToArray()));
+                frame.Clear();
+                await stream.WriteAsync(reply);
+            }
+        }
+    }
 }

@@ -2,7 +2,6 @@
 // ("50" length-high length-low, the frame, checksum) that the reader drivers send: inventory,
 // fast transfer, dynamic configuration, mailbox write and read for a powered device, block read
 // and write of the EEPROM of a powerless one, and the power check. It is not a rebuilt reader.
-using System.Net;
 using System.Net.Sockets;
 
 namespace NfcReader;
@@ -84,61 +83,21 @@ public class Reader
 }
 
 /// <summary>Loopback TCP listener of the reader: frames of "50" hi lo, then hi·256 + lo + 2 bytes.</summary>
-public sealed class ReaderListener : IDisposable
+public sealed class ReaderListener(Reader reader, int port = 0) : IxlaViaDevice.LoopbackListener(port)
 {
-    private readonly TcpListener _Listener = new(IPAddress.Loopback, 0);
-    private readonly Reader _Reader;
-
-    public int Port => ((IPEndPoint)_Listener.LocalEndpoint).Port;
-
-    public ReaderListener(Reader reader, int port = 0)
+    protected override async Task Serve(NetworkStream stream)
     {
-        _Reader = reader;
-        _Listener = new TcpListener(IPAddress.Loopback, port);
-        _Listener.Start();
-        _ = AcceptAsync();
-    }
-
-    private async Task AcceptAsync()
-    {
+        var header = new byte[3];
         while (true)
         {
-            TcpClient client;
-            try
-            {
-                client = await _Listener.AcceptTcpClientAsync();
-            }
-            catch (Exception)
-            {
-                return;
-            }
-            _ = ServeAsync(client);
+            await stream.ReadExactlyAsync(header);
+            var frame = new byte[3 + header[1] * 256 + header[2] + 2];
+            header.CopyTo(frame, 0);
+            await stream.ReadExactlyAsync(frame.AsMemory(3));
+            byte[] reply;
+            lock (reader)
+                reply = reader.Handle(frame);
+            await stream.WriteAsync(reply);
         }
     }
-
-    private async Task ServeAsync(TcpClient client)
-    {
-        using var _ = client;
-        var stream = client.GetStream();
-        try
-        {
-            var header = new byte[3];
-            while (true)
-            {
-                await stream.ReadExactlyAsync(header);
-                var frame = new byte[3 + header[1] * 256 + header[2] + 2];
-                header.CopyTo(frame, 0);
-                await stream.ReadExactlyAsync(frame.AsMemory(3));
-                byte[] reply;
-                lock (_Reader)
-                    reply = _Reader.Handle(frame);
-                await stream.WriteAsync(reply);
-            }
-        }
-        catch (Exception e) when (e is IOException or EndOfStreamException)
-        {
-        }
-    }
-
-    public void Dispose() => _Listener.Stop();
 }

@@ -8,51 +8,10 @@ namespace RmsDevice;
 /// <summary>A wrong reply that the next answer carries, for the drivers' error paths.</summary>
 public enum Fault { None, WrongCrc, WrongFunction, WrongTransaction }
 
-public abstract class ModbusListener : IDisposable
+public abstract class ModbusListener(Device device, int port) : IxlaViaDevice.LoopbackListener(port)
 {
-    private readonly TcpListener _Listener;
-    protected readonly Device Device;
+    protected readonly Device Device = device;
     public Fault NextFault { get; set; }
-
-    public int Port => ((IPEndPoint)_Listener.LocalEndpoint).Port;
-
-    protected ModbusListener(Device device, int port)
-    {
-        Device = device;
-        _Listener = new TcpListener(IPAddress.Loopback, port);
-        _Listener.Start();
-        _ = AcceptAsync();
-    }
-
-    private async Task AcceptAsync()
-    {
-        while (true)
-        {
-            try
-            {
-                var client = await _Listener.AcceptTcpClientAsync();
-                _ = ServeAsync(client);
-            }
-            catch (Exception)
-            {
-                return;
-            }
-        }
-    }
-
-    private async Task ServeAsync(TcpClient client)
-    {
-        using var _ = client;
-        try
-        {
-            await Serve(client.GetStream());
-        }
-        catch (Exception e) when (e is IOException or EndOfStreamException)
-        {
-        }
-    }
-
-    protected abstract Task Serve(NetworkStream stream);
 
     protected Fault TakeFault()
     {
@@ -60,8 +19,6 @@ public abstract class ModbusListener : IDisposable
         NextFault = Fault.None;
         return fault;
     }
-
-    public void Dispose() => _Listener.Stop();
 }
 
 /// <summary>RTU: address, function 100, length (big-endian), command, payload, CRC-16 (low byte first).</summary>
