@@ -1,9 +1,8 @@
 // Stand-in for the AZ instruments (CF1, HF1 handhelds, CL11 and CP11 loggers) on a loopback TCP
-// port that the serial stand-in puts behind a serial port. It answers their requests (command
-// letter, parameters, CR) with ASCII text ending in CR, keeps what is written, and sends its log
-// as raw blocks. It is a test device, not a rebuilt instrument.
+// port (served by the ASCII stand-in's CR-framed listener) that the serial stand-in puts behind a
+// serial port. It answers their requests (command letter, parameters, CR) with ASCII text ending
+// in CR, keeps what is written, and sends its log as raw blocks. It is a test device, not a rebuilt instrument.
 using System.Globalization;
-using System.Net.Sockets;
 using System.Text;
 
 namespace AzInstrument;
@@ -80,30 +79,5 @@ public class Instrument
             ms.Write(block);
         }
         return ms.ToArray();
-    }
-}
-
-/// <summary>Loopback TCP listener: requests end in CR.</summary>
-public sealed class InstrumentListener(Instrument instrument, int port = 0) : IxlaViaDevice.LoopbackListener(port)
-{
-    protected override async Task Serve(NetworkStream stream)
-    {
-        var request = new StringBuilder();
-        var buffer = new byte[256];
-        int size;
-        while ((size = await stream.ReadAsync(buffer)) > 0)
-        {
-            foreach (var b in buffer[..size])
-            {
-                request.Append((char)b);
-                if (b != '\r')
-                    continue;
-                byte[] reply;
-                lock (instrument)
-                    reply = instrument.Handle(request.ToString());
-                request.Clear();
-                await stream.WriteAsync(reply);
-            }
-        }
     }
 }

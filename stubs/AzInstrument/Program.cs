@@ -18,7 +18,7 @@ var start = DateTime.Now.AddHours(-1);
 for (int i = 0; i < int.Parse(Option("--records", "0")); i++)
     instrument.Log.Add((start.AddMinutes(i), instrument.Humi, instrument.Temp, instrument.CO2));
 
-using var listener = new InstrumentListener(instrument, int.Parse(Option("--port", "13400")));
+using var listener = new IxlaViaDevice.Listener(instrument.Handle, int.Parse(Option("--port", "13400")));
 Console.WriteLine($"AZ {instrument.Kind} on 127.0.0.1:{listener.Port}; Ctrl+C ends");
 var done = new ManualResetEventSlim();
 Console.CancelKeyPress += (_, e) => { e.Cancel = true; done.Set(); };

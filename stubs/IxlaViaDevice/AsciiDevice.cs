@@ -16,8 +16,8 @@ public class Probe
 
 public class AsciiDevice
 {
-    private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
-    private static readonly DateTime Epoch2000 = new(2000, 1, 1);
+    protected static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
+    protected static readonly DateTime Epoch2000 = new(2000, 1, 1);
 
     public char IdChar { get; set; } = 'F';
     public int Type { get; set; } = 19;
@@ -89,7 +89,7 @@ public class AsciiDevice
                 return (null, Adjust(int.Parse(items[1]), int.Parse(items[2]), float.Parse(items[3], Inv)));
             case "RDSX":
             case "RDS":
-                return ("rds", $"0;0;{Memory[AcquiredCount]};0;0;0;?;0;?;");
+                return ("rds", $"0;0;{Memory[Acquired.Count]};0;0;0;?;0;?;");
             case "TST":
                 return (null, Test(int.Parse(items[0]), items));
             case "FLA":
@@ -130,7 +130,6 @@ public class AsciiDevice
     protected virtual ushort EncodeReference(float humi) => (ushort)(humi * 100);
 
     protected virtual float DecodeReference(ushort value) => value / 100f;
-    private int AcquiredCount => Acquired.Count;
 
     /// <summary>HCA probe;parameter;action;value: humidity (1) acquire, adjust, clear; temperature (2) adjust.</summary>
     private string Adjust(int parameter, int action, float value)
@@ -195,9 +194,9 @@ public class AsciiDevice
                 break;
             case 53:
                 var index = int.Parse(items[1]);
-                if (index == 255 || index >= count)
-                    count = index == 255 ? 0 : count;
-                else
+                if (index == 255)
+                    count = 0;
+                else if (index < count)
                 {
                     Array.Copy(Memory, PressurePoints + 2 + (index + 1) * 16, Memory, PressurePoints + 2 + index * 16, (count - index - 1) * 16);
                     count--;
@@ -233,7 +232,7 @@ public class Crp5Device : AsciiDevice
                 Relays = items[1] + ";" + items[2];
                 break;
             case 45:
-                Pressure = float.Parse(items[3], CultureInfo.InvariantCulture);
+                Pressure = float.Parse(items[3], Inv);
                 break;
             case 46:
                 Pressure = 0;

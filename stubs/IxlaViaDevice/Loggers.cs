@@ -1,6 +1,5 @@
 // The logging instruments of the ASCII device stand-in: an HL20/HL21 logger and an HP32 handheld
 // with log files and batches. Each keeps a small log that its commands read, start, stop and delete.
-using System.Globalization;
 using System.Text;
 
 namespace IxlaViaDevice;
@@ -47,8 +46,6 @@ public class Hl20Device : AsciiDevice
 /// </summary>
 public class Hp32Device : AsciiDevice
 {
-    private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
-
     public bool LoggingEnabled { get; set; }
     public int LoggingInterval { get; set; } = 60;
     public int LoggingFileIndex { get; set; }
@@ -128,7 +125,6 @@ public class DralaRixDevice : AsciiDevice
 /// </summary>
 public class Bl1dDevice : AsciiDevice
 {
-    private static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
     private const string TimeFormat = "yyyy-MM-dd-HH.mm.ss";
 
     public float Humi { get; set; } = 45.0f;
@@ -143,8 +139,6 @@ public class Bl1dDevice : AsciiDevice
     public List<(DateTime Time, float Humi, float TempF, float Pressure)> Log { get; } = [];
     /// <summary>Bytes that the next download leaves out at its end, as a cut-off transfer.</summary>
     public int CutNextDownload { get; set; }
-
-    private string Seconds(DateTime time) => ((uint)(time - new DateTime(2000, 1, 1)).TotalSeconds).ToString();
 
     public override byte[] HandleBytes(string frame) =>
         frame.Length > 7 && frame[4..7] == "HRD" ? Download() : base.HandleBytes(frame);
@@ -195,7 +189,7 @@ public class Bl1dDevice : AsciiDevice
                 ms.WriteByte((byte)(tenths >> 8));
                 ms.WriteByte((byte)tenths);
             }
-            var seconds = BitConverter.GetBytes((uint)(time - new DateTime(2000, 1, 1)).TotalSeconds);
+            var seconds = BitConverter.GetBytes((uint)(time - Epoch2000).TotalSeconds);
             Array.Reverse(seconds);
             ms.Write(seconds);
         }

@@ -11,13 +11,13 @@ public class AzTests : IDisposable
 {
     private const string Link = "/dev/ttyUSB80";
     private readonly Instrument _Instrument = new();
-    private readonly InstrumentListener _Listener;
+    private readonly IxlaViaDevice.Listener _Listener;
     private readonly System.Diagnostics.Process _Serial;
     private readonly List<IDevice> _Opened = [];
 
     public AzTests()
     {
-        _Listener = new InstrumentListener(_Instrument);
+        _Listener = new IxlaViaDevice.Listener(_Instrument.Handle);
         _Serial = PortStandIns.StartSerial(Link, _Listener.Port);
     }
 

@@ -98,7 +98,7 @@ public class LoggEntry
 
     public LoggEntry(byte[] record)
     {
-        TimeStamp = new DateTime(2000, 1, 1).AddSeconds(BitConverter.ToUInt32(record, 0));
+        TimeStamp = DateTimeExtensions.FromUIntBytes(record);
         Humi = BitConverter.ToUInt16(record, 4) / 10f;
         Temp = BitConverter.ToInt16(record, 6) / 10f;
         CO2 = BitConverter.ToUInt16(record, 8);
