@@ -196,6 +196,7 @@ public class IxlaViaSim
     private string ReceiveWriteCommand(string rx)
     {
         // メモリ書き込み
+        rx = rx.Remove(rx.Length - 2, 1); // the checksum character before CR is no data
         string[] items = rx.Split(';');
         int address = int.Parse(items[1]);
         if (DeviceProperty.AddressValid(address))

@@ -1908,7 +1908,7 @@ Public Class HygroClip
                 ' Interval and start time arrive in 5-second units. Example: 12 gives a 60-second
                 ' interval, and a start of 720 lies one hour after the epoch.
                 m_Intervall = TimeSpan.FromSeconds(iStr(2) * 5)
-                m_StartTime = New Date(2000, 1, 1, 0, 0, 0).AddSeconds(Val(iStr(3)) * 5)
+                m_StartTime = New Date(2000, 1, 1, 0, 0, 0).AddSeconds(Conversion.Val(iStr(3)) * 5)
 
                 Dim iSize As Integer = Val(iStr(4))
 

@@ -77,7 +77,7 @@ namespace AltaTix.Device
 				return false;
 			}
 			var host = GetProperty<IReadable>(nameof(Properties));
-			if (host.ReadObject == null)
+			if (host.LastRead == default)
 			{
 				await ReadAsync(host);
 			}

@@ -37,5 +37,15 @@ namespace AltaTix.Device
 			return MeasureData;
 		}
 
+		public override async Task<IMeasureData> ReadMeasureDataAsync(IDeviceTiming timing)
+		{
+			if (MeasureData == null)
+			{
+				MeasureData = new RmsDeviceMeasureAdapter<MeasurementData_Probe>(new MeasurementData_Probe(), DeviceName);
+			}
+			MeasureData.Status = await ReadAsync(MeasureData, timing);
+			return MeasureData;
+		}
+
 	}
 }

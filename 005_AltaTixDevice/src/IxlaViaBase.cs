@@ -157,7 +157,7 @@ namespace AltaTix.Device
         {
             IWriteProtection? result = null;
             IReadable? gsInfo = GetProperty<IReadable>("Properties");
-            if(gsInfo!.ReadObject == null)
+            if(gsInfo!.LastRead == default)
             {
                 await ReadAsync(gsInfo);
             }

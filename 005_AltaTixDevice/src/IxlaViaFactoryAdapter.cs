@@ -45,6 +45,7 @@ namespace AltaTix.Device
 
         public override void Serialize(MemoryStream data)
         {
+            _WriteData = _FactoryObject.GetData();
             string str = _WriteData[0];
             data.Write(str, str.Length);
         }

@@ -57,7 +57,7 @@ namespace AltaTix.Device
         public override void Serialize(MemoryStream data)
         {
             String s = _WriteData[_PartIndex];
-            data.Write(s, (Int32)s.Length);
+            data.Write(s, (Int32)s.Length, Encoding.Latin1);
         }
 
         #endregion

@@ -54,7 +54,7 @@ namespace AltaTix.Device
                 return false;
             }            
             var readAdapter = GetProperty<IReadable>("Properties");
-            if (readAdapter.ReadObject == null)
+            if (readAdapter.LastRead == default)
             {
                 await ReadAsync(readAdapter);
             }

@@ -59,14 +59,15 @@ public class PlatformDriverFactory : DriverFactory
     }
 
     /// <summary>
-    /// Port drivers by the port-type names the drivers use (<see cref="InterfaceTyp"/>) or by class name.
+    /// Port drivers by the port-type names the drivers use (<see cref="InterfaceTyp"/>); the RMS
+    /// probes (RS485) are reached through the FTDI adapter.
     /// </summary>
     public override IPortDriver SearchPortDriver(string name) => name switch
     {
-        nameof(InterfaceTyp.USB) => new USB(),
+        nameof(InterfaceTyp.USB) or nameof(InterfaceTyp.RS485) => new USB(),
         nameof(InterfaceTyp.RS232) => new RS232(),
-        nameof(InterfaceTyp.NFC) or nameof(NFC_Neo2) => new NFC_Neo2(),
-        nameof(InterfaceTyp.NfcPowerless) or nameof(NFC_Neo2_Powerless) => new NFC_Neo2_Powerless(),
+        nameof(InterfaceTyp.NFC) => new NFC_Neo2(),
+        nameof(InterfaceTyp.NfcPowerless) => new NFC_Neo2_Powerless(),
         _ => base.SearchPortDriver(name),
     };
 }

@@ -52,12 +52,13 @@ namespace AltaTix.Device
         }
 
         /// <summary>
-        /// Text as exactly fixedLength bytes: cut, or padded with zero bytes.
+        /// Text as exactly fixedLength bytes (UTF-8 unless another encoding is given): cut, or padded
+        /// with zero bytes.
         /// </summary>
-        public static void Write(this Stream stream, string text, int fixedLength)
+        public static void Write(this Stream stream, string text, int fixedLength, Encoding? encoding = null)
         {
             var buffer = new byte[fixedLength];
-            var bytes = Encoding.UTF8.GetBytes(text ?? "");
+            var bytes = (encoding ?? Encoding.UTF8).GetBytes(text ?? "");
             Array.Copy(bytes, buffer, Math.Min(bytes.Length, fixedLength));
             stream.Write(buffer);
         }

@@ -264,6 +264,8 @@ namespace WinUsbFtdi
 
                 SetConfig(Settings);
             }
+
+            _CloseTimer.Change(-1, -1);
         }
         private int OpenPort()
         {

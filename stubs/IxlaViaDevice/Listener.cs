@@ -70,7 +70,7 @@ public sealed class Listener(Func<string, byte[]> handle, int port = 0) : Loopba
                     continue;
                 byte[] reply;
                 lock (handle)
-                    reply = handle(Encoding.UTF8.GetString(frame.ToArray()));
+                    reply = handle(Encoding.Latin1.GetString(frame.ToArray()));
                 frame.Clear();
                 await stream.WriteAsync(reply);
             }

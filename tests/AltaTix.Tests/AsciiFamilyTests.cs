@@ -13,6 +13,7 @@ public class AsciiFamilyTests : IDisposable
 {
     private readonly List<IDisposable> _Owned = [];
     private readonly List<IDevice> _Opened = [];
+    private string _Address = "";
 
     public void Dispose()
     {
@@ -34,12 +35,19 @@ public class AsciiFamilyTests : IDisposable
             var socat = PortStandIns.StartSerial(serialLink, listener.Port);
             _Owned.Add(new Stop(() => PortStandIns.StopSerial(socat, serialLink)));
         }
-        var device = new PlatformDriverFactory().InitDeviceDriver(driver, version, port, port switch
+        _Address = port switch
         {
             "USB" => PortStandIns.UsbAddress,
             "RS232" => serialLink,
             _ => $"127.0.0.1:{listener.Port}",
-        });
+        };
+        return Fresh(driver, port, version);
+    }
+
+    /// <summary>Another driver on the stand-in that Open started last, which has read nothing yet.</summary>
+    private IDevice Fresh(string driver, string port = "USB", int version = 1)
+    {
+        var device = new PlatformDriverFactory().InitDeviceDriver(driver, version, port, _Address);
         _Opened.Add(device);
         return device;
     }
@@ -79,8 +87,7 @@ public class AsciiFamilyTests : IDisposable
         ((IxlaVia.HF5.DeviceProperties)properties.ReadObject).Description = "HALL 3";
         Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
         Assert.Equal("TST", standIn.Received[^1][..3]);
-        var again = new PlatformDriverFactory().InitDeviceDriver("HF53", 1, "USB", PortStandIns.UsbAddress);
-        _Opened.Add(again);
+        var again = Fresh("HF53");
         var reread = again.GetProperty<IReadable>("Properties");
         Assert.Equal("OK", await again.ReadAsync(reread));
         Assert.Equal("HALL 3", ((IxlaVia.HF5.DeviceProperties)reread.ReadObject).Description);
@@ -107,6 +114,13 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", await device.SetDeviceProtectionAsync(true, "secret"));
         Assert.Equal("PasswordError", await device.WriteAsync((IWriteable)properties, "wrong"));
         Assert.Equal("OK", await device.WriteAsync((IWriteable)properties, "secret"));
+
+        // a driver that has not read the settings reads them before it answers or changes the protection
+        var fresh = Fresh("HF53");
+        Assert.True(await fresh.GetDeviceProtectionAsync());
+        Assert.Equal("OK", await fresh.SetDeviceProtectionAsync(false, "secret"));
+        Assert.Equal("OK", await again.ReadAsync(reread));
+        Assert.Equal("HALL 3", ((IxlaVia.HF5.DeviceProperties)reread.ReadObject).Description);
     }
 
     [Fact]
@@ -130,6 +144,11 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", await device.SetSwitchLockAsync(true, "1234"));
         Assert.True(await device.GetSwitchLockAsync());
         Assert.Equal("PasswordError", await device.SetSwitchLockAsync(false, "4321"));
+        var fresh = Fresh("PF5");
+        Assert.True(await fresh.GetSwitchLockAsync());
+        Assert.Equal("OK", await fresh.SetSwitchLockAsync(false, "1234"));
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        Assert.Equal("DUCT 2", ((IxlaVia.PF5.DeviceProperties)properties.ReadObject).Description);
 
         device.InitAdjust();
         var pressure = device.Adjust[0];
@@ -186,6 +205,7 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", await device.SetSwitchLockAsync(true, "7777"));
         Assert.True(await device.GetSwitchLockAsync());
         Assert.Equal("PasswordError", await device.SetSwitchLockAsync(false, "0000"));
+        Assert.True(await Fresh("CRP5", "TCP").GetSwitchLockAsync());
 
         Assert.Equal("OK", await device.SetMaintenanceModeAsync(true));
         await device.ReadMeasureDataAsync();
@@ -261,12 +281,12 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", logging.Status);
         Assert.True(logging.TimeDeviation < TimeSpan.FromMinutes(-59));
         await logging.SetTimeAsync();
-        // the status gives the device time through the single-precision Val: to about a minute
-        Assert.True(logging.TimeDeviation.Duration() < TimeSpan.FromMinutes(2));
+        Assert.True(logging.TimeDeviation.Duration() < TimeSpan.FromSeconds(2));
         await logging.StartAsync();
         Assert.Equal(1, standIn.LogStatus);
+        var start = standIn.Start5;
         await logging.StopAsync();
-        Assert.Equal(0, standIn.LogStatus);
+        Assert.Equal((0, start), (standIn.LogStatus, standIn.Start5));
         await logging.DownloadAsync();
         Assert.Equal("OK", logging.Status);
         Assert.Equal([40.5f, 41.0f, 41.5f], logging.LoggData.Single(d => d.Parameter == Interfaces.Enums.MeasurePointType.Humi).Values.Select(v => v.Value));
@@ -387,9 +407,9 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal((75f, 950f, true, new DateTime(2027, 1, 2, 3, 4, 5)), (reread.Alarm1Hi, reread.Alarm4Low, reread.AutoStartEnable, reread.AutoStartTime));
 
         device.InitAdjust();
-        await device.Adjust[0].AdjustAsync(35f);
+        await device.Adjust[0].AdjustAsync(40f); // 01 90: the low byte arrives as it is
         Assert.Equal("OK", device.Adjust[0].Status);
-        Assert.Equal(35f, standIn.Humi);
+        Assert.Equal(40f, standIn.Humi);
     }
 
     [Fact]

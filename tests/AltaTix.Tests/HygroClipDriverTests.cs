@@ -67,6 +67,18 @@ public class HygroClipDriverTests : IClassFixture<SimulatorFixture>, IDisposable
         var again = Open().GetProperty<IReadable>("Properties");
         Assert.Equal("OK", await device.ReadAsync(again));
         Assert.Equal("ROOM 7", ((DeviceProperties)again.ReadObject).Description);
+
+        device.PortDriver!.Close(0);
+        var hc2a = new DriverFactory().InitDeviceDriver(HC2A.FirmwareId, HC2A.Version, "TCP", Address);
+        _Opened.Add(hc2a);
+        var factory = hc2a.GetProperty<IReadable>("FactoryData");
+        Assert.Equal("OK", await hc2a.ReadAsync(factory));
+        var mfg = (DeviceMFG)factory.ReadObject;
+        (mfg.WriteMode, mfg.SerialNumber) = (DeviceMFG.eWriteMode.WRITE_SERIALNUMBER, "654321");
+        Assert.Equal("OK", await hc2a.WriteAsync((IWriteable)factory));
+        var factoryAgain = new IxlaViaFactoryAdapter<DeviceMFG>(new DeviceMFG());
+        Assert.Equal("OK", await hc2a.ReadAsync(factoryAgain));
+        Assert.Equal("0000654321", ((DeviceMFG)factoryAgain.ReadObject).SerialNumber);
     }
 
     [Fact]

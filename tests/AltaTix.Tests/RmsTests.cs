@@ -59,6 +59,16 @@ public class RmsTests : IDisposable
         Assert.Equal("DUCT 9", ((wDevicePortable.Driver.Properties.PropertiesData_Probe)reread.ReadObject).Description);
 
         Assert.False(await device.GetDeviceProtectionAsync());
+
+        // by firmware id: the probe's RS485 is reached through the FTDI adapter
+        var byId = new PlatformDriverFactory().InitDeviceDriver(4, 1, PortStandIns.UsbAddress);
+        _Opened.Add(byId);
+        Assert.Equal("OK", await byId.ReadIdentifyAsync());
+        _Device.PropertyId = 2;
+        var v2 = Open("HCD", 2);
+        Assert.Equal("OK", await v2.ReadIdentifyAsync());
+        Assert.Equal((2, 40000001), (v2.Identify.Version, v2.Identify.Serial));
+        Assert.Contains((await v2.ReadMeasureDataAsync()).MeasureValues, v => v.MeasurePointType == MeasurePointType.Humi && v.Value == 45f);
     }
 
     [Fact]
@@ -77,7 +87,7 @@ public class RmsTests : IDisposable
         Assert.False(await device.GetDeviceProtectionAsync());
         Assert.Equal("OK", await device.SetDeviceProtectionAsync(true, "rms-pw"));
         Assert.True(await device.GetDeviceProtectionAsync());
-        Assert.StartsWith($"Error {(int)ErrorCode.Wrong_Respone_Command}:", await device.WriteAsync((IWriteable)properties));
+        Assert.StartsWith($"Error {(int)ErrorCode.WriteProtected}:", await device.WriteAsync((IWriteable)properties));
         Assert.Equal("PasswordError", await device.SetDeviceProtectionAsync(false, "wrong"));
         Assert.Equal("OK", await device.WriteAsync((IWriteable)properties, "rms-pw"));
         Assert.True(await device.GetDeviceProtectionAsync());
@@ -155,6 +165,9 @@ public class RmsTests : IDisposable
         Assert.StartsWith($"Error {(int)ErrorCode.WRONG_RESPONSE_FUNCTION_CODE}:", (await probe.ReadMeasureDataAsync()).Status);
 
         var logger = Open("RmsDeviceBaseLan", 0, "TCP");
+        Assert.Equal("OK", await probe.SetDeviceProtectionAsync(true, "pw"));
+        var settings = new RmsDevicePropertyAdapter<wDevicePortable.Driver.Properties.PropertiesData_Probe>(new());
+        Assert.StartsWith($"Error {(int)ErrorCode.WriteProtected}:", await logger.WriteAsync(settings));
         _Tcp.NextFault = Fault.WrongTransaction;
         Assert.StartsWith($"Error {(int)ErrorCode.WRONG_TRANSACTION_ID}:", (await logger.ReadMeasureDataAsync()).Status);
     }

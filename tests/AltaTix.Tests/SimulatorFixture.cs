@@ -24,13 +24,13 @@ public sealed class SimulatorFixture : IDisposable
         SpinWait.SpinUntil(() => Sim.Running, 5000);
     }
 
-    /// <summary>Sends one frame ("{ 99" + command + checksum + CR) and returns the reply.</summary>
-    public string Send(string command)
+    /// <summary>Sends one frame ("{ 99" + command + checksum character + CR) and returns the reply.</summary>
+    public string Send(string command, char checksum = '}')
     {
-        using var client = new TcpClient();
+        using var client = new TcpClient { ReceiveTimeout = 5000 };
         client.Connect(IPAddress.Loopback, Sim.Port);
         var stream = client.GetStream();
-        var tx = Encoding.ASCII.GetBytes("{ 99" + command + "}\r");
+        var tx = Encoding.ASCII.GetBytes("{ 99" + command + checksum + "\r");
         stream.Write(tx);
         var buffer = new byte[4096];
         int size = 0;

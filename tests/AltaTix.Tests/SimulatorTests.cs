@@ -22,10 +22,11 @@ public class SimulatorTests : IClassFixture<SimulatorFixture>
     {
         Assert.EndsWith("ewr OK}\r", _Sim.Send("EWR 0;0060;011;022;"));
         Assert.EndsWith("ewr OK}\r", _Sim.Send("EWR 0;0010;033;"));
+        Assert.EndsWith("ewr OK}\r", _Sim.Send("EWR 0;0062;044;", ';'));
 
         var props = _Sim.Send("ERD 0;052;155;").Split(' ')[1].Split(';');
         Assert.Equal(["011", "022"], props[8..10]);
-        Assert.Equal("erd 011;022;000;}\r", _Sim.Send("ERD 0;060;003;")[4..]);
+        Assert.Equal("erd 011;022;044;}\r", _Sim.Send("ERD 0;060;003;")[4..]);
         Assert.Contains("erd 033;", _Sim.Send("ERD 0;010;001;"));
         Assert.True(_Sim.Sim.Running);
     }

@@ -20,7 +20,7 @@ Namespace HL1
             Mstream.WriteByte(ThRefByte(1))
             Mstream.WriteByte(ThRefByte(0))
             Mstream.WriteByte(Periode)
-            Dim TempStr As String = Text.Encoding.UTF8.GetString(Mstream.ToArray)
+            Dim TempStr As String = Text.Encoding.Latin1.GetString(Mstream.ToArray)
             Return {TempStr}
         End Function
     End Class

@@ -26,7 +26,7 @@ Namespace HL20
                     ' Interval and start time arrive in 5-second units. For example, "12" gives 60
                     ' s.
                     m_Intervall = TimeSpan.FromSeconds(CDbl(sArray(2)) * 5)
-                    Me.m_StartTime = New DateTime(2000, 1, 1, 0, 0, 0).AddSeconds(Val(sArray(3)) * 5)
+                    Me.m_StartTime = New DateTime(2000, 1, 1, 0, 0, 0).AddSeconds(Conversion.Val(sArray(3)) * 5)
                     LogSize = CInt(Val(sArray(4)))
 
                     ' An overflowed log always holds 21500 entries, whatever size is reported.

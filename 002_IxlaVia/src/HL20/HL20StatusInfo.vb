@@ -11,7 +11,7 @@ Namespace HL20
 
                 ' Data(8) is seconds since 2000. Val gives 0 for non-numeric text, which yields
                 ' 2000-01-01.
-                NumericTime = Val(Me.Data(8))
+                NumericTime = Conversion.Val(Me.Data(8))
                 Return New DateTime(2000, 1, 1, 0, 0, 0).AddSeconds(NumericTime)
             End Get
         End Property

@@ -183,7 +183,7 @@ namespace AltaTix.Device.Protocol
 
             if ((workValue & 0x80) > 0)
             { 
-                var errorValue = workValue & 0x80;
+                var errorValue = payload.ReadBYTE();
                 this.CheckDeviceErrorResult(errorValue);
             }
 

@@ -184,7 +184,7 @@ namespace AltaTix.Device.Protocol
 
             if ((workValue & 0x80) > 0)
             { 
-                var errorValue = workValue & 0x80;
+                var errorValue = dataLength > 0 ? portData.ReadBYTE() : this.PortDriver.Read(payloadLength + 2).ReadBYTE();
                 this.CheckDeviceErrorResult(errorValue);
             }
 
