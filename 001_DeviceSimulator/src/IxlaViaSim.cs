@@ -173,7 +173,7 @@ public class IxlaViaSim
             .Skip(address - block.start).Take(int.Parse(items[2])).Select(b => b + ";"));
     }
 
-        private byte ParseBusAddress(string receiveString)
+    private byte ParseBusAddress(string receiveString)
     {
         byte busAddress = BusAddressError;
         string[] items = receiveString.Split(';');

@@ -1,3 +1,4 @@
+using AzDevice;
 using AzDevice.CF1;
 using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;

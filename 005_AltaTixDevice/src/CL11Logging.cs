@@ -1,3 +1,4 @@
+using AzDevice;
 using AzDevice.CL11;
 using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;

@@ -1,3 +1,4 @@
+using AzDevice;
 using AzDevice.CL11;
 using AzDevice.CP11;
 using AltaTix.Device.Protocol;

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using wDevicePortable.Driver.Measurement;
 using wDevicePortable.Driver.Properties;
 using AltaTix.Enums;
 using AltaTix.Device.RMS;

@@ -1,3 +1,4 @@
+using wDevicePortable;
 
 namespace AltaTix.Device
 {

@@ -1,3 +1,4 @@
+using wDevicePortable;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Devices.Enums;
 using AltaTix.Interfaces.Interface;
@@ -5,6 +6,8 @@ using AltaTix.Devices.ZalroTro.CommandBase;
 using AltaTix.Interfaces;
 using System.Timers;
 using Microsoft.Extensions.Logging;
+using AzDevice;
+using wDevicePortable.Attributes;
 
 namespace AltaTix.Device
 {

@@ -1,6 +1,9 @@
+using AzDevice;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 using Microsoft.Extensions.Logging;
+using wDevicePortable;
+using wDevicePortable.Attributes;
 
 namespace AltaTix.Device
 {

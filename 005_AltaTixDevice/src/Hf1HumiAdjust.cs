@@ -1,5 +1,6 @@
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
+using AzDevice.HF1;
 using System;
 using System.Threading.Tasks;
 

@@ -2,6 +2,9 @@ using AltaTix.Device.RMS;
 using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 using wDevicePortable.Driver.AdjustInfo;
+using wDevicePortable.Driver.AdjustUser;
+using wDevicePortable.Driver.DeleteAcquiredUser;
+using wDevicePortable.Driver.ResetAdjustUser;
 using AcquiredItem = AltaTix.Interfaces.Interface.AcquiredItem;
 
 namespace AltaTix.Device

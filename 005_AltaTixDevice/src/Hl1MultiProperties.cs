@@ -16,22 +16,4 @@ public class Hl1MultiProperties : AzMultiProperties
     public float Alarm1Low { get; set; }
     [Category("Alarm Humi")]
     public float Alarm1Hysterese { get; set; }
-
-    protected override void DeSerializeProperties(ref string rx)
-    {
-        base.DeSerializeProperties(ref rx);
-        Alarm1Enable = lu.Alarm1Enable;
-        Alarm1Hi = lu.Alarm1Hi;
-        Alarm1Low = lu.Alarm1Low;
-        Alarm1Hysterese = lu.Alarm1Hy;
-    }
-
-    protected override string[] SerializeProperties()
-    {
-        lu.Alarm1Enable = Alarm1Enable;
-        lu.Alarm1Hi = Alarm1Hi;
-        lu.Alarm1Low = Alarm1Low;
-        lu.Alarm1Hy = Alarm1Hysterese;
-        return base.SerializeProperties();
-    }
 }

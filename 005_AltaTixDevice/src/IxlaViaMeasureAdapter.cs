@@ -71,11 +71,11 @@ namespace AltaTix.Device
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.Temperature:
-                        AddTemp(probe.Humi, probe.HumiUnit, sensor);
+                        AddValue(MeasurePointType.Conductivity, probe.Humi, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.Conductivity:
-                        AddValue(MeasurePointType.Conductivity, probe.Humi, sensor);
+                        AddValue(MeasurePointType.Pressure, probe.Humi, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.LeafWetness:

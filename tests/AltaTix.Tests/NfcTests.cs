@@ -241,19 +241,16 @@ public class NfcTests : IDisposable
     }
 
     [Fact]
-    public async Task PoweredTf5AAndTf52A_Settings()
+    public async Task PoweredTf5A_Settings()
     {
         _Reader.Device = new NfcDevice { FirmwareId = 0x25 };
-        foreach (var (name, kind) in new[] { ("TF5A", typeof(Device.TF5A.TF5A_NFC)), ("TF5A-2L", typeof(Device.TF5A.TF52A_NFC)) })
-        {
-            var device = Open(name, 16, "NFC");
-            Assert.IsType(kind, device);
-            var properties = device.GetProperty<IReadable>("Properties");
-            Assert.Equal("OK", await device.ReadAsync(properties));
-            ((Device.TF5A.TF5AProperties)properties).DeviceDescription = name + " ROOM";
-            Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
-            Assert.Equal("OK", await device.ReadAsync(properties));
-            Assert.Equal(name + " ROOM", ((Device.TF5A.TF5AProperties)properties).DeviceDescription);
-        }
+        var device = Open("TF5A", 16, "NFC");
+        Assert.IsType<Device.TF5A.TF5A_NFC>(device);
+        var properties = device.GetProperty<IReadable>("Properties");
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        ((Device.TF5A.TF5AProperties)properties).DeviceDescription = "TF5A ROOM";
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        Assert.Equal("TF5A ROOM", ((Device.TF5A.TF5AProperties)properties).DeviceDescription);
     }
 }

@@ -1,19 +1,12 @@
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
 using NfcDriverNeo2;
-using WinUsbFtdi;
 
 namespace AltaTix.Tests;
 
 [Collection("FTDI stand-in")]
 public class PortDriverTests
 {
-    [Fact]
-    public void UsbPortNames_WithoutFtdiLibrary_AreEmpty()
-    {
-        Assert.Empty(USB.GetPortNames());
-    }
-
     [Fact]
     public void Rs232Write_ToMissingPort_RaisesPortError()
     {

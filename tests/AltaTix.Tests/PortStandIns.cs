@@ -15,6 +15,13 @@ public static class PortStandIns
     [DllImport("libc", EntryPoint = "unsetenv")]
     private static extern int UnsetEnv(string name);
 
+    /// <summary>
+    /// A USB read blocks a pool thread in the FTDI stand-in's FT_Read, while the in-process stand-ins
+    /// need pool threads to answer within the drivers' timeouts: enough are reserved for all test classes.
+    /// </summary>
+    [System.Runtime.CompilerServices.ModuleInitializer]
+    internal static void ReservePoolThreads() => ThreadPool.SetMinThreads(64, 64);
+
     /// <summary>The FTDI stand-in's adapter, by location id as USB.GetPortNames lists it.</summary>
     public const string UsbAddress = "4660";
 

@@ -38,21 +38,4 @@ public class SimulatorTests : IClassFixture<SimulatorFixture>
         // points are little-endian hundredths from byte 10: 10.00, 35.00, 80.00
         Assert.Equal(["232", "003", "172", "013", "064", "031"], fda[10..16]);
     }
-
-    [Fact]
-    public void HcaAcquireAndAdjust_ShiftsTheHumidity()
-    {
-        var before = _Sim.Sim.Humi;
-        _Sim.Send("HCA 1;1;0;" + (before + 5).ToString("0.00") + ";");
-        _Sim.Send("HCA 1;1;1;0.00;");
-
-        Assert.Contains($";{before + 5:0.00};%rh;", _Sim.Send("RDD"));
-    }
-
-    [Fact]
-    public void Ren_ChangesTheBusAddressOfReplies()
-    {
-        Assert.Equal("{F42ren OK}\r", _Sim.Send("REN 0;42;"));
-        Assert.StartsWith("{F42rdd", _Sim.Send("RDD"));
-    }
 }

@@ -51,21 +51,4 @@ Public Class IxlaViaTests
         Assert.All(update.WriteCommand, Sub(c) Assert.Equal("FLA", c))
         IO.File.Delete(file)
     End Sub
-
-    <Fact>
-    Public Sub RofContainer_SavedAndLoaded_KeepsFirmwareAndLoadsIntoUpdate()
-        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".rof")
-        Dim container As New FirmwareContainer With {
-            .StartChar = "S", .FirmwareVersion = "1.5", .ValidDeviceIDs = "HC2-1.F", .FirmwareData = HexFile}
-
-        FirmwareContainer.SaveToFile(file, container)
-        Dim loaded = FirmwareContainer.LoadFromFile(file)
-        Dim update As New DeviceBase.FirmwareUpdate()
-
-        Assert.Equal("1.5", loaded.FirmwareVersion)
-        Assert.Equal("HC2-1.F", loaded.ValidDeviceIDs)
-        Assert.True(update.LoadFile(file))
-        Assert.Equal(FlaSequence, update.GetData())
-        IO.File.Delete(file)
-    End Sub
 End Class

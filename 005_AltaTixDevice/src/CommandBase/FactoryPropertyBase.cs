@@ -1,5 +1,6 @@
 using System.ComponentModel;
 using System.IO;
+using wDevicePortable;
 using wDevicePortable.Attributes;
 
 namespace AltaTix.Device.CommandBase

@@ -1,5 +1,7 @@
 using AltaTix.Interfaces.Interface;
 using System.Threading.Tasks;
+using wDevicePortable;
+using wDevicePortable.Driver;
 
 namespace AltaTix.Device.RMS
 {

@@ -1,4 +1,6 @@
+using wDevicePortable;
 using wDevicePortable.Driver.Measurement;
+using wDevicePortable.Attributes;
 using AltaTix.Interfaces.Interface;
 using AltaTix.Interfaces.Enums;
 

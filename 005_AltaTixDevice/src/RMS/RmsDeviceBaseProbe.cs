@@ -5,6 +5,7 @@ using System.IO;
 using System.Threading.Tasks;
 using wDevicePortable.Driver.Status;
 using AltaTix.Interfaces.Interface;
+using wDevicePortable.Driver;
 
 namespace AltaTix.Device.RMS
 {

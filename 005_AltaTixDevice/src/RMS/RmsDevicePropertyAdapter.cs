@@ -1,4 +1,7 @@
 using wDevicePortable.Attributes;
+using wDevicePortable.Driver;
+using wDevicePortable;
+using wDevicePortable.Driver.Properties;
 using wDevicePortable.Interfaces;
 
 namespace AltaTix.Device.RMS

@@ -1,4 +1,6 @@
 using wDevicePortable.Attributes;
+using wDevicePortable.Driver;
+using wDevicePortable;
 using wDevicePortable.Interfaces;
 
 namespace AltaTix.Device.RMS

@@ -1,3 +1,4 @@
+using AltaTix.Devices.Attributes;
 using AltaTix.Devices.ZalroTro.CommandBase;
 
 using System.ComponentModel;

@@ -1,6 +1,7 @@
 using AltaTix.Device.HF5AEnums;
 using System.ComponentModel;
 using wDevicePortable.Attributes;
+using wDevicePortable;
 
 namespace AltaTix.Device.Test
 {

@@ -2,6 +2,7 @@ using AltaTix.Device.HF5AEnums;
 using System.ComponentModel;
 using System.IO;
 using wDevicePortable.Attributes;
+using wDevicePortable;
 
 namespace AltaTix.Device.Test
 {

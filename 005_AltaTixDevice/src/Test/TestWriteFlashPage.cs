@@ -2,6 +2,8 @@ using AltaTix.Device.HF5AEnums;
 using System.ComponentModel;
 using System.IO;
 using wDevicePortable.Attributes;
+using wDevicePortable;
+using wDevicePortable.Driver;
 
 namespace AltaTix.Device.Test
 {

@@ -9,27 +9,10 @@ using wDevicePortable.Interfaces;
 
 namespace wDevicePortable.Driver.AdjustInfo
 {
-    /// <summary>Humidity adjust information (asked for with the value type and part 1).</summary>
-    [ModbusReadCmd(ModBusCommand.ReadAdjustInfo)]
-    public class AdjustInfoDataHumi_Probe : AdjustInfoBase, IDeserializeReadAnswer, ISerializeReadParameter
+    /// <summary>Humidity adjust information: the temperature record asked for with the humidity value type.</summary>
+    public class AdjustInfoDataHumi_Probe : AdjustInfoDataTemp_Probe
     {
         public override MeasurePointType ValueType => MeasurePointType.Humi;
-        public override byte MaxAcquireCount { get; set; }
-        public override byte FactoryAdjustCount { get; set; }
-        public override byte Factor { get; set; }
-        public override DateTime FactoryAdjustDate { get; set; }
-        public override float[] FactoryAdjustRefs { get; set; } = [];
-        public override byte UserAdjustCount { get; set; }
-        public override DateTime UserAdjustDate { get; set; }
-        public override float[] UserAdjustRefs { get; set; } = [];
-        public override byte AcquiredCount { get; set; }
-        public override AltaTix.Interfaces.Interface.AcquiredItem[] Acquired { get; set; } = [];
-
-        public override void DeSerialize(MemoryStream data) => ParseAnswer(data.ToArray(), (int)data.Position);
-
-        public void DeserializeReadAnswer(byte[] data) => ParseAnswer(data);
-
-        public byte[] SerializeReadParameter() => [(byte)ValueType, 1];
     }
 
     /// <summary>Humidity adjust information of an HF3A: the acquired points carry their temperature.</summary>

@@ -1,3 +1,4 @@
+using AltaTix.Device;
 using AltaTix.Enums;
 using wDevicePortable.Attributes;
 using wDevicePortable.Interfaces;
@@ -30,7 +31,7 @@ namespace wDevicePortable.Driver.Password
         public byte[] SerializeWriteParameter() => Record.Bytes(ms =>
         {
             ms.WriteByte(Protect ? (byte)1 : (byte)0);
-            AltaTix.Device.StreamExtensions.Write(ms, Password, 10);
+            ms.Write(Password, 10);
         });
     }
 

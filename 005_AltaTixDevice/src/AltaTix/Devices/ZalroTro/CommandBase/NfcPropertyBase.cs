@@ -1,4 +1,5 @@
 using AltaTix.Device;
+using wDevicePortable.Attributes;
 
 namespace AltaTix.Devices.ZalroTro.CommandBase;
 
