@@ -4,6 +4,7 @@
 // in CR, keeps what is written, and sends its log as raw blocks. It is a test device, not a rebuilt instrument.
 using System.Globalization;
 using System.Text;
+using IxlaViaDevice;
 
 namespace AzInstrument;
 
@@ -70,7 +71,7 @@ public class Instrument
             {
                 var (time, humi, temp, co2) = Log[first + i];
                 var at = 1 + i * RecordSize;
-                BitConverter.GetBytes((uint)(time - new DateTime(2000, 1, 1)).TotalSeconds).CopyTo(block, at);
+                BitConverter.GetBytes(StandIn.Seconds(time)).CopyTo(block, at);
                 BitConverter.GetBytes((ushort)Math.Round(humi * 10)).CopyTo(block, at + 4);
                 BitConverter.GetBytes((short)Math.Round(temp * 10)).CopyTo(block, at + 6);
                 BitConverter.GetBytes((ushort)co2).CopyTo(block, at + 8);

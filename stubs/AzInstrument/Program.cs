@@ -2,9 +2,9 @@
 // Usage: AzInstrument --port 13400 --kind cf1|hf1|cl11|cp11 [--temp 22.5] [--humi 41] [--co2 650] [--records 45]
 using System.Globalization;
 using AzInstrument;
+using IxlaViaDevice;
 
-var options = args.ToList();
-string Option(string name, string fallback) => options.IndexOf(name) is int i and >= 0 && i + 1 < options.Count ? options[i + 1] : fallback;
+string Option(string name, string fallback) => StandIn.Option(args, name, fallback);
 float Number(string name, string fallback) => float.Parse(Option(name, fallback), CultureInfo.InvariantCulture);
 
 var instrument = new Instrument
@@ -18,8 +18,5 @@ var start = DateTime.Now.AddHours(-1);
 for (int i = 0; i < int.Parse(Option("--records", "0")); i++)
     instrument.Log.Add((start.AddMinutes(i), instrument.Humi, instrument.Temp, instrument.CO2));
 
-using var listener = new IxlaViaDevice.Listener(instrument.Handle, int.Parse(Option("--port", "13400")));
-Console.WriteLine($"AZ {instrument.Kind} on 127.0.0.1:{listener.Port}; Ctrl+C ends");
-var done = new ManualResetEventSlim();
-Console.CancelKeyPress += (_, e) => { e.Cancel = true; done.Set(); };
-done.Wait();
+using var listener = new Listener(instrument.Handle, int.Parse(Option("--port", "13400")));
+StandIn.RunUntilCtrlC($"AZ {instrument.Kind} on 127.0.0.1:{listener.Port}");

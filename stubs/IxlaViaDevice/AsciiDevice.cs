@@ -17,7 +17,6 @@ public class Probe
 public class AsciiDevice
 {
     protected static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
-    protected static readonly DateTime Epoch2000 = new(2000, 1, 1);
 
     public char IdChar { get; set; } = 'F';
     public int Type { get; set; } = 19;
@@ -83,10 +82,10 @@ public class AsciiDevice
                 return (null, "OK");
             case "TID":
                 if (data.Length > 0)
-                    Time = Epoch2000.AddSeconds(uint.Parse(items[0]));
+                    Time = StandIn.Epoch2000.AddSeconds(uint.Parse(items[0]));
                 return (null, data.Length > 0 ? "OK" : Seconds(Time) + ";");
             case "HCA":
-                return (null, Adjust(int.Parse(items[1]), int.Parse(items[2]), float.Parse(items[3], Inv)));
+                return (null, Adjust(int.Parse(items[1]), int.Parse(items[2]), items[3]));
             case "RDSX":
             case "RDS":
                 return ("rds", $"0;0;{Memory[Acquired.Count]};0;0;0;?;0;?;");
@@ -99,7 +98,7 @@ public class AsciiDevice
         }
     }
 
-    protected static string Seconds(DateTime time) => ((uint)(time - Epoch2000).TotalSeconds).ToString("D10");
+    protected static string Seconds(DateTime time) => StandIn.Seconds(time).ToString("D10");
 
     protected string Read(int address, int length)
     {
@@ -113,7 +112,7 @@ public class AsciiDevice
     {
         var sb = new StringBuilder();
         foreach (var p in HccProbes.Count > 0 ? HccProbes.Select(h => h.Probes[0]) : Probes)
-            sb.Append(string.Create(Inv, $"001;{p.Humi:0.00};%rh;0;=;{p.Temp:0.00};°C;0;=;{p.CalcType};{p.Calc:0.00};°C;0;=;{Type};{Version};{Serial};{Name};0;"));
+            sb.Append(string.Create(Inv, $"001;{p.Humi:0.00##};%rh;0;=;{p.Temp:0.00};°C;0;=;{p.CalcType};{p.Calc:0.00};°C;0;=;{Type};{Version};{Serial};{Name};0;"));
         if (Pressure is float pressure)
             sb.Append(string.Create(Inv, $"003;{pressure:0.00};Pa;0;=;DP;"));
         foreach (var block in ExtraBlocks)
@@ -126,20 +125,25 @@ public class AsciiDevice
     /// <summary>Acquired humidity points in memory: count, then raw, reference and temperature tables.</summary>
     protected virtual (int Count, int Raw, int Ref, int Temp) Acquired => (1282, 678, 878, 1078);
 
-    /// <summary>Reference humidity as stored in the acquired table (hundredths).</summary>
-    protected virtual ushort EncodeReference(float humi) => (ushort)(humi * 100);
+    /// <summary>Decimals of the last acquired reference as it was sent.</summary>
+    private int _ReferenceDecimals = 2;
 
-    protected virtual float DecodeReference(ushort value) => value / 100f;
+    /// <summary>Reference as stored in the acquired table: in units of its last decimal ("45.00" in hundredths, "00.7530" in ten-thousandths).</summary>
+    protected virtual ushort EncodeReference(float humi) => (ushort)Math.Round(humi * Math.Pow(10, _ReferenceDecimals));
+
+    protected virtual float DecodeReference(ushort value) => (float)(value / Math.Pow(10, _ReferenceDecimals));
 
     /// <summary>HCA probe;parameter;action;value: humidity (1) acquire, adjust, clear; temperature (2) adjust.</summary>
-    private string Adjust(int parameter, int action, float value)
+    private string Adjust(int parameter, int action, string text)
     {
+        var value = float.Parse(text, Inv);
         var probe = Probes[0];
         var (countAddress, raw, reference, temp) = Acquired;
         int count = Memory[countAddress];
         switch (parameter, action)
         {
             case (1, 0):
+                _ReferenceDecimals = text.Contains('.') ? text.Length - text.IndexOf('.') - 1 : 0;
                 BitConverter.GetBytes((short)(probe.Humi * 100)).CopyTo(Memory, raw + count * 2);
                 BitConverter.GetBytes(EncodeReference(value)).CopyTo(Memory, reference + count * 2);
                 BitConverter.GetBytes((short)(probe.Temp * 100)).CopyTo(Memory, temp + count * 2);

@@ -189,7 +189,7 @@ public class Bl1dDevice : AsciiDevice
                 ms.WriteByte((byte)(tenths >> 8));
                 ms.WriteByte((byte)tenths);
             }
-            var seconds = BitConverter.GetBytes((uint)(time - Epoch2000).TotalSeconds);
+            var seconds = BitConverter.GetBytes(StandIn.Seconds(time));
             Array.Reverse(seconds);
             ms.Write(seconds);
         }

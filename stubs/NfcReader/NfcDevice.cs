@@ -3,6 +3,7 @@
 // and factory data are kept as written; an HC2 probe behind the device answers ASCII commands.
 using System.Text;
 using IxlaViaDevice;
+using static IxlaViaDevice.StandIn;
 
 namespace NfcReader;
 
@@ -10,7 +11,6 @@ public class NfcDevice
 {
     private const byte WriteProtectedFlag = 64;
     private const byte StateNotSupported = 2, StateWriteProtected = 8;
-    private static readonly DateTime Epoch2000 = new(2000, 1, 1);
 
     public ushort FirmwareId { get; set; } = 0x20;
     public int Serial { get; set; } = 20000001;
@@ -183,7 +183,6 @@ public class NfcDevice
         return [payload[0], (byte)data.Length, .. data];
     }
 
-    private static uint Seconds(DateTime time) => (uint)(time - Epoch2000).TotalSeconds;
 
     private byte[] Response(byte command, byte version, byte[] payload)
     {

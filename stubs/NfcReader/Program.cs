@@ -1,12 +1,12 @@
 // Starts the NFC reader stand-in on 127.0.0.1 (put it behind a serial port with socat, see README).
 // Usage: NfcReader --port 13200 [--powerless] [--firmware-id 32] [--serial 20000001] [--version 0x0104]
+using IxlaViaDevice;
 using NfcReader;
 
-var options = args.ToList();
-string Option(string name, string fallback) => options.IndexOf(name) is int i and >= 0 && i + 1 < options.Count ? options[i + 1] : fallback;
+string Option(string name, string fallback) => StandIn.Option(args, name, fallback);
 
 var reader = new Reader();
-if (options.Contains("--powerless"))
+if (args.Contains("--powerless"))
 {
     var version = Convert.ToUInt16(Option("--version", "0x0104"), 16);
     reader.SetFactory(ushort.Parse(Option("--firmware-id", "33")), (byte)(version >> 8), (byte)version, 1, uint.Parse(Option("--serial", "20000001")));
@@ -22,7 +22,4 @@ else
 }
 
 using var listener = new ReaderListener(reader, int.Parse(Option("--port", "13200")));
-Console.WriteLine($"NFC reader with a {(reader.Device is null ? "powerless" : "powered")} device on 127.0.0.1:{listener.Port}; Ctrl+C ends");
-var done = new ManualResetEventSlim();
-Console.CancelKeyPress += (_, e) => { e.Cancel = true; done.Set(); };
-done.Wait();
+StandIn.RunUntilCtrlC($"NFC reader with a {(reader.Device is null ? "powerless" : "powered")} device on 127.0.0.1:{listener.Port}");

@@ -1,6 +1,8 @@
 // Stand-in for an RMS probe (HCD, HF3A/TF5A/TF52A on USB) and an RMS LAN logger: it answers the
 // commands of the Modbus records the drivers send and keeps what is written. After the firmware
 // update command it plays the STM32 system bootloader. It is a test device, not a rebuilt one.
+using static IxlaViaDevice.StandIn;
+
 namespace RmsDevice;
 
 public class AdjustState
@@ -14,7 +16,6 @@ public class AdjustState
 public class Device
 {
     private const byte MaxAcquire = 10;
-    private static readonly DateTime Epoch2000 = new(2000, 1, 1);
 
     public ushort FirmwareId { get; set; } = 4;
     public ushort PropertyId { get; set; } = 1;
@@ -114,7 +115,6 @@ public class Device
 
     private static DateTime Date(byte[] p, int at) => Epoch2000.AddSeconds(BitConverter.ToUInt32(p, at));
 
-    private static uint Seconds(DateTime time) => (uint)(time - Epoch2000).TotalSeconds;
 
     /// <summary>Adjust information with the factor 0 (values as floats).</summary>
     private static void WriteAdjustInfo(BinaryWriter w, AdjustState state, byte type)

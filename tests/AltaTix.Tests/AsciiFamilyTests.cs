@@ -350,25 +350,27 @@ public class AsciiFamilyTests : IDisposable
     }
 
     [Fact]
-    public async Task Hc2Aw_AdjustAndHc2AB_SettingsAttributes_AgainstTheSimulator()
+    public async Task Hc2Aw_AdjustAndHc2AB_SettingsAttributes()
     {
-        using var sim = new SimulatorFixture();
-        PortStandIns.SetUsbTarget(sim.Sim.Port);
-        var factory = new PlatformDriverFactory();
-        var aw = factory.InitDeviceDriver("HC2A-AW", 1, "USB", PortStandIns.UsbAddress);
-        _Opened.Add(aw);
+        var standIn = new AsciiDevice { IdChar = 'F', Type = 7, Name = "HC2-AW" };
+        standIn.Probes[0].Humi = 0.75f;
+        var aw = Open(standIn, "HC2A-AW");
         aw.InitAdjust();
         var awAdjust = Assert.IsType<Hc2AwAdjust>(aw.Adjust[0]);
         await awAdjust.ReadAdjustInfoAsync();
         await awAdjust.AcquireAsync(0.753f, 0.75f);
+        Assert.Equal(("OK", 1), (awAdjust.Status, awAdjust.AcquiredCount));
+        Assert.Equal(0.753f, awAdjust.Acquired[0].Reference, 0.00001f);
+        await awAdjust.AdjustAsync();
         Assert.Equal("OK", awAdjust.Status);
-        Assert.Equal(1, awAdjust.AcquiredCount);
-        // the reference went out with four decimals ("00.7530"); the simulator keeps hundredths
-        Assert.Equal(75, sim.Sim.DeviceAcquired.AdjValues[0]);
+        Assert.Contains((await aw.ReadMeasureDataAsync()).MeasureValues, v => Math.Abs(v.Value - 0.753f) < 0.00001f);
         await awAdjust.ResetAdjustAsync();
         Assert.Equal("OK", awAdjust.Status);
         aw.PortDriver!.Close(0);
 
+        using var sim = new SimulatorFixture();
+        PortStandIns.SetUsbTarget(sim.Sim.Port);
+        var factory = new PlatformDriverFactory();
         var b = factory.InitDeviceDriver("HC2A-B", 1, "USB", PortStandIns.UsbAddress);
         _Opened.Add(b);
         var properties = b.GetProperty<IReadable>("Properties");
