@@ -183,7 +183,6 @@ public class NfcDevice
         return [payload[0], (byte)data.Length, .. data];
     }
 
-
     private byte[] Response(byte command, byte version, byte[] payload)
     {
         var ms = new MemoryStream();

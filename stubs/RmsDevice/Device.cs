@@ -115,7 +115,6 @@ public class Device
 
     private static DateTime Date(byte[] p, int at) => Epoch2000.AddSeconds(BitConverter.ToUInt32(p, at));
 
-
     /// <summary>Adjust information with the factor 0 (values as floats).</summary>
     private static void WriteAdjustInfo(BinaryWriter w, AdjustState state, byte type)
     {
