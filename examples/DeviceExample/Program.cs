@@ -7,9 +7,16 @@ var factory = new PlatformDriverFactory();
 var version = args.Length > 3 ? int.Parse(args[3]) : 1;
 var device = factory.InitDeviceDriver(args[0], version, args[1], args[2]);
 
-Console.WriteLine($"Identify: {await device.ReadIdentifyAsync()}");
+var identify = await device.ReadIdentifyAsync();
+Console.WriteLine($"Identify: {identify}");
+if (identify != "OK")
+{
+    return 1;
+}
 Console.WriteLine($"Name {device.Identify.Name}, serial {device.Identify.Serial}, firmware {device.Identify.FirmwareVersion}");
 foreach (var value in (await device.ReadMeasureDataAsync()).MeasureValues)
 {
     Console.WriteLine($"{value.MeasurePointType}: {value.Value}");
 }
+
+return 0;
