@@ -73,7 +73,7 @@ public class HygroClipAquired : AquiredPoints
                 byte[] buf = new byte[2];
                 buf[0] = byte.Parse(items[i]);
                 buf[1] = byte.Parse(items[i + 1]);
-                TempValues[address - 1078 + delta] = BitConverter.ToInt16(buf);
+                TempValues[(address - 1078) / 2 + delta] = BitConverter.ToInt16(buf);
                 delta++;
             }
         }
@@ -85,7 +85,7 @@ public class HygroClipAquired : AquiredPoints
                 byte[] buf = new byte[2];
                 buf[0] = byte.Parse(items[i]);
                 buf[1] = byte.Parse(items[i + 1]);
-                AdjValues[address - 878 + delta] = BitConverter.ToUInt16(buf);
+                AdjValues[(address - 878) / 2 + delta] = BitConverter.ToUInt16(buf);
                 delta++;
             }
         }
@@ -97,7 +97,7 @@ public class HygroClipAquired : AquiredPoints
                 byte[] buf = new byte[2];
                 buf[0] = byte.Parse(items[i]);
                 buf[1] = byte.Parse(items[i + 1]);
-                RawValues[address - 678 + delta] = BitConverter.ToInt16(buf);
+                RawValues[(address - 678) / 2 + delta] = BitConverter.ToInt16(buf);
                 delta++;
             }
         }
