@@ -218,7 +218,7 @@ public class IxlaViaSim
         }
         else
         {
-            Stop();
+            return "{F" + BusAddressString + "ewr ERR}\r";
         }
 
         return "{F" + BusAddressString + "ewr OK}\r";
