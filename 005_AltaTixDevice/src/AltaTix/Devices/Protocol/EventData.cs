@@ -27,6 +27,11 @@ namespace AltaTix.Devices.Protocol
     [XmlInclude(typeof(InfoLogDataReadEventDataEntry))]
     [XmlInclude(typeof(InfoExtSupplyEventDataEntry))]
     [XmlInclude(typeof(InfoCalibrationModeEventDataEntry))]
+    [XmlInclude(typeof(ErrorWatchdogTimeoutDataEntry))]
+    [XmlInclude(typeof(ErrorDefaultPropertiesLoadedEventDataEntry))]
+    [XmlInclude(typeof(WarningFactoryDataSavedEventDataEntry))]
+    [XmlInclude(typeof(WarningFirmwareUpdateEventDataEntry))]
+    [XmlInclude(typeof(WarningChangePasswordEventDataEntry))]
     public class EventDataEntry
     {
         public DateTime Timestamp { get; set; }
