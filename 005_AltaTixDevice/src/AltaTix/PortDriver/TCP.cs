@@ -124,12 +124,27 @@ namespace AltaTix.PortDriver
                 MemoryStream result = new MemoryStream();
 
                 int size;
+                this._EndReceived = false;
+                this._StartReceived = false;
+
                 do
                 {
-                    size = netstream.Read(this._Buffer, 0, 1024);
-                    result.Write(this._Buffer, 0, size);
+                    try
+                    {
+                        size = netstream.Read(this._Buffer, 0, 1024);
+                    }
+                    catch (IOException) when (result.Length > 0)
+                    {
+                        break;
+                    }
+                    this.ReceiveBytes(size, ref result);
 
-                } while (size >= 1024);
+                    if (this._StartReceived && this.ReceiveTimeout2 > 0)
+                    {
+                        netstream.ReadTimeout = this.ReceiveTimeout2;
+                    }
+
+                } while (_EndReceived == false && size > 0);
 
                 if (result.Length == 0)
                     throw new PortException(ErrorCode.Timeout, "TCP: Receive Timeout");
