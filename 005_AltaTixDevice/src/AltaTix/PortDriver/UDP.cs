@@ -88,7 +88,8 @@ namespace AltaTix.PortDriver
                 while(this.Client.Available > 0)
                 {
                     byte[] rxDump = new byte[this.Client.Available];
-                    this.Client.Receive(ref this._EndPoint);
+                    IPEndPoint rxSender = null;
+                    this.Client.Receive(ref rxSender);
                 }
                 
                 byte[] d = data.ToArray();
@@ -107,6 +108,7 @@ namespace AltaTix.PortDriver
 
         public async Task WriteAsync(MemoryStream data)
         {
+            this.Open();
             await this.WriteAsync(data, this._EndPoint);
         }
 
@@ -265,6 +267,8 @@ namespace AltaTix.PortDriver
         {
             try
             {
+                this._CloseTimer.Change(Timeout.Infinite, Timeout.Infinite);
+
                 if (this.IsOpen == false)
                 {
                     this.Client = new UdpClient();
