@@ -93,6 +93,10 @@ namespace AltaTix.Device
 		{
 			string result = "NoChange";
 			var host = GetProperty<IReadable>(nameof(Properties));
+			if (host.LastRead == default)
+			{
+				await ReadAsync(host);
+			}
 			DeviceProperties pd = (DeviceProperties)host.ReadObject;
 			if (pd.SwitchLockState == false && status != false)
 			{
