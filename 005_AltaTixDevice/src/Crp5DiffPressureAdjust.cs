@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Threading.Tasks;
 using IxlaVia.CRP5;
 using AltaTix.Interfaces.Interface;
@@ -89,7 +90,7 @@ namespace AltaTix.Device
             try
             {
                 _DeviceTest.TestNumber = 45;
-                _DeviceTest.Parameter = $"2;20;{referenceValue}";
+                _DeviceTest.Parameter = $"2;20;{referenceValue.ToString(CultureInfo.InvariantCulture)}";
                 await ReadObject(new IxlaViaReadOnlyAdapter<DeviceTest>(_DeviceTest), 6000);
 
                 if (Status == "OK")
