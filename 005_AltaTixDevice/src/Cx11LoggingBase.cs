@@ -131,6 +131,10 @@ namespace AltaTix.Device
                     driver.Lock.ReleaseResource(portName);
                 }
             }
+            else
+            {
+                Status = $"Error {(int)ErrorCode.ResourceLocked}: Resource {driver.PortDriver.Address} not available";
+            }
         }
 
         private void InitLoggData()
