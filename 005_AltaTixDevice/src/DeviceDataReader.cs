@@ -44,10 +44,15 @@ namespace AltaTix.Device
                 SetupTimeouts(out var originalTimeout1, out var originalTimeout2);
 
                 // Perform the actual reading
-                totalBytesRead = await ReadBytesFromDeviceAsync(memStream,  expectedEntryCount, progressCallback);
-
-                // Restore original timeouts
-                RestoreTimeouts(originalTimeout1, originalTimeout2);
+                try
+                {
+                    totalBytesRead = await ReadBytesFromDeviceAsync(memStream,  expectedEntryCount, progressCallback);
+                }
+                finally
+                {
+                    // Restore original timeouts
+                    RestoreTimeouts(originalTimeout1, originalTimeout2);
+                }
 
                 _Logger?.LogInformation("Data read completed. Total bytes read: {TotalBytesRead}, Expected: {ExpectedBytes}", 
                     totalBytesRead, expectedEntryCount * _BlockSize);
