@@ -47,6 +47,7 @@ namespace AltaTix.Device
         {
             T VARIABLE = _IxlaViaObject;
             VARIABLE.InitReadCommands(220);
+            _ReadPartCount = VARIABLE.ReadPartsCount;
         }
 
         public override void SetReadPart(int index)
