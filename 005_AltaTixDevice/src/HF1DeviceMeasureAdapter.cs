@@ -38,7 +38,6 @@ namespace AltaTix.Device
         {
             Serial = 0;
 
-            _Sensor.SensorName = "HF1";
             _Sensor.Serial = Serial;
 
             MeasureValues.Clear();
