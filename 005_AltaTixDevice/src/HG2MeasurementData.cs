@@ -1,3 +1,4 @@
+using System.Globalization;
 using System.Text;
 using AltaTix.Interfaces.Classes;
 using AltaTix.Interfaces.Enums;
@@ -65,7 +66,8 @@ public class HG2MeasurementData : MeasureDataBase
     private float ParseMeasureValue(string data)
     {
         float result = float.NaN;
-        float.TryParse(data, out result);
+        if (!float.TryParse(data, NumberStyles.Float, CultureInfo.InvariantCulture, out result))
+            result = float.NaN;
         return result;
     }
 }
