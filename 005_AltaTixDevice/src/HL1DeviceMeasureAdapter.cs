@@ -48,8 +48,11 @@ namespace AltaTix.Device
             MeasureValues.Clear();
             foreach (HL1DeviceMeasurement.ProbeData probe in _RoMeasureData.Probe)
             {
-                _Sensor.SensorName = probe.ProbeDescription;
-                _Sensor.Serial = Serial;
+                _Sensor = new MeasureSensor
+                {
+                    SensorName = probe.ProbeDescription,
+                    Serial = Serial
+                };
 
                 MeasureValues.Add(new MeasureValue
                 {
