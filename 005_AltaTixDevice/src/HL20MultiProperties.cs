@@ -173,6 +173,11 @@ public class HL20MultiProperties : PropertyBase
         UnitTemp = _Properties.UnitTemp;
         HumiUnit = _Properties.HumiUnit;
 
+        FixValue1Enable = _Properties.FixValue1Enable;
+        FixValue1 = _Properties.FixValue1;
+        FixValue2Enable = _Properties.FixValue2Enable;
+        FixValue2 = _Properties.FixValue2;
+
         Alarm1Enable = _Properties.Alarm1Enable;
         Alarm1Hi = _Properties.Alarm1Hi;
         Alarm1Low = _Properties.Alarm1Low;
