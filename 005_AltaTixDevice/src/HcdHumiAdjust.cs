@@ -147,11 +147,15 @@ namespace AltaTix.Device
                 var deleteAcquiredUser = CreateDeleteAcquiredDataUser();
 
                 deleteAcquiredUser.DeleteIndex = (byte)index;
-                _HumiAdjustInfo.AcquiredCount = 0;
                 
                 await WriteObject(new RmsDeviceWriteOnlyAdapter<DeleteAcquiredDataUserHumi_Probe>(deleteAcquiredUser));
                 if(Status == "OK") {
-                    ApplyAcquireInfo();
+                    if (index == 0xFF) {
+                        _HumiAdjustInfo.AcquiredCount = 0;
+                        ApplyAcquireInfo();
+                    } else {
+                        await ReadAdjustInfoAsyncInternal();
+                    }
                 }
             } finally {
                 Driver.Lock.LockMonitoring = false;
