@@ -154,14 +154,12 @@ namespace AltaTix.Device
                     DeleteIndex = (byte)index
                 };
 
-                _TempAdjustInfo.AcquiredCount = 0;
-                
                 var aa = new RmsDeviceWriteOnlyAdapter<DeleteAcquiredDataUserTemp_Probe>(deleteAcquiredUser) {
                     ReceiveTimeout = LongerTempAdjustTimeout };
                 await WriteObject(aa);
                 
                 if(Status == "OK") {
-                    ApplyAcquireInfo();
+                    await ReadAdjustInfoAsyncInternal();
                 }
             } finally {
                 Driver.Lock.LockMonitoring = false;
