@@ -134,14 +134,17 @@ namespace AltaTix.Device
                 var deleteAcquiredUser = CreateDeleteAcquiredDataUser();
 
                 deleteAcquiredUser.DeleteIndex = (byte)index;
-                if (index == 0xFF || _HumiAdjustInfo.AcquiredCount <= 0) {
-                    _HumiAdjustInfo.AcquiredCount = 0;    
-                } else {
-                    _HumiAdjustInfo.AcquiredCount--;
-                }
                 
                 await WriteObject(deleteAcquiredUser);
                 if(Status == "OK") {
+                    if (index == 0xFF || _HumiAdjustInfo.AcquiredCount <= 0) {
+                        _HumiAdjustInfo.AcquiredCount = 0;    
+                    } else {
+                        for (int idx = index; idx < _HumiAdjustInfo.AcquiredCount - 1; idx++) {
+                            _HumiAdjustInfo.Acquired[idx] = _HumiAdjustInfo.Acquired[idx + 1];
+                        }
+                        _HumiAdjustInfo.AcquiredCount--;
+                    }
                     ApplyAcquireInfo();
                 }
             } finally {
