@@ -205,20 +205,24 @@ namespace AltaTix.Device
                 {
                     DeleteIndex = (byte)index
                 };
-                if (index == 255 || _TempAdjustInfo.AcquiredCount <= 0)
-                {
-                    _TempAdjustInfo.AcquiredCount = 0;
-                }
-                else
-                {
-                    _TempAdjustInfo.AcquiredCount--;
-                }
                 await WriteObject(deleteCmd).ConfigureAwait(false);
 
                 if (Status == "OK")
                 {
                     // Acquired count is not updated.
                     // Need to update AcquiredCount manually.
+                    if (index == 255 || _TempAdjustInfo.AcquiredCount <= 0)
+                    {
+                        _TempAdjustInfo.AcquiredCount = 0;
+                    }
+                    else
+                    {
+                        for (int idx = index; idx < _TempAdjustInfo.AcquiredCount - 1; idx++)
+                        {
+                            _TempAdjustInfo.Acquired[idx] = _TempAdjustInfo.Acquired[idx + 1];
+                        }
+                        _TempAdjustInfo.AcquiredCount--;
+                    }
                     ApplyAcquireInfo();
                 }
             }
