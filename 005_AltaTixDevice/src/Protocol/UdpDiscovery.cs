@@ -77,6 +77,7 @@ public class UdpDiscovery
                     }
                     await Task.Delay(10);
                 }
+                sender.Close(0);
             }
         }
         catch (Exception)
