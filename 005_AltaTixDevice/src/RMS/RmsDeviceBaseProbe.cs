@@ -346,7 +346,7 @@ namespace AltaTix.Device.RMS
                     }
                     if (endTagFound)
                     {
-                        int BytesToSend = System.Convert.ToInt32((Math.Ceiling((double)(currentaddress - AppStartAddress - 1) / FirmwareBlockSize))) * FirmwareBlockSize;
+                        int BytesToSend = System.Convert.ToInt32((Math.Ceiling((double)(currentaddress - AppStartAddress) / FirmwareBlockSize))) * FirmwareBlockSize;
                         byte[] sendData = new byte[BytesToSend];
                         Array.Copy(fwData, 0, sendData, 0, BytesToSend);
                         return sendData;
