@@ -31,13 +31,15 @@ namespace AltaTix.Device.Test
         public override void SerializeReadParameter(MemoryStream ms)
         {
             ms.Write((byte)TestNumber);
-            ms.Write(CommandNumber);
+            ParameterByteCount = sizeof(byte);
+            ms.Write(ParameterByteCount);
             ms.Write(CommandNumber);
         }
         public override void Serialize(MemoryStream ms)
         {
             ms.Write((byte)TestNumber);
-            ms.Write(CommandNumber);
+            ParameterByteCount = sizeof(byte);
+            ms.Write(ParameterByteCount);
             ms.Write(CommandNumber);
         }
         public override void DeSerialize(MemoryStream ms)
