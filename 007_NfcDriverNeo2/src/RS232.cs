@@ -512,6 +512,8 @@ namespace NfcDriverNeo2
         private bool OpenPortWithTimeout(int timeoutMilliseconds)
         {
             bool isPortOpened = false;
+            bool timedOut = false;
+            object openSync = new object();
             Exception openException = null;
 
             string portName = this._SerialPort.PortName;
@@ -529,7 +531,17 @@ namespace NfcDriverNeo2
                     Debug.WriteLine($"OPEN-PORT {portName}: Acquire port");
                     _LockedSerialPorts[portName] = true;
                     this._SerialPort.Open();
-                    isPortOpened = true;
+                    lock (openSync)
+                    {
+                        if (timedOut)
+                        {
+                            this._SerialPort.Close();
+                        }
+                        else
+                        {
+                            isPortOpened = true;
+                        }
+                    }
                 }
                 catch (Exception ex)
                 {
@@ -547,6 +559,14 @@ namespace NfcDriverNeo2
             bool threadJoined = connectThread.Join(timeoutMilliseconds);
             if (!threadJoined)
             {
+                lock (openSync)
+                {
+                    if (isPortOpened)
+                    {
+                        return true;
+                    }
+                    timedOut = true;
+                }
                 Debug.WriteLine($"OPEN-PORT {portName}: Time-out, port will be released later");
                 return false;
             }
