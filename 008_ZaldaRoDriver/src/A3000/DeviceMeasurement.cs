@@ -56,6 +56,7 @@ namespace ZaldaRo.Driver.A3000
         public DeviceMeasurement()
         {
             _Data = new string[5];
+            for (int i = 0; i < _Data.Length; i++) _Data[i] = "";
             Probe = new List<ProbeData>();
             Relais = new List<RelaisData>();
             DigitalInputs = new List<DigitalInputData>();       
@@ -208,7 +209,7 @@ namespace ZaldaRo.Driver.A3000
             }
 
             public bool HumiAlarm { get { return ((StringHelper.TryParseIntDef(_Data[3], 0) & 1) > 0); } }
-            public Char HumiTrend { get { return "-+=".Contains(_Data[4]) ? _Data[4][0] : ' '; } }
+            public Char HumiTrend { get { return (_Data[4].Length > 0 && "-+=".Contains(_Data[4])) ? _Data[4][0] : ' '; } }
 
             public float Temp { get { return StringHelper.TryParseFloatNaN(_Data[5]); } }
             public string TempUnit { get { return _Data[6].Trim(); } }
@@ -223,7 +224,7 @@ namespace ZaldaRo.Driver.A3000
                 }
             }
             public bool TempAlarm { get { return (StringHelper.TryParseIntDef(_Data[7], 0) > 0); } }
-            public Char TempTrend { get { return "-+=".Contains(_Data[8]) ? _Data[8][0] : ' '; } }
+            public Char TempTrend { get { return (_Data[8].Length > 0 && "-+=".Contains(_Data[8])) ? _Data[8][0] : ' '; } }
 
             public string CalcType { get { return _Data[9].Trim(); } }
             public float Calc { get { return StringHelper.TryParseFloatNaN(_Data[10]); } }
@@ -239,7 +240,7 @@ namespace ZaldaRo.Driver.A3000
                 }
             }
             public bool CalcAlarm { get { return (StringHelper.TryParseIntDef(_Data[12], 0) > 0); } }
-            public Char CalcTrend { get { return "-+=".Contains(_Data[13]) ? _Data[13][0] : ' '; } }
+            public Char CalcTrend { get { return (_Data[13].Length > 0 && "-+=".Contains(_Data[13])) ? _Data[13][0] : ' '; } }
 
             public int ProbeModel { get { return StringHelper.TryParseIntDef(_Data[14], -1); } }
             public string ProbeVersion { get { return _Data[15].Trim(); } }
