@@ -42,7 +42,10 @@ public class HF5LanguageData : IWriteObject
             foreach (var sText in Text_21Chars)
             {
                 sBuffer = string.Format("0;{0:00000};", iAdr);
-                data = sText.Trim().PadRight(21, '\0');
+                var text = sText.Trim();
+                while (encoding.GetByteCount(text) > 21)
+                    text = text.Substring(0, text.Length - 1);
+                data = text.PadRight(text.Length + 21 - encoding.GetByteCount(text), '\0');
                 foreach (var t1 in encoding.GetBytes(data))
                     sBuffer = string.Format("{0}{1:000};", sBuffer, t1);
                 result.Add(sBuffer);
@@ -54,7 +57,10 @@ public class HF5LanguageData : IWriteObject
             foreach (var sText in Text_10Char)
             {
                 sBuffer = string.Format("0;{0:00000};", iAdr);
-                data = sText.Trim().PadRight(10, '\0');
+                var text = sText.Trim();
+                while (encoding.GetByteCount(text) > 10)
+                    text = text.Substring(0, text.Length - 1);
+                data = text.PadRight(text.Length + 10 - encoding.GetByteCount(text), '\0');
                 foreach (var t2 in encoding.GetBytes(data))
                     sBuffer = string.Format("{0}{1:000};", sBuffer, t2);
                 result.Add(sBuffer);
