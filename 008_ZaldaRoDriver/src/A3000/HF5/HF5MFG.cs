@@ -145,7 +145,7 @@ public class HF5MFG : IReadObject, IWriteObject
         {
             var linecount = (int)Math.Ceiling((float)LENGTH / LINELENGTH);
             var commands = new string[linecount];
-            for (var ind = 0; ind < linecount - 1; ind++)
+            for (var ind = 0; ind < linecount; ind++)
                 commands[ind] = "EWR";
             return commands;
         }
@@ -157,7 +157,7 @@ public class HF5MFG : IReadObject, IWriteObject
         {
             ERDSerializer.PutData(this, _Data);
             var data = new string[(int)Math.Ceiling((float)LENGTH / LINELENGTH)];
-            for (var ind = 0; ind < data.Length - 1; ind++)
+            for (var ind = 0; ind < data.Length; ind++)
             {
                 var sBuffer = string.Format("0;{0:0000};", START + (ind * LINELENGTH));
                 for (var ind1 = 0; ind1 < LINELENGTH; ind1++)
