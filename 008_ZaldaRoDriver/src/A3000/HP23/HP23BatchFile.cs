@@ -52,8 +52,8 @@ namespace ZaldaRo.Driver.A3000.HP23
          for (int i = 0; i < stringData.Length / 16; i++)
          {
             DateTime ts = GetTime(stringData, i*16);
-            float humi = GetValue(stringData, i*16 + 2);
-            float temp = GetValue(stringData, i*16 + 4);
+            float humi = GetValue(stringData, i*16 + 8);
+            float temp = GetValue(stringData, i*16 + 12);
 
             Entries.Add(new LogEntry{Timestamp = ts, Humi = humi, Temp = temp});
          }
@@ -61,22 +61,22 @@ namespace ZaldaRo.Driver.A3000.HP23
 
       private static DateTime GetTime(string stringData, int index)
       {
-         string data = stringData.Substring(index, 4);
+         string data = stringData.Substring(index, 8);
          Int32 raw = BitConverter.ToInt32(new byte[]{
-               Convert.ToByte(data.Substring(0,1),16),
-               Convert.ToByte(data.Substring(1,1),16),
-               Convert.ToByte(data.Substring(2,1),16),
-               Convert.ToByte(data.Substring(3,1),16)
+               Convert.ToByte(data.Substring(0,2),16),
+               Convert.ToByte(data.Substring(2,2),16),
+               Convert.ToByte(data.Substring(4,2),16),
+               Convert.ToByte(data.Substring(6,2),16)
             },0);
          return ERDDateTimeUInt32_2000.BASE_TIME.AddSeconds(raw);
       }
 
       private static float GetValue(string stringData, int index)
       {
-         string data = stringData.Substring(index, 2);
+         string data = stringData.Substring(index, 4);
          Int16 raw = BitConverter.ToInt16(new byte[]{
-               Convert.ToByte(data.Substring(0,1),16),
-               Convert.ToByte(data.Substring(1,1),16)
+               Convert.ToByte(data.Substring(0,2),16),
+               Convert.ToByte(data.Substring(2,2),16)
             },0);
 
          if (raw == -32766) return Single.NaN;
