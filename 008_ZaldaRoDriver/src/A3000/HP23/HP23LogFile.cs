@@ -88,6 +88,7 @@ namespace ZaldaRo.Driver.A3000.HP23
                 if (data0[start] == -32767)
                 {
                     // TimeStamp
+                    if (start < 2) { break; }
                     bytesBas = BitConverter.GetBytes(data0[start - 2]);
                     Array.Copy(bytesBas, 0, bytes32, 0, 2);
                     bytesBas = BitConverter.GetBytes(data0[start - 1]);
