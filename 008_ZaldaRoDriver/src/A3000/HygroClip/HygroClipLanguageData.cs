@@ -67,7 +67,7 @@ namespace ZaldaRo.Driver.A3000.HygroClip
             get
             {
                 List<string> strings = new List<string>();
-                Encoding windows1252 = Encoding.UTF8;
+                Encoding windows1252 = Encoding.GetEncoding(1252);
 
                 string st;
                 string st2;
