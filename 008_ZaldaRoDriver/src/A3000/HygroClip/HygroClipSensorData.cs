@@ -340,8 +340,8 @@ namespace ZaldaRo.Driver.A3000.HygroClip
             u11 = TKByteToFloat(_Data[0x50F - 0x100 + 12 + 11 * (l10 + 1) + l00 + 1]);
 
             // Berechne Interpolationsfaktoren
-            xu = (h1 % 10) / 10f;
-            zr1 = (temp % 10) / 10f;
+            xu = (h1 - l00 * 10f) / 10f;
+            zr1 = (temp + 100f - l10 * 10f) / 10f;
             if (zr1 < 0)
             {
                 zr1++;
@@ -1285,7 +1285,7 @@ namespace ZaldaRo.Driver.A3000.HygroClip
                             for (int j = 0; j < LINELENGTH; j++)
                             {
                                 int pos = DEFAULT_OFFSET + i * LINELENGTH + j;
-                                if (pos >= _Data.Length)
+                                if (pos >= _Data.Length || pos >= DEFAULT_OFFSET + DEFAULT_LENGTH)
                                 {
                                     break;
                                 }
@@ -1304,7 +1304,7 @@ namespace ZaldaRo.Driver.A3000.HygroClip
                             for (int j = 0; j < LINELENGTH; j++)
                             {
                                 int pos = OHNE_ERFASSTE1_OFFSET + i * LINELENGTH + j;
-                                if (pos >= _Data.Length)
+                                if (pos >= _Data.Length || pos >= OHNE_ERFASSTE1_OFFSET + OHNE_ERFASSTE1_LENGTH)
                                 {
                                     break;
                                 }
