@@ -82,7 +82,7 @@ namespace ZaldaRo.Driver.A3000.PF4
             {
                 int tCount = (int)Math.Ceiling((double)LENGTH / (double)LINELENGTH);
                 string[] cmds = new string[tCount];
-                for (int i = 0; i < (tCount - 1); i++)
+                for (int i = 0; i < tCount; i++)
                 {
                     cmds[i] = "EWR";
                 }
@@ -98,7 +98,7 @@ namespace ZaldaRo.Driver.A3000.PF4
 
                 int tCount = (int)Math.Ceiling((double)LENGTH / (double)LINELENGTH);
                 string[] data = new string[tCount];
-                for (int i = 0; i < (tCount - 1); i++)
+                for (int i = 0; i < tCount; i++)
                 {
                     string tLine = string.Format("0;{0:0000};", START + i * LINELENGTH);
                     for (int j = 0; j < LINELENGTH; j++)
@@ -217,7 +217,7 @@ namespace ZaldaRo.Driver.A3000.PF4
             {
                 int tCount = (int)Math.Ceiling((double)LENGTH / (double)LINELENGTH);
                 string[] cmds = new string[tCount];
-                for (int i = 0; i < (tCount - 1); i++)
+                for (int i = 0; i < tCount; i++)
                 {
                     cmds[i] = "EWR";
                 }
@@ -233,7 +233,7 @@ namespace ZaldaRo.Driver.A3000.PF4
 
                 int tCount = (int)Math.Ceiling((double)LENGTH / (double)LINELENGTH);
                 string[] data = new string[tCount];
-                for (int i = 0; i < (tCount - 1); i++)
+                for (int i = 0; i < tCount; i++)
                 {
                     string tLine = string.Format("0;{0:0000};", START + i* LINELENGTH);
                     for (int j = 0; j < LINELENGTH; j++)
@@ -649,7 +649,7 @@ namespace ZaldaRo.Driver.A3000.PF4
             {
                 int tCount = (int)Math.Ceiling((double)LENGTH / (double)LINELENGTH);
                 string[] cmds = new string[tCount];
-                for (int i = 0; i < (tCount-1); i++)
+                for (int i = 0; i < tCount; i++)
                 {
                     cmds[i] = "EWR";
                 }
@@ -665,7 +665,7 @@ namespace ZaldaRo.Driver.A3000.PF4
 
                 int tCount = (int)Math.Ceiling((double)LENGTH / (double)LINELENGTH);
                 string[] data = new string[tCount];
-                for (int i = 0; i < (tCount - 1); i++)
+                for (int i = 0; i < tCount; i++)
                 {
                     string tLine = string.Format("0;{0:0000};", START + i * LINELENGTH);
                     for (int j = 0; j < LINELENGTH; j++)
@@ -732,8 +732,14 @@ namespace ZaldaRo.Driver.A3000.PF4
                 foreach (string tText in Text_21Chars)
                 {
                     tLine = string.Format("0;{0:00000};", addr);
-                    string tFText = tText.Trim().PadRight(21, '\0');
-                    foreach (byte b in tEncoding.GetBytes(tFText))
+                    string tFText = tText.Trim();
+                    while (tEncoding.GetByteCount(tFText) > 21)
+                    {
+                        tFText = tFText.Substring(0, tFText.Length - 1);
+                    }
+                    byte[] tBytes = new byte[21];
+                    tEncoding.GetBytes(tFText, 0, tFText.Length, tBytes, 0);
+                    foreach (byte b in tBytes)
                     {
                         tLine = string.Format("{0}{1:000};", tLine, b);
                     }
@@ -744,8 +750,14 @@ namespace ZaldaRo.Driver.A3000.PF4
                 foreach (string tText in Text_10Char)
                 {
                     tLine = string.Format("0;{0:00000};", addr);
-                    string tFText = tText.Trim().PadRight(10, '\0');
-                    foreach (byte b in tEncoding.GetBytes(tFText))
+                    string tFText = tText.Trim();
+                    while (tEncoding.GetByteCount(tFText) > 10)
+                    {
+                        tFText = tFText.Substring(0, tFText.Length - 1);
+                    }
+                    byte[] tBytes = new byte[10];
+                    tEncoding.GetBytes(tFText, 0, tFText.Length, tBytes, 0);
+                    foreach (byte b in tBytes)
                     {
                         tLine = string.Format("{0}{1:000};", tLine, b);
                     }
