@@ -125,7 +125,7 @@ namespace ZaldaRo.Driver.Attributes
     public class ERDDateTimeUInt16_2000_MIN : ERDAttribute
     {
         public ERDDateTimeUInt16_2000_MIN(int address)
-            : base(address, 4)
+            : base(address, 2)
         { }
 
         public static readonly DateTime BASE_TIME = new DateTime(2000, 1, 1);
