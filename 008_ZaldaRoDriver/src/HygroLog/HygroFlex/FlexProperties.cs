@@ -211,6 +211,7 @@ namespace ZaldaRo.Driver.HygroLog.HygroFlex
 
             FlexProbeSettings settings = ProbeSettings[0];
             _Data1[78] = (byte)settings.Type;
+            _Data1[79] = (byte)settings.Unit;
             tmpData = BitConverter.GetBytes(settings.LowRange);
             Array.Copy(tmpData, 0, _Data1, 80, tmpData.Length);
             tmpData = BitConverter.GetBytes(settings.HighRange);
@@ -237,6 +238,7 @@ namespace ZaldaRo.Driver.HygroLog.HygroFlex
 
             settings = ProbeSettings[1];
             _Data1[110] = (byte)settings.Type;
+            _Data1[111] = (byte)settings.Unit;
             tmpData = BitConverter.GetBytes(settings.LowRange);
             Array.Copy(tmpData, 0, _Data1, 112, tmpData.Length);
             tmpData = BitConverter.GetBytes(settings.HighRange);
@@ -263,6 +265,7 @@ namespace ZaldaRo.Driver.HygroLog.HygroFlex
 
             settings = ProbeSettings[2];
             _Data1[142] = (byte)settings.Type;
+            _Data1[143] = (byte)settings.Unit;
             tmpData = BitConverter.GetBytes(settings.LowRange);
             Array.Copy(tmpData, 0, _Data1, 144, tmpData.Length);
             tmpData = BitConverter.GetBytes(settings.HighRange);
@@ -289,6 +292,7 @@ namespace ZaldaRo.Driver.HygroLog.HygroFlex
 
             settings = ProbeSettings[3];
             _Data1[174] = (byte)settings.Type;
+            _Data1[175] = (byte)settings.Unit;
             tmpData = BitConverter.GetBytes(settings.LowRange);
             Array.Copy(tmpData, 0, _Data1, 176, tmpData.Length);
             tmpData = BitConverter.GetBytes(settings.HighRange);
