@@ -238,6 +238,7 @@ namespace WinUsbFtdi
         //Open communication port threadsafe
         public void Open()
         {
+            _CloseTimer.Change(Timeout.Infinite, Timeout.Infinite); // Port is in use again, drop any pending delayed close
             if (_PortLocationID == null && _PortSerial == null)
             {
                 throw new PortException(ErrorCode.PortError, "USB: Port not defined");
@@ -264,8 +265,6 @@ namespace WinUsbFtdi
 
                 SetConfig(Settings);
             }
-
-            _CloseTimer.Change(-1, -1);
         }
         private int OpenPort()
         {
@@ -339,6 +338,18 @@ namespace WinUsbFtdi
                 if (param == "e")
                 {
                     parity = FT_PARITY_EVEN;
+                }
+                if (param == "o")
+                {
+                    parity = FT_PARITY_ODD;
+                }
+                if (param == "m")
+                {
+                    parity = FT_PARITY_MARK;
+                }
+                if (param == "s")
+                {
+                    parity = FT_PARITY_SPACE;
                 }
                 if (param == "7")
                 {
