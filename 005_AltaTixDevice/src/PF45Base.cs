@@ -72,6 +72,10 @@ namespace AltaTix.Device
         {
             string result = "NoChange";
             var readAdapter = GetProperty<IReadable>("Properties");
+            if (readAdapter.LastRead == default)
+            {
+                await ReadAsync(readAdapter);
+            }
             IxlaVia.PF5.DeviceProperties properties = (IxlaVia.PF5.DeviceProperties)readAdapter.ReadObject!;
 
             if (properties.SwitchLockState == false && status == true)
