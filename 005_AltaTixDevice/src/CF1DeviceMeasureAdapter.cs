@@ -37,7 +37,6 @@ public class CF1DeviceMeasureAdapter<T> : MeasureDataBase where T : CF1MeasureDa
     private void ConvertMeasureData()
     {
         Serial = 0;
-        _Sensor.SensorName = "HF1";
         _Sensor.Serial = Serial;
 
         MeasureValues.Clear();
