@@ -113,7 +113,8 @@ public class HG2Properties : PropertyBase
     private float ParseFloat(string data)
     {
         float result = float.NaN;
-        float.TryParse(data, NumberStyles.Float, CultureInfo.InvariantCulture, out result);
+        if (!float.TryParse(data, NumberStyles.Float, CultureInfo.InvariantCulture, out result))
+            result = float.NaN;
         return result;
     }
     private bool ParseBool(string data)
