@@ -147,6 +147,7 @@ public class AsciiFamilyTests : IDisposable
         var fresh = Fresh("PF5");
         Assert.True(await fresh.GetSwitchLockAsync());
         Assert.Equal("OK", await fresh.SetSwitchLockAsync(false, "1234"));
+        Assert.Equal("OK", await Fresh("PF5").SetSwitchLockAsync(true, "5678"));
         Assert.Equal("OK", await device.ReadAsync(properties));
         Assert.Equal("DUCT 2", ((IxlaVia.PF5.DeviceProperties)properties.ReadObject).Description);
 
@@ -270,10 +271,11 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", await device.ReadAsync(properties));
         ((HL20MultiProperties)properties).Description = "STORE 1";
         ((HL20MultiProperties)properties).Alarm1Hi = 70;
+        ((HL20MultiProperties)properties).FixValue1 = 12.5f;
         Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
         var reread = new HL20MultiProperties();
         Assert.Equal("OK", await device.ReadAsync(reread));
-        Assert.Equal(("STORE 1", 70f), (reread.Description, reread.Alarm1Hi));
+        Assert.Equal(("STORE 1", 70f, 12.5f), (reread.Description, reread.Alarm1Hi, reread.FixValue1));
 
         var logging = device.GetProperty<IDataLogging>("Logging");
         logging.Driver = device;

@@ -226,6 +226,9 @@ public class NfcTests : IDisposable
         await humi.AdjustAsync();
         Assert.Equal(60f, _Reader.Device.Sensor.Values[1]);
         await humi.AcquireAsync(70f, 60f);
+        await humi.AcquireAsync(80f, 75f);
+        await humi.DeleteAcquiredAsync(0);
+        Assert.Equal(80f, humi.Acquired.Single().Reference);
         await humi.DeleteAcquiredAsync(5);
         Assert.Single(_Reader.Device.Sensor.Adjust[1].Acquired);
         await humi.DeleteAcquiredAsync(0);

@@ -142,6 +142,8 @@ public class RmsTests : IDisposable
         Assert.Equal([0x08000000, 0x08000100], _Device.Flash.Keys);
         Assert.Equal(Enumerable.Range(0, 16).Select(i => (byte)i), _Device.Flash[0x08000000][..16]);
         Assert.Equal([1, 2, 2], progress);
+        Assert.Equal("OK", await device.UpdateFirmware(System.Text.Encoding.UTF8.GetBytes(":020000040800F2\r\n:0101000055A9\r\n:00000001FF\r\n")));
+        Assert.Equal(0x55, _Device.Flash[0x08000100][0]);
     }
 
     [Fact]

@@ -28,6 +28,10 @@ public class SimulatorTests : IClassFixture<SimulatorFixture>
         Assert.Equal(["011", "022"], props[8..10]);
         Assert.Equal("erd 011;022;044;}\r", _Sim.Send("ERD 0;060;003;")[4..]);
         Assert.Contains("erd 033;", _Sim.Send("ERD 0;010;001;"));
+        Assert.EndsWith("ewr OK}\r", _Sim.Send("EWR 0;1282;002;"));
+        Assert.EndsWith("ewr OK}\r", _Sim.Send("EWR 0;0880;001;002;"));
+        Assert.Equal("erd 000;000;001;002;}\r", _Sim.Send("ERD 0;878;")[4..]);
+        Assert.EndsWith("ewr ERR}\r", _Sim.Send("EWR 0;3000;001;"));
         Assert.True(_Sim.Sim.Running);
     }
 
