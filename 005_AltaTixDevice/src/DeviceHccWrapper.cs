@@ -16,8 +16,7 @@ namespace AltaTix.Device
         {
             get
             {
-                T VARIABLE = _IxlaViaObject;
-                return VARIABLE.WritePartsCount;
+                return _IxlaViaObject.WritePartsCount;
             }
         }
 
@@ -25,8 +24,7 @@ namespace AltaTix.Device
         {
             get
             {
-                T VARIABLE = _IxlaViaObject;
-                return VARIABLE.ReadPartsCount;
+                return _IxlaViaObject.ReadPartsCount;
             }
         }
 
@@ -60,8 +58,7 @@ namespace AltaTix.Device
 
         public override void SetReadPart(int index)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetReadPart(index);
+            _IxlaViaObject.SetReadPart(index);
         }
 
         public override void SerializeReadParameter(MemoryStream data)
@@ -69,26 +66,22 @@ namespace AltaTix.Device
             StreamExtensions.Write(data, GetProbeId());
             StreamExtensions.Write(data, ';');
 
-            T VARIABLE = _IxlaViaObject;
-            data.Write(VARIABLE.ReadCommand);
+            data.Write(_IxlaViaObject.ReadCommand);
 
             StreamExtensions.Write(data, ' ');
 
             // serialize command data 
-            VARIABLE = _IxlaViaObject;
-            VARIABLE.SerializeReadParameter(data);
+            _IxlaViaObject.SerializeReadParameter(data);
         }
 
         public override void SetWritePart(int index)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetWritePart(index);
+            _IxlaViaObject.SetWritePart(index);
         }
 
         public override void DeSerialize(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.DeSerialize(data);
+            _IxlaViaObject.DeSerialize(data);
         }
 
         public override void Serialize(MemoryStream data)
@@ -96,13 +89,11 @@ namespace AltaTix.Device
             StreamExtensions.Write(data, GetProbeId());
             StreamExtensions.Write(data, ';');
 
-            T VARIABLE = _IxlaViaObject;
-            data.Write(VARIABLE.WriteCommand);
+            data.Write(_IxlaViaObject.WriteCommand);
 
             StreamExtensions.Write(data, ' ');
 
-            VARIABLE = _IxlaViaObject;
-            VARIABLE.Serialize(data);
+            _IxlaViaObject.Serialize(data);
         }
     }
 
@@ -116,8 +107,7 @@ namespace AltaTix.Device
         {
             get
             {
-                T VARIABLE = _IxlaViaObject;
-                return VARIABLE.ReadPartsCount;
+                return _IxlaViaObject.ReadPartsCount;
             }
         }
 
@@ -145,8 +135,7 @@ namespace AltaTix.Device
 
         public override void SetReadPart(int index)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetReadPart(index);
+            _IxlaViaObject.SetReadPart(index);
         }
 
         public override void SerializeReadParameter(MemoryStream data)
@@ -154,20 +143,17 @@ namespace AltaTix.Device
             StreamExtensions.Write(data, GetProbeId());
             StreamExtensions.Write(data, ';');
 
-            T VARIABLE = _IxlaViaObject;
-            data.Write(VARIABLE.ReadCommand);
+            data.Write(_IxlaViaObject.ReadCommand);
 
             StreamExtensions.Write(data, ' ');
 
             // serialize command data 
-            VARIABLE = _IxlaViaObject;
-            VARIABLE.SerializeReadParameter(data);
+            _IxlaViaObject.SerializeReadParameter(data);
         }
 
         public override void DeSerialize(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.DeSerialize(data);
+            _IxlaViaObject.DeSerialize(data);
         }
     }
 
@@ -181,8 +167,7 @@ namespace AltaTix.Device
         {
             get
             {
-                T VARIABLE = _IxlaViaObject;
-                return VARIABLE.WritePartsCount;
+                return _IxlaViaObject.WritePartsCount;
             }
         }
 
@@ -215,8 +200,7 @@ namespace AltaTix.Device
 
         public override void SetWritePart(int index)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetWritePart(index);
+            _IxlaViaObject.SetWritePart(index);
         }
 
         public override void Serialize(MemoryStream data)
@@ -224,13 +208,11 @@ namespace AltaTix.Device
             StreamExtensions.Write(data, GetProbeId());
             StreamExtensions.Write(data, ';');
 
-            T VARIABLE = _IxlaViaObject;
-            data.Write(VARIABLE.WriteCommand);
+            data.Write(_IxlaViaObject.WriteCommand);
 
             StreamExtensions.Write(data, ' ');
 
-            VARIABLE = _IxlaViaObject;
-            VARIABLE.Serialize(data);
+            _IxlaViaObject.Serialize(data);
         }
     }
 }

@@ -20,8 +20,7 @@ namespace AltaTix.Device
         {
             get
             {
-                T VARIABLE = _IxlaViaObject;
-                return VARIABLE.WritePartsCount;
+                return _IxlaViaObject.WritePartsCount;
             }
         }
 
@@ -39,59 +38,50 @@ namespace AltaTix.Device
 
         public override int GetTimeoutOffset()
         {
-            T VARIABLE = _IxlaViaObject;
-            return VARIABLE.GetTimeoutOffset();
+            return _IxlaViaObject.GetTimeoutOffset();
         }
 
         private void InitReadCommands()
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.InitReadCommands(220);
-            _ReadPartCount = VARIABLE.ReadPartsCount;
+            _IxlaViaObject.InitReadCommands(220);
+            _ReadPartCount = _IxlaViaObject.ReadPartsCount;
         }
 
         public override void SetReadPart(int index)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetReadPart(index);
+            _IxlaViaObject.SetReadPart(index);
         }
 
         public override void SerializeReadParameter(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            byte[] COMMAND_ARRAY = VARIABLE.ReadCommand;
+            byte[] commandArray = _IxlaViaObject.ReadCommand;
 
-            MemoryStream PAYLOAD = new();
-            VARIABLE = _IxlaViaObject;
-            VARIABLE.SerializeReadParameter(PAYLOAD);
+            MemoryStream payload = new();
+            _IxlaViaObject.SerializeReadParameter(payload);
 
-            _Protocol.GetProtocollStream(COMMAND_ARRAY, PAYLOAD).WriteTo(data);
+            _Protocol.GetProtocollStream(commandArray, payload).WriteTo(data);
         }
 
         public override void SetWritePart(int index)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetWritePart(index);
+            _IxlaViaObject.SetWritePart(index);
         }
 
         public override void DeSerialize(MemoryStream data)
         {
-            MemoryStream PAYLOAD = _Protocol.GetPayload(data);
+            MemoryStream payload = _Protocol.GetPayload(data);
 
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.DeSerialize(PAYLOAD);
+            _IxlaViaObject.DeSerialize(payload);
         }
 
         public override void Serialize(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            byte[] COMMAND_ARRAY = VARIABLE.WriteCommand;
+            byte[] commandArray = _IxlaViaObject.WriteCommand;
 
-            MemoryStream PAYLOAD = new();
-            VARIABLE = _IxlaViaObject;
-            VARIABLE.Serialize(PAYLOAD);
+            MemoryStream payload = new();
+            _IxlaViaObject.Serialize(payload);
 
-            _Protocol.GetProtocollStream(COMMAND_ARRAY, PAYLOAD).WriteTo(data);
+            _Protocol.GetProtocollStream(commandArray, payload).WriteTo(data);
         }
     }
 
@@ -113,27 +103,24 @@ namespace AltaTix.Device
 
         private void InitReadCommands()
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.InitReadCommands(220);
+            _IxlaViaObject.InitReadCommands(220);
         }
 
         public override void SerializeReadParameter(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            byte[] COMMAND_ARRAY = VARIABLE.ReadCommand;
+            byte[] commandArray = _IxlaViaObject.ReadCommand;
 
-            MemoryStream PAYLOAD = new();
-            VARIABLE.SerializeReadParameter(PAYLOAD);
+            MemoryStream payload = new();
+            _IxlaViaObject.SerializeReadParameter(payload);
 
-            _Protocol.GetProtocollStream(COMMAND_ARRAY, PAYLOAD).WriteTo(data);
+            _Protocol.GetProtocollStream(commandArray, payload).WriteTo(data);
         }
 
         public override void DeSerialize(MemoryStream data)
         {
-            MemoryStream PAYLOAD = _Protocol.GetPayload(data);
+            MemoryStream payload = _Protocol.GetPayload(data);
 
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.DeSerialize(PAYLOAD);
+            _IxlaViaObject.DeSerialize(payload);
         }
     }
 }

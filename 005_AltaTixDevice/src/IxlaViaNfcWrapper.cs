@@ -43,10 +43,9 @@ namespace AltaTix.Device
 
         private void InitReadCommands()
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.InitReadCommands(220);
+            _IxlaViaObject.InitReadCommands(220);
 
-            _ReadPartCount = VARIABLE.ReadCommands.Count;
+            _ReadPartCount = _IxlaViaObject.ReadCommands.Count;
         }
 
         public override void SetReadPart(int index)
@@ -60,8 +59,7 @@ namespace AltaTix.Device
 
         public override void SerializeReadParameter(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            string readCommand = VARIABLE.ReadCommands[_ReadPartIndex];
+            string readCommand = _IxlaViaObject.ReadCommands[_ReadPartIndex];
 
             byte[] commandArray = Encoding.UTF8.GetBytes(readCommand);
 
@@ -73,8 +71,7 @@ namespace AltaTix.Device
             _WritePartIndex = index;
             if (index == 0)
             {
-                T VARIABLE = _IxlaViaObject;
-                _WriteData = VARIABLE.GetData();
+                _WriteData = _IxlaViaObject.GetData();
                 _WritePartCount = _WriteData.Length;
 
             }
@@ -82,18 +79,16 @@ namespace AltaTix.Device
 
         public override void DeSerialize(MemoryStream data)
         {
-            MemoryStream PAYLOAD = _Protocol.GetPayload(data);
+            MemoryStream payload = _Protocol.GetPayload(data);
 
-            string rawData = Encoding.UTF8.GetString(PAYLOAD.ToArray());
+            string rawData = Encoding.UTF8.GetString(payload.ToArray());
 
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetData(ref rawData, _ReadPartIndex);
+            _IxlaViaObject.SetData(ref rawData, _ReadPartIndex);
         }
 
         public override void Serialize(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            string writeCommand = VARIABLE.WriteCommand[_WritePartIndex];
+            string writeCommand = _IxlaViaObject.WriteCommand[_WritePartIndex];
             string writeData = _WriteData[_WritePartIndex];
 
             byte[] commandArray = Encoding.UTF8.GetBytes(writeCommand);
@@ -116,8 +111,7 @@ namespace AltaTix.Device
         {
             get
             {
-                T VARIABLE = _IxlaViaObject;
-                return VARIABLE.WritePartsCount;
+                return _IxlaViaObject.WritePartsCount;
             }
         }
 
@@ -131,26 +125,22 @@ namespace AltaTix.Device
 
         public override int GetTimeoutOffset()
         {
-            T VARIABLE = _IxlaViaObject;
-            return VARIABLE.GetTimeoutOffset();
+            return _IxlaViaObject.GetTimeoutOffset();
         }
 
         public override void SetWritePart(int index)
         {
-            T VARIABLE = _IxlaViaObject;
-            VARIABLE.SetWritePart(index);
+            _IxlaViaObject.SetWritePart(index);
         }
 
         public override void Serialize(MemoryStream data)
         {
-            T VARIABLE = _IxlaViaObject;
-            byte[] COMMAND_ARRAY = VARIABLE.WriteCommand;
+            byte[] commandArray = _IxlaViaObject.WriteCommand;
 
-            MemoryStream PAYLOAD = new();
-            VARIABLE = _IxlaViaObject;
-            VARIABLE.Serialize(PAYLOAD);
+            MemoryStream payload = new();
+            _IxlaViaObject.Serialize(payload);
 
-            _Protocol.GetProtocollStream(COMMAND_ARRAY, PAYLOAD).WriteTo(data);
+            _Protocol.GetProtocollStream(commandArray, payload).WriteTo(data);
         }
     }
 }
