@@ -206,7 +206,7 @@ namespace AltaTix.Device.Protocol
         private void CheckCrc(MemoryStream portData)
         {
             var actCrcPosition = _HeaderLength + _PayloadLength;
-            //Ticket #755 Additional buffer is no error
+            //Additional buffer is no error
             if (actCrcPosition <= portData.Length - 4)
             {
                 portData.Position = actCrcPosition;
@@ -217,7 +217,7 @@ namespace AltaTix.Device.Protocol
             }
             else
             {
-                //Ticket #1130: Check response payload length with RIS 2 protocol
+                //Check response payload length with RIS 2 protocol
                 throw new ProtocolException(203, $"NFC: Response payload length Error");
             }
         }
