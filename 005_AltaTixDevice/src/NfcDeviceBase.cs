@@ -1,5 +1,6 @@
 using AltaTix.Device.Protocol;
 using AltaTix.Interfaces.Classes;
+using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 
 namespace AltaTix.Device
@@ -151,7 +152,7 @@ namespace AltaTix.Device
                     Lock.ReleaseResource(resource);
                 }
             }
-            return $"Error {1}: Resource {PortDriver.Address} not available";
+            return $"Error {(int)ErrorCode.ResourceLocked}: Resource {PortDriver.Address} not available";
         }
 
         private async Task<bool> InitFirmwareUpdateAsync()

@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Threading.Tasks;
 using AltaTix.Interfaces.Classes;
+using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 
 namespace AltaTix.Device.Protocol
@@ -144,25 +145,25 @@ namespace AltaTix.Device.Protocol
             CheckCrc(portData);
 
             if (header != 2)
-                throw new ProtocolException(200, $"NFC: Wrong response header type: {header}");
+                throw new ProtocolException((int)ErrorCode.HeaderTypeError, $"NFC: Wrong response header type: {header}");
 
             if (commandId != _CommandNumber)
-                throw new ProtocolException(202, $"NFC: Wrong response command number: {commandId}");
+                throw new ProtocolException((int)ErrorCode.CommandNumberError, $"NFC: Wrong response command number: {commandId}");
 
             if (_CommandState.Bit(1))
-                throw new ProtocolException(203, $"NFC: Request CRC Error");
+                throw new ProtocolException((int)ErrorCode.CrcError, $"NFC: Request CRC Error");
 
             if (_CommandState.Bit(2))
-                throw new ProtocolException(204, $"NFC: Command not supported");
+                throw new ProtocolException((int)ErrorCode.CommandError, $"NFC: Command not supported");
 
             if (_CommandState.Bit(4))
-                throw new ProtocolException(205, $"NFC: Command version not supported");
+                throw new ProtocolException((int)ErrorCode.CommandVersionError, $"NFC: Command version not supported");
 
             if (_CommandState.Bit(8))
-                throw new ProtocolException(206, $"NFC: Write protected Error");
+                throw new ProtocolException((int)ErrorCode.WriteProtectedError, $"NFC: Write protected Error");
 
             if (_CommandState > 0)
-                throw new ProtocolException(204, $"NFC: Command State Error {_CommandState}");
+                throw new ProtocolException((int)ErrorCode.CommandError, $"NFC: Command State Error {_CommandState}");
 
             portData.Position = _HeaderLength;
             return portData;
@@ -213,12 +214,12 @@ namespace AltaTix.Device.Protocol
                 var receiveCrc = portData.ReadUInt();
                 var calculateCrc = CalculateCrc(portData, actCrcPosition);
                 if (calculateCrc != receiveCrc)
-                    throw new ProtocolException(203, $"NFC: Response CRC Error");
+                    throw new ProtocolException((int)ErrorCode.CrcError, $"NFC: Response CRC Error");
             }
             else
             {
                 //Check response payload length with RIS 2 protocol
-                throw new ProtocolException(203, $"NFC: Response payload length Error");
+                throw new ProtocolException((int)ErrorCode.CrcError, $"NFC: Response payload length Error");
             }
         }
 

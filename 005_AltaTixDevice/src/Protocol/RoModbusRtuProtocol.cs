@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Threading.Tasks;
 using AltaTix.Interfaces.Classes;
+using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 
 namespace AltaTix.Device.Protocol
@@ -138,7 +139,7 @@ namespace AltaTix.Device.Protocol
             if (portData.Length < 4) /// 4 Bytes for RTU Address, command and short payload length
             {
                 string errMsg = $"Modbus: Response length to short {portData.Length}";
-                throw new ProtocolException(304, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_MESSAGE_LEN, errMsg);
             }
             var address = portData.ReadBYTE();
             var command = portData.ReadBYTE();
@@ -146,13 +147,13 @@ namespace AltaTix.Device.Protocol
             if (address != this.Address && this.Address > 0)
             {
                 string errMsg = $"Modbus: Wrong response address {address}";
-                throw new ProtocolException(305, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_RESPONSE_ADDRESS, errMsg);
             }
 
             if (command != this.ModbusCommand)
             {
                 var errMsg = $"Modbus: Wrong response function code {command}";
-                throw new ProtocolException(303, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_RESPONSE_FUNCTION_CODE, errMsg);
             }
             return payloadLength;
         }
@@ -161,19 +162,19 @@ namespace AltaTix.Device.Protocol
         {
             if (status == 1)
             {
-                throw new ProtocolException(311, "Modbus: Command not supported");
+                throw new ProtocolException((int)ErrorCode.CommandUnknown, "Modbus: Command not supported");
             }
             else if (status == 2) // RMS can't write parameter
             {
-                throw new ProtocolException(310, "Modbus: Parameter error");
+                throw new ProtocolException((int)ErrorCode.ParameterError, "Modbus: Parameter error");
             }
             else if (status == 3)
             {
-                throw new ProtocolException(309, "Modbus: Write protected");
+                throw new ProtocolException((int)ErrorCode.WriteProtected, "Modbus: Write protected");
             }
             else if (status == 4) // RMS paired, no parameter writable
             {
-                throw new ProtocolException(308, "Modbus: RMS paired");
+                throw new ProtocolException((int)ErrorCode.WriteProtectedPaired, "Modbus: RMS paired");
             }
         }
 
@@ -190,7 +191,7 @@ namespace AltaTix.Device.Protocol
             if (workValue != (byte)this._TxCommand)
             {
                 var errMsg = $"Modbus: Wrong Response command {workValue}";
-                throw new ProtocolException(307, errMsg);
+                throw new ProtocolException((int)ErrorCode.Wrong_Respone_Command, errMsg);
             }
 
             this.CheckCrc(header, payload);
@@ -207,7 +208,7 @@ namespace AltaTix.Device.Protocol
 
             if (calcCrc != readCrc)
             {
-                throw new ProtocolException(306, "Modbus: Crc error");
+                throw new ProtocolException((int)ErrorCode.WRONG_CRC, "Modbus: Crc error");
             }
         }
     }

@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Threading.Tasks;
 using AltaTix.Interfaces.Classes;
+using AltaTix.Interfaces.Enums;
 using AltaTix.Interfaces.Interface;
 
 namespace AltaTix.Device.Protocol
@@ -140,7 +141,7 @@ namespace AltaTix.Device.Protocol
             if (portData.Length < 11)
             {
                 var errMsg = $"Modbus: Response length to short {portData.Length}";
-                throw new ProtocolException(304, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_MESSAGE_LEN, errMsg);
             }
 
             var transactionId = portData.ReadModbusWord();
@@ -155,31 +156,31 @@ namespace AltaTix.Device.Protocol
             if (transactionId != this._TransactionId)
             {
                 var errMsg = $"Modbus: Wrong transaction id {transactionId}";
-                throw new ProtocolException(300, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_TRANSACTION_ID, errMsg);
             }
 
             if (protocolId != PROTOCOL_ID)
             {
                 var errMsg = $"Modbus: Wrong protocol id {protocolId}";
-                throw new ProtocolException(301, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_PROTOCOL_ID, errMsg);
             }
 
             if (address != this.Address && this.Address > 0)
             {
                 var errMsg = $"Modbus: Wrong response address {address}";
-                throw new ProtocolException(305, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_RESPONSE_ADDRESS, errMsg);
             }
 
             if (command != this.ModbusCommand)
             {
                 var errMsg = $"Modbus: Wrong response function code {command}";
-                throw new ProtocolException(303, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_RESPONSE_FUNCTION_CODE, errMsg);
             }
 
             if (dataLength > 0 && dataLength < (long)payloadLength)
             {
                 var errMsg = $"Modbus: Response data to short {dataLength}";
-                throw new ProtocolException(304, errMsg);
+                throw new ProtocolException((int)ErrorCode.WRONG_MESSAGE_LEN, errMsg);
             }
 
             if ((workValue & 0x80) > 0)
@@ -191,7 +192,7 @@ namespace AltaTix.Device.Protocol
             if (workValue != (byte)this._TxCommand)
             {
                 var errMsg = $"Modbus: Wrong Response command {workValue}";
-                throw new ProtocolException(307, errMsg);
+                throw new ProtocolException((int)ErrorCode.Wrong_Respone_Command, errMsg);
             }
 
             return payloadLength;
@@ -201,19 +202,19 @@ namespace AltaTix.Device.Protocol
         {
             if (status == 1)
             {
-                throw new ProtocolException(311, "Modbus: Command not supported");
+                throw new ProtocolException((int)ErrorCode.CommandUnknown, "Modbus: Command not supported");
             }
             else if (status == 2) // RMS can't write parameter
             {
-                throw new ProtocolException(310, "Modbus: Parameter error");
+                throw new ProtocolException((int)ErrorCode.ParameterError, "Modbus: Parameter error");
             }
             else if (status == 3)
             {
-                throw new ProtocolException(309, "Modbus: Write protected");
+                throw new ProtocolException((int)ErrorCode.WriteProtected, "Modbus: Write protected");
             }
             else if (status == 4) // RMS paired, no parameter writable
             {
-                throw new ProtocolException(308, "Modbus: RMS paired");
+                throw new ProtocolException((int)ErrorCode.WriteProtectedPaired, "Modbus: RMS paired");
             }
         }
     }
