@@ -732,14 +732,7 @@ namespace ZaldaRo.Driver.A3000.PF4
                 foreach (string tText in Text_21Chars)
                 {
                     tLine = string.Format("0;{0:00000};", addr);
-                    string tFText = tText.Trim();
-                    while (tEncoding.GetByteCount(tFText) > 21)
-                    {
-                        tFText = tFText.Substring(0, tFText.Length - 1);
-                    }
-                    byte[] tBytes = new byte[21];
-                    tEncoding.GetBytes(tFText, 0, tFText.Length, tBytes, 0);
-                    foreach (byte b in tBytes)
+                    foreach (byte b in GetSlotBytes(tEncoding, tText, 21))
                     {
                         tLine = string.Format("{0}{1:000};", tLine, b);
                     }
@@ -750,14 +743,7 @@ namespace ZaldaRo.Driver.A3000.PF4
                 foreach (string tText in Text_10Char)
                 {
                     tLine = string.Format("0;{0:00000};", addr);
-                    string tFText = tText.Trim();
-                    while (tEncoding.GetByteCount(tFText) > 10)
-                    {
-                        tFText = tFText.Substring(0, tFText.Length - 1);
-                    }
-                    byte[] tBytes = new byte[10];
-                    tEncoding.GetBytes(tFText, 0, tFText.Length, tBytes, 0);
-                    foreach (byte b in tBytes)
+                    foreach (byte b in GetSlotBytes(tEncoding, tText, 10))
                     {
                         tLine = string.Format("{0}{1:000};", tLine, b);
                     }
@@ -766,6 +752,21 @@ namespace ZaldaRo.Driver.A3000.PF4
                 }
                 return tDataLines.ToArray();
             }
+        }
+
+        /// <summary>
+        /// The trimmed text in a slot of fixed length: cut at a whole character, padded with zeros.
+        /// </summary>
+        private static byte[] GetSlotBytes(Encoding encoding, string text, int length)
+        {
+            string slotText = text.Trim();
+            while (encoding.GetByteCount(slotText) > length)
+            {
+                slotText = slotText.Substring(0, slotText.Length - 1);
+            }
+            byte[] bytes = new byte[length];
+            encoding.GetBytes(slotText, 0, slotText.Length, bytes, 0);
+            return bytes;
         }
 
     }
