@@ -43,9 +43,9 @@ namespace AltaTix.Device
 		{
 			string s = state ? "1" : "0";
 
-			IxlaViaReadOnlyAdapter<DeviceTest> mtank = new IxlaViaReadOnlyAdapter<DeviceTest>(
+			IxlaViaReadOnlyAdapter<DeviceTest> testAdapter = new IxlaViaReadOnlyAdapter<DeviceTest>(
 				 new DeviceTest() { Test = DeviceTest.eTest.SetRelays, Parameter = $"{index};{s};" });
-			return await ReadAsync(mtank);
+			return await ReadAsync(testAdapter);
 		}
 
 		public override async Task<bool?> GetMaintenanceModeAsync()
@@ -65,9 +65,9 @@ namespace AltaTix.Device
 		public override async Task<string> SetMaintenanceModeAsync(bool state)
 		{
 			string s = state ? "1" : "0";
-			IxlaViaReadOnlyAdapter<DeviceTest> mtank = new IxlaViaReadOnlyAdapter<DeviceTest>(
+			IxlaViaReadOnlyAdapter<DeviceTest> testAdapter = new IxlaViaReadOnlyAdapter<DeviceTest>(
 				 new DeviceTest() { Test = DeviceTest.eTest.StartStopMaintenance, Parameter = $"{s};"});
-			return await ReadAsync(mtank);
+			return await ReadAsync(testAdapter);
 		}
 		public override async Task<bool?> GetSwitchLockAsync()
 		{
@@ -102,8 +102,8 @@ namespace AltaTix.Device
 			{
 				pd.SwitchLockState = true;
 				pd.SwitchLockPassword = password;
-				var pw = new IxlaViaWriteOnlyAdapter<DeviceProperties>(pd);
-				result = await WriteAsync(pw);
+				var writeAdapter = new IxlaViaWriteOnlyAdapter<DeviceProperties>(pd);
+				result = await WriteAsync(writeAdapter);
 
 			}
 			else if (pd.SwitchLockState == true && status == false)
@@ -115,8 +115,8 @@ namespace AltaTix.Device
 
 				pd.SwitchLockState = false;
 				pd.SwitchLockPassword = "";
-				var pw = new IxlaViaWriteOnlyAdapter<DeviceProperties>(pd);
-				result = await WriteAsync(pw);
+				var writeAdapter = new IxlaViaWriteOnlyAdapter<DeviceProperties>(pd);
+				result = await WriteAsync(writeAdapter);
 
 			}
 			return result;

@@ -83,8 +83,8 @@ namespace AltaTix.Device
                 acquireUser.RefValue = referenceValue;
                 acquireUser.AcquireDate = DateTime.Now;
 
-                var aa = new RmsDeviceWriteOnlyAdapter<AcquireDataUserHumiDirect_Probe>(acquireUser) { ReceiveTimeout = LongerAdjustTimeout };
-                await WriteObject(aa);
+                var adapter = new RmsDeviceWriteOnlyAdapter<AcquireDataUserHumiDirect_Probe>(acquireUser) { ReceiveTimeout = LongerAdjustTimeout };
+                await WriteObject(adapter);
                 
                 if(Status == "OK") {
                     await ReadAdjustInfoAsyncInternal();
@@ -104,8 +104,8 @@ namespace AltaTix.Device
                     adjustUser.AdjustDate = DateTime.Now;
                     adjustUser.DeleteAcquired = true;
 
-                    var aa = new RmsDeviceWriteOnlyAdapter<AdjustDataUserHumi_Probe>(adjustUser) { ReceiveTimeout = LongerAdjustTimeout };
-                    await WriteObject(aa);
+                    var adapter = new RmsDeviceWriteOnlyAdapter<AdjustDataUserHumi_Probe>(adjustUser) { ReceiveTimeout = LongerAdjustTimeout };
+                    await WriteObject(adapter);
                     
                     if(Status == "OK") {
                         await ReadAdjustInfoAsyncInternal();
@@ -126,8 +126,8 @@ namespace AltaTix.Device
                 var resetAdjustUser = CreateResetAdjustDataUser();
                 resetAdjustUser.ResetDate = DateTime.Now;
 
-                var aa = new RmsDeviceWriteOnlyAdapter<ResetAdjustDataUserHumi_Probe>(resetAdjustUser) { ReceiveTimeout = LongerAdjustTimeout };
-                await WriteObject(aa);
+                var adapter = new RmsDeviceWriteOnlyAdapter<ResetAdjustDataUserHumi_Probe>(resetAdjustUser) { ReceiveTimeout = LongerAdjustTimeout };
+                await WriteObject(adapter);
 
                 if(Status == "OK") {
                     await ReadAdjustInfoAsyncInternal();

@@ -87,8 +87,8 @@ namespace AltaTix.Device
                     AcquireDate = DateTime.Now
                 };
 
-                var aa = new RmsDeviceWriteOnlyAdapter<AcquireDataUserTempDirect_Probe>(acquireUser) { ReceiveTimeout = LongerTempAdjustTimeout };
-                await WriteObject(aa);
+                var adapter = new RmsDeviceWriteOnlyAdapter<AcquireDataUserTempDirect_Probe>(acquireUser) { ReceiveTimeout = LongerTempAdjustTimeout };
+                await WriteObject(adapter);
                 
                 if(Status == "OK") {
                     await ReadAdjustInfoAsyncInternal();
@@ -107,9 +107,9 @@ namespace AltaTix.Device
                         DeleteAcquired = true
                     };
 
-                    var aa = new RmsDeviceWriteOnlyAdapter<AdjustDataUserTemp_Probe>(adjustUser) {
+                    var adapter = new RmsDeviceWriteOnlyAdapter<AdjustDataUserTemp_Probe>(adjustUser) {
                         ReceiveTimeout = LongerTempAdjustTimeout };
-                    await WriteObject(aa);
+                    await WriteObject(adapter);
 
                     if(Status == "OK") {
                         await ReadAdjustInfoAsyncInternal();
@@ -131,9 +131,9 @@ namespace AltaTix.Device
                     ResetDate = DateTime.Now
                 };
 
-                var aa = new RmsDeviceWriteOnlyAdapter<ResetAdjustDataUserTemp_Probe>(resetAdjustUser) {
+                var adapter = new RmsDeviceWriteOnlyAdapter<ResetAdjustDataUserTemp_Probe>(resetAdjustUser) {
                     ReceiveTimeout = LongerTempAdjustTimeout };
-                await WriteObject(aa);
+                await WriteObject(adapter);
 
                 if(Status == "OK") {
                     await ReadAdjustInfoAsyncInternal();
@@ -154,9 +154,9 @@ namespace AltaTix.Device
                     DeleteIndex = (byte)index
                 };
 
-                var aa = new RmsDeviceWriteOnlyAdapter<DeleteAcquiredDataUserTemp_Probe>(deleteAcquiredUser) {
+                var adapter = new RmsDeviceWriteOnlyAdapter<DeleteAcquiredDataUserTemp_Probe>(deleteAcquiredUser) {
                     ReceiveTimeout = LongerTempAdjustTimeout };
-                await WriteObject(aa);
+                await WriteObject(adapter);
                 
                 if(Status == "OK") {
                     await ReadAdjustInfoAsyncInternal();
