@@ -137,14 +137,7 @@ namespace AltaTix.Device
                 
                 await WriteObject(deleteAcquiredUser);
                 if(Status == "OK") {
-                    if (index == 0xFF || _HumiAdjustInfo.AcquiredCount <= 0) {
-                        _HumiAdjustInfo.AcquiredCount = 0;    
-                    } else {
-                        for (int idx = index; idx < _HumiAdjustInfo.AcquiredCount - 1; idx++) {
-                            _HumiAdjustInfo.Acquired[idx] = _HumiAdjustInfo.Acquired[idx + 1];
-                        }
-                        _HumiAdjustInfo.AcquiredCount--;
-                    }
+                    _HumiAdjustInfo.RemoveAcquired(index);
                     ApplyAcquireInfo();
                 }
             } finally {

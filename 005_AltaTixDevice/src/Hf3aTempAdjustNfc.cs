@@ -211,18 +211,7 @@ namespace AltaTix.Device
                 {
                     // Acquired count is not updated.
                     // Need to update AcquiredCount manually.
-                    if (index == 255 || _TempAdjustInfo.AcquiredCount <= 0)
-                    {
-                        _TempAdjustInfo.AcquiredCount = 0;
-                    }
-                    else
-                    {
-                        for (int idx = index; idx < _TempAdjustInfo.AcquiredCount - 1; idx++)
-                        {
-                            _TempAdjustInfo.Acquired[idx] = _TempAdjustInfo.Acquired[idx + 1];
-                        }
-                        _TempAdjustInfo.AcquiredCount--;
-                    }
+                    _TempAdjustInfo.RemoveAcquired(index);
                     ApplyAcquireInfo();
                 }
             }

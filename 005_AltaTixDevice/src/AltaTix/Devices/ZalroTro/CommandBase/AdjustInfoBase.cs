@@ -65,6 +65,25 @@ public abstract class AdjustInfoBase : AltaTix.Device.ReadOnlyPropertyBase
         }
     }
 
+    /// <summary>
+    /// Removes the acquired point at the index (255: all) from this copy, as the device does not send its new count.
+    /// </summary>
+    public void RemoveAcquired(int index)
+    {
+        if (index == 255 || AcquiredCount <= 0)
+        {
+            AcquiredCount = 0;
+        }
+        else
+        {
+            for (int idx = index; idx < AcquiredCount - 1; idx++)
+            {
+                Acquired[idx] = Acquired[idx + 1];
+            }
+            AcquiredCount--;
+        }
+    }
+
     protected static float[] ParseRefs(byte factor, Stream ms, byte maxAcquireCount)
     {
         var result = new float[maxAcquireCount];
