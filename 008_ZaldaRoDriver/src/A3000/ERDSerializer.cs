@@ -331,5 +331,21 @@ namespace ZaldaRo.Driver.A3000
                 return null;
             }
         }
+
+        /// <summary>
+        /// The text's UTF-8 bytes in a slot of fixed length: cut before a character that does not fit whole, padded with zeros.
+        /// </summary>
+        public static byte[] GetSlotBytes(Encoding encoding, string text, int length)
+        {
+            byte[] slot = new byte[length];
+            byte[] bytes = encoding.GetBytes(text);
+            int count = Math.Min(bytes.Length, length);
+            while (count > 0 && count < bytes.Length && (bytes[count] & 0xC0) == 0x80)
+            {
+                count--;
+            }
+            Array.Copy(bytes, slot, count);
+            return slot;
+        }
     }
 }

@@ -44,7 +44,7 @@ namespace ZaldaRo.Driver.A3000.CRP
 
                 string lng = this.Language.PadRight(32, (char)0);                
                 string data1 = String.Format("0;{0:00000};", 0x0800);
-                foreach(byte b in Slot(code, lng, 32))
+                foreach(byte b in ERDSerializer.GetSlotBytes(code, lng, 32))
                 {
                     data1 = String.Format("{0}{1:000};", data1, b);
                 }
@@ -55,7 +55,7 @@ namespace ZaldaRo.Driver.A3000.CRP
                 {
                     string data2 = String.Format("0;{0:00000};", currAdr);
                     string lng2 = txt.Trim().PadRight(32, (char)0);
-                    foreach (byte b in Slot(code, lng2, 32))
+                    foreach (byte b in ERDSerializer.GetSlotBytes(code, lng2, 32))
                     {
                         data2 = String.Format("{0}{1:000};", data2, b);
                     }
@@ -68,7 +68,7 @@ namespace ZaldaRo.Driver.A3000.CRP
                 {
                     string data3 = String.Format("0;{0:00000};", currAdr);
                     string lng3 = txt.Trim().PadRight(16, (char)0);
-                    foreach (byte b in Slot(code, lng3, 16))
+                    foreach (byte b in ERDSerializer.GetSlotBytes(code, lng3, 16))
                     {
                         data3 = String.Format("{0}{1:000};", data3, b);
                     }
@@ -81,7 +81,7 @@ namespace ZaldaRo.Driver.A3000.CRP
                 {
                     string data3 = String.Format("0;{0:00000};", currAdr);
                     string lng3 = txt.Trim().PadRight(8, (char)0);
-                    foreach (byte b in Slot(code, lng3, 8))
+                    foreach (byte b in ERDSerializer.GetSlotBytes(code, lng3, 8))
                     {
                         data3 = String.Format("{0}{1:000};", data3, b);
                     }
@@ -91,19 +91,6 @@ namespace ZaldaRo.Driver.A3000.CRP
 
                 return res.ToArray();
             }
-        }
-
-        private static byte[] Slot(Encoding code, string s, int len)
-        {
-            byte[] res = new byte[len];
-            byte[] src = code.GetBytes(s);
-            int n = Math.Min(src.Length, len);
-            while (n > 0 && n < src.Length && (src[n] & 0xC0) == 0x80)
-            {
-                n--;
-            }
-            Array.Copy(src, res, n);
-            return res;
         }
     }
 }

@@ -42,11 +42,7 @@ public class HF5LanguageData : IWriteObject
             foreach (var sText in Text_21Chars)
             {
                 sBuffer = string.Format("0;{0:00000};", iAdr);
-                var text = sText.Trim();
-                while (encoding.GetByteCount(text) > 21)
-                    text = text.Substring(0, text.Length - 1);
-                data = text.PadRight(text.Length + 21 - encoding.GetByteCount(text), '\0');
-                foreach (var t1 in encoding.GetBytes(data))
+                foreach (var t1 in ERDSerializer.GetSlotBytes(encoding, sText.Trim(), 21))
                     sBuffer = string.Format("{0}{1:000};", sBuffer, t1);
                 result.Add(sBuffer);
                 iAdr += 21;
@@ -57,11 +53,7 @@ public class HF5LanguageData : IWriteObject
             foreach (var sText in Text_10Char)
             {
                 sBuffer = string.Format("0;{0:00000};", iAdr);
-                var text = sText.Trim();
-                while (encoding.GetByteCount(text) > 10)
-                    text = text.Substring(0, text.Length - 1);
-                data = text.PadRight(text.Length + 10 - encoding.GetByteCount(text), '\0');
-                foreach (var t2 in encoding.GetBytes(data))
+                foreach (var t2 in ERDSerializer.GetSlotBytes(encoding, sText.Trim(), 10))
                     sBuffer = string.Format("{0}{1:000};", sBuffer, t2);
                 result.Add(sBuffer);
                 iAdr += 10;

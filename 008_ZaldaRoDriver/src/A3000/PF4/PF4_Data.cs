@@ -732,7 +732,7 @@ namespace ZaldaRo.Driver.A3000.PF4
                 foreach (string tText in Text_21Chars)
                 {
                     tLine = string.Format("0;{0:00000};", addr);
-                    foreach (byte b in GetSlotBytes(tEncoding, tText, 21))
+                    foreach (byte b in ERDSerializer.GetSlotBytes(tEncoding, tText.Trim(), 21))
                     {
                         tLine = string.Format("{0}{1:000};", tLine, b);
                     }
@@ -743,7 +743,7 @@ namespace ZaldaRo.Driver.A3000.PF4
                 foreach (string tText in Text_10Char)
                 {
                     tLine = string.Format("0;{0:00000};", addr);
-                    foreach (byte b in GetSlotBytes(tEncoding, tText, 10))
+                    foreach (byte b in ERDSerializer.GetSlotBytes(tEncoding, tText.Trim(), 10))
                     {
                         tLine = string.Format("{0}{1:000};", tLine, b);
                     }
@@ -752,21 +752,6 @@ namespace ZaldaRo.Driver.A3000.PF4
                 }
                 return tDataLines.ToArray();
             }
-        }
-
-        /// <summary>
-        /// The trimmed text in a slot of fixed length: cut at a whole character, padded with zeros.
-        /// </summary>
-        private static byte[] GetSlotBytes(Encoding encoding, string text, int length)
-        {
-            string slotText = text.Trim();
-            while (encoding.GetByteCount(slotText) > length)
-            {
-                slotText = slotText.Substring(0, slotText.Length - 1);
-            }
-            byte[] bytes = new byte[length];
-            encoding.GetBytes(slotText, 0, slotText.Length, bytes, 0);
-            return bytes;
         }
 
     }
