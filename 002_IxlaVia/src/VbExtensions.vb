@@ -64,4 +64,17 @@ Module VbExtensions
                 Throw New NotImplementedException("Fehlendes DateIntervall")
             End If
         End Function
+
+    ''' <summary>
+    ''' Writes text as UTF-8 into a fixed-width field, keeping only whole characters that fit and
+    ''' padding the rest with spaces. Never writes past offset + length.
+    ''' </summary>
+    Public Sub WriteFixedText(ByVal value As String, ByVal data() As Byte, ByVal offset As Integer, ByVal length As Integer)
+        Dim n As Integer = Math.Min(value.Length, length)
+        While n > 0 AndAlso System.Text.Encoding.UTF8.GetByteCount(value.Substring(0, n)) > length
+            n -= 1
+        End While
+        Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(value.Substring(0, n).PadRight(length))
+        Array.Copy(bytes, 0, data, offset, length)
+    End Sub
 End Module

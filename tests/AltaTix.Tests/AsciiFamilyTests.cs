@@ -200,6 +200,12 @@ public class AsciiFamilyTests : IDisposable
         Assert.Equal("OK", await device.ReadAsync(properties));
         ((IxlaVia.CRP5.DeviceProperties)properties.ReadObject).Description = "ROOM A";
         Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        var settings = (IxlaVia.CRP5.DeviceProperties)properties.ReadObject;
+        (settings.DescriptionPressure, settings.Description) = ("DP 1", "Südflügel äöü");
+        Assert.Equal("OK", await device.WriteAsync((IWriteable)properties));
+        Assert.Equal("OK", await device.ReadAsync(properties));
+        settings = (IxlaVia.CRP5.DeviceProperties)properties.ReadObject;
+        Assert.Equal(("Südflügel", "DP 1"), (settings.Description, settings.DescriptionPressure));
         Assert.Equal("OK", await device.SwitchRelaisAsync(2, true));
         Assert.Equal("2;1", standIn.Relays);
 

@@ -112,10 +112,10 @@ Public Class DeviceProperties
             Return System.Text.Encoding.UTF8.GetString(Data, eAdrDevice.D_LockPw, 8).Trim(Chr(0)).Trim
         End Get
         Set(value As String)
-            ' Padding supplies the eight characters GetBytes reads. Longer input is cut to its
-            ' first eight characters, and Nothing throws here.
+            ' Padding fills the field with spaces. Longer input keeps only the leading characters
+            ' whose encoding fits in eight bytes, and Nothing throws here.
             value = value.PadRight(8)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 8, Data, eAdrDevice.D_LockPw)
+            WriteFixedText(value, Data, eAdrDevice.D_LockPw, 8)
         End Set
     End Property
     ''' <summary>
@@ -170,11 +170,10 @@ Public Class DeviceProperties
             Return System.Text.Encoding.UTF8.GetString(Data, eAdrDescriptions.D_Device, 12).Trim(Chr(0)).Trim
         End Get
         Set(value As String)
-            ' GetBytes below reads exactly 12 characters and throws if the string is shorter,
-            ' which is why the value is padded first. A longer value keeps only its first 12
-            ' characters, and Nothing throws at PadRight.
+            ' The value is padded with spaces first. A longer value keeps only the leading
+            ' characters whose encoding fits in 12 bytes, and Nothing throws at PadRight.
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Device)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Device, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -184,7 +183,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_DiffPress)
+            WriteFixedText(value, Data, eAdrDescriptions.D_DiffPress, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -194,7 +193,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Rel1)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Rel1, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -204,7 +203,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Rel2)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Rel2, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -214,7 +213,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Rel3)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Rel3, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -224,7 +223,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Rel4)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Rel4, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -234,7 +233,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Rel5)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Rel5, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -244,7 +243,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Rel6)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Rel6, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -254,7 +253,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Probe)
+            WriteFixedText(value, Data, eAdrDescriptions.D_Probe, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -264,7 +263,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_AIn1)
+            WriteFixedText(value, Data, eAdrDescriptions.D_AIn1, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -274,7 +273,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_AIn2)
+            WriteFixedText(value, Data, eAdrDescriptions.D_AIn2, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -284,7 +283,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_DIn1)
+            WriteFixedText(value, Data, eAdrDescriptions.D_DIn1, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -294,7 +293,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_DIn2)
+            WriteFixedText(value, Data, eAdrDescriptions.D_DIn2, 12)
         End Set
     End Property
     <ComponentModel.Category("Description")>
@@ -304,7 +303,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(12)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_AmbiPressure)
+            WriteFixedText(value, Data, eAdrDescriptions.D_AmbiPressure, 12)
         End Set
     End Property
     ''' <summary>
@@ -384,7 +383,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(2)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 2, Data, eAdrUnit.U_HumiStr)
+            WriteFixedText(value, Data, eAdrUnit.U_HumiStr, 2)
         End Set
     End Property
     ''' <summary>
@@ -398,7 +397,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(4)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 4, Data, eAdrUnit.U_AIn1)
+            WriteFixedText(value, Data, eAdrUnit.U_AIn1, 4)
         End Set
     End Property
     <ComponentModel.Category("Unit")>
@@ -408,7 +407,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(4)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 4, Data, eAdrUnit.U_AIn2)
+            WriteFixedText(value, Data, eAdrUnit.U_AIn2, 4)
         End Set
     End Property
     ''' <summary>
@@ -1797,7 +1796,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(20)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 20, Data, eAdrDigitalIn.D_DIn1DescriptLo)
+            WriteFixedText(value, Data, eAdrDigitalIn.D_DIn1DescriptLo, 20)
         End Set
     End Property
     <ComponentModel.Category("DigtalIn")>
@@ -1807,7 +1806,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(20)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 20, Data, eAdrDigitalIn.D_DIn1DescriptHi)
+            WriteFixedText(value, Data, eAdrDigitalIn.D_DIn1DescriptHi, 20)
         End Set
     End Property
     <ComponentModel.Category("DigtalIn")>
@@ -1817,7 +1816,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(20)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 20, Data, eAdrDigitalIn.D_DIn2DescriptLo)
+            WriteFixedText(value, Data, eAdrDigitalIn.D_DIn2DescriptLo, 20)
         End Set
     End Property
     <ComponentModel.Category("DigtalIn")>
@@ -1827,7 +1826,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(20)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 20, Data, eAdrDigitalIn.D_DIn2DescriptHi)
+            WriteFixedText(value, Data, eAdrDigitalIn.D_DIn2DescriptHi, 20)
         End Set
     End Property
 
@@ -1990,7 +1989,7 @@ Public Class DeviceProperties
         End Get
         Set(value As String)
             value = value.PadRight(8)
-            System.Text.Encoding.UTF8.GetBytes(value, 0, 8, Data, eAdrSwitches.S_LockPw)
+            WriteFixedText(value, Data, eAdrSwitches.S_LockPw, 8)
         End Set
     End Property
 
