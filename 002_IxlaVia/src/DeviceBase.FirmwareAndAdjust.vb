@@ -90,9 +90,12 @@ Partial Public Class DeviceBase
                     If Line.Substring(7, 2) = "02" Then     'New Adress
                         StringList.Add("P" + Line.Substring(9, 4))
                         NewAdress = ("&H" & Line.Substring(9, 4)) * 16
-                    ElseIf Line.Substring(7, 2) <> "00" Then    'not data
+                    ElseIf Line.Substring(7, 2) = "01" Then    'end of file
                         ReadHexFile2 = True
                         Exit While
+                    ElseIf Line.Substring(7, 2) = "04" AndAlso Line.Substring(9, 4) <> "0000" Then    'data above 64K not supported
+                        Exit While
+                    ElseIf Line.Substring(7, 2) <> "00" Then    'not data, skipped
                     ElseIf Line(0) <> ":"c Or Line.Length < 11 Then  'not supported Hex-format
                         Exit While
                     Else

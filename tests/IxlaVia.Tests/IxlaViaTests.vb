@@ -3,6 +3,7 @@ Imports System.IO
 Public Class IxlaViaTests
 
     Private Const HexFile As String =
+        ":020000040000FA" & vbCrLf &
         ":100800000102030405060708090A0B0C0D0E0F1000" & vbCrLf &
         ":00000001FF" & vbCrLf
 
