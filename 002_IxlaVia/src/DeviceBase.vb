@@ -189,7 +189,7 @@ Partial Public Class DeviceBase
                         DeviceData(1) = m_Probes(0).ProbeVersion
                         DeviceData(2) = m_Probes(0).ProbeSerialnumber
                         DeviceData(3) = m_Probes(0).ProbeDescription
-                        DeviceData(4) = d(start + 18)
+                        DeviceData(4) = d(start + 23)
                         'second probe
                         NewData = NewData.ToArray()
                         ' This is written as three digits, so 11 becomes "011", which Type still
@@ -410,7 +410,7 @@ Partial Public Class DeviceBase
             <Category("Device")>
             Public ReadOnly Property Type As eProbeType
                 Get
-                    Return Int32.Parse(d(0))
+                    Return Val(d(0))
                 End Get
             End Property
 

@@ -23,6 +23,10 @@ Public Class IxlaViaTests
         Assert.Equal("°C", measurement.Probe(0).TempUnit)
         Assert.Equal("123456", measurement.Serialnumber)
         Assert.Equal("HC2ASim", measurement.Description)
+
+        ' A dual-calc block carries the device alarm byte at the end of its five-field tail.
+        measurement.SetData("010;35.00;%rh;0;=;23.00;°C;0;=;Dp;12.20;°C;0;=;Tw;16.10;°C;0;+;19;V1.2-1;123456;HC2ASim;2;")
+        Assert.Equal(2, measurement.DeviceAlarm)
     End Sub
 
     <Fact>
