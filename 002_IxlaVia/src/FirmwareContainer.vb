@@ -90,6 +90,7 @@ Public Class FirmwareContainer
 
             'dito, zuerst dicht, dahier die zwei byte, die eine TextReader nicht mag...
             stream = New FileStream(fileName, FileMode.Open, FileAccess.Read)
+            Try
             stream.ReadByte()
             stream.ReadByte()
 
@@ -101,7 +102,9 @@ Public Class FirmwareContainer
             xmlReader.XmlResolver = Nothing
             DeSerializeFromCompressedXML = CType(serializer.Deserialize(xmlReader), T)
             xmlReader.Close()
+            Finally
             If stream IsNot Nothing Then stream.Close()
+            End Try
 
         Else
             Return Nothing
