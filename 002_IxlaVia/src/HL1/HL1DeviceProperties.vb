@@ -241,6 +241,8 @@ Namespace HL1
             Dim LogListString As String
             Dim enUSFormat As New NumberFormatInfo
             enUSFormat.NumberDecimalSeparator = "."
+            ' An unset (NaN) value goes back out as the device's "--.--" placeholder.
+            enUSFormat.NaNSymbol = "--.--"
 
             OutList.Add(IIf(Me.Alarm1Enable, "1", "0"))
             OutList.Add(Me.Alarm1Low.ToString("0.0", enUSFormat))
