@@ -61,7 +61,7 @@ Namespace HL20
                 DataString = DataString.Trim("}"c, " "c)
 
                 ' Hex pairs become bytes, and conversion stops at the first pair that is not hex.
-                For cnt As Integer = 0 To (DataString.Length / 2) - 1
+                For cnt As Integer = 0 To (DataString.Length \ 2) - 1
                     If Byte.TryParse(DataString.Substring(cnt * 2, 2), NumberStyles.HexNumber, CultureInfo.InvariantCulture, tmpByteVal) Then
                         ByteArray.Add(tmpByteVal)
                     Else
