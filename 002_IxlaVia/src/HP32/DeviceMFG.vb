@@ -45,7 +45,7 @@ Public Class DeviceMFG
             ' ISO-8859-1 uses one byte per character, so twelve characters fill exactly bytes
             ' 20-31.
             Dim ByteToStr As System.Text.Encoding = System.Text.Encoding.GetEncoding("ISO-8859-1")
-            Return ByteToStr.GetString(Data, 20, 12).Trim
+            Return ByteToStr.GetString(Data, 20, 12).TrimEnd(Chr(0)).Trim
         End Get
         Set(value As String)
             ' Padded with NUL so a shorter name overwrites all twelve bytes. Longer names are cut
