@@ -270,7 +270,7 @@ Public Class DeviceMFG
     Public ReadOnly Property ProdIDString() As String
         Get
             ' ProdID 3 with a date 100 s after the epoch gives "3-0000000100".
-            Return ProdID & "-" & Format(CSng(DateDiff(DateInterval.Second, New Date(2007, 1, 1), ProdDate)), "0000000000")
+            Return ProdID & "-" & DateDiff(DateInterval.Second, New Date(2007, 1, 1), ProdDate).ToString("0000000000")
         End Get
     End Property
 
