@@ -36,7 +36,7 @@ Public Class PF5FirmwareUpdate
 
     Private Sub PrepareWriteData(ByVal intelHexLines As String, ByVal testCmd As Integer, ByVal maxAdr As Integer)
         Dim ba = IntelHexToBytes(intelHexLines)
-        If ba Is Nothing Then Exit Sub
+        If ba Is Nothing Then Throw New IO.InvalidDataException("Invalid Intel HEX data.")
         ' Integer division assignment rounds, so Integer.MaxValue becomes 67108864 blocks and the
         ' default sets no limit.
         maxAdr /= 32
@@ -45,7 +45,7 @@ Public Class PF5FirmwareUpdate
         Dim MaxIndex = CInt(Math.Ceiling(ba.Length / 32))
         MaxIndex = Math.Min(MaxIndex, maxAdr)
 
-        ' A new load replaces both lists, but an unparsable file exits above and keeps the
+        ' A new load replaces both lists, but an unparsable file throws above and keeps the
         ' previous ones.
         _Commands = New List(Of String)(MaxIndex + 1)
         _Data = New List(Of String)(MaxIndex + 1)
