@@ -1,7 +1,7 @@
 Imports System.Globalization
 
 Module VbExtensions
-        Public Sub ToSingle(ByVal value As String, result As Single)
+        Public Sub ToSingle(ByVal value As String, ByRef result As Single)
             Single.TryParse(value, NumberStyles.Float,
                             CultureInfo.InvariantCulture, result)
         End Sub
