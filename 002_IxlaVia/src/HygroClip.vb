@@ -1001,7 +1001,7 @@ Public Class HygroClip
             Get
                 ' ProdID, a dash, then the production seconds as ten digits. Example: ProdID 3 and
                 ' 86400 seconds give "3-0000086400".
-                Return CStr(ProdID) & "-" & Format(CSng(DateDiff(DateInterval.Second, New Date(2007, 1, 1, 0, 0, 0), ProdDate)), "0000000000")
+                Return CStr(ProdID) & "-" & DateDiff(DateInterval.Second, New Date(2007, 1, 1, 0, 0, 0), ProdDate).ToString("0000000000")
             End Get
         End Property
 
