@@ -390,10 +390,10 @@ Namespace PF5
                 Return Encoding.UTF8.GetString(Data, 16, 8).Trim(Chr(0)).Trim
             End Get
             Set(value As String)
-                ' Padding with spaces gives GetBytes at least 8 characters. Characters after the
-                ' eighth are dropped. A Nothing value throws here.
+                ' Padding fills the field with spaces. Longer input keeps only the leading characters
+                ' whose encoding fits in eight bytes. A Nothing value throws here.
                 value = value.PadRight(8)
-                Encoding.UTF8.GetBytes(value, 0, 8, Data, 16)
+                WriteFixedText(value, Data, 16, 8)
             End Set
         End Property
 
@@ -407,11 +407,10 @@ Namespace PF5
                 Return Encoding.UTF8.GetString(Data, eAdrDescriptions.D_Device, 12).Trim(Chr(0)).Trim
             End Get
             Set(value As String)
-                ' Padding guarantees GetBytes 12 characters, and longer text is cut to its first
-                ' 12. ASCII text then fills exactly the 12-byte field. A Nothing value throws
-                ' here.
+                ' Padding fills the field with spaces, and longer text keeps only the leading
+                ' characters whose encoding fits in 12 bytes. A Nothing value throws here.
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Device)
+                WriteFixedText(value, Data, eAdrDescriptions.D_Device, 12)
             End Set
         End Property
         <Category("Device")>
@@ -421,7 +420,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_DiffPress)
+                WriteFixedText(value, Data, eAdrDescriptions.D_DiffPress, 12)
             End Set
         End Property
         <Category("Device")>
@@ -431,7 +430,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Rel)
+                WriteFixedText(value, Data, eAdrDescriptions.D_Rel, 12)
             End Set
         End Property
         <Category("Device")>
@@ -441,7 +440,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_Probe)
+                WriteFixedText(value, Data, eAdrDescriptions.D_Probe, 12)
             End Set
         End Property
         <Category("Device")>
@@ -451,7 +450,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_AIn)
+                WriteFixedText(value, Data, eAdrDescriptions.D_AIn, 12)
             End Set
         End Property
         <Category("Device")>
@@ -461,7 +460,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_AirFlF)
+                WriteFixedText(value, Data, eAdrDescriptions.D_AirFlF, 12)
             End Set
         End Property
         <Category("Device")>
@@ -471,7 +470,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_AirFlV)
+                WriteFixedText(value, Data, eAdrDescriptions.D_AirFlV, 12)
             End Set
         End Property
         <Category("Device")>
@@ -481,7 +480,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_AmbiPressure)
+                WriteFixedText(value, Data, eAdrDescriptions.D_AmbiPressure, 12)
             End Set
         End Property
         <Category("Device")>
@@ -491,7 +490,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(12)
-                Encoding.UTF8.GetBytes(value, 0, 12, Data, eAdrDescriptions.D_PT100)
+                WriteFixedText(value, Data, eAdrDescriptions.D_PT100, 12)
             End Set
         End Property
 
@@ -579,7 +578,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(6)
-                Encoding.UTF8.GetBytes(value, 0, 6, Data, eAdrUnit.U_HumiStr)
+                WriteFixedText(value, Data, eAdrUnit.U_HumiStr, 6)
             End Set
         End Property
         <Category("Unit")>
@@ -590,7 +589,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(4)
-                Encoding.UTF8.GetBytes(value, 0, 4, Data, eAdrUnit.U_AIn)
+                WriteFixedText(value, Data, eAdrUnit.U_AIn, 4)
             End Set
         End Property
         <Category("Unit")>
@@ -2055,7 +2054,7 @@ Namespace PF5
             End Get
             Set(value As String)
                 value = value.PadRight(6)
-                Encoding.UTF8.GetBytes(value, 0, 6, Data, eAdrBluetooth.Bt_Name)
+                WriteFixedText(value, Data, eAdrBluetooth.Bt_Name, 6)
             End Set
         End Property
 
