@@ -343,9 +343,8 @@ Namespace PF5
         Public Property FDADate As Date
             Get
                 ' The field holds the number of 5-second steps since 2000-01-01 00:00:00, so 720
-                ' means 01:00:00 on that day. Offset 6 is eAdrDevice.D_FDA_Date, and the field is
-                ' 4 bytes long, up to D_FDA_ID.
-                Dim FDADateOffset As UInt32 = BitConverter.ToUInt32(Data, 6)
+                ' means 01:00:00 on that day. The field is 4 bytes long, up to D_FDA_ID.
+                Dim FDADateOffset As UInt32 = BitConverter.ToUInt32(Data, eAdrDevice.D_FDA_Date)
                 ' An all-ones field reads as step 0, so the property then shows 2000-01-01
                 ' 00:00:00.
                 If FDADateOffset = UInt32.MaxValue Then
@@ -365,35 +364,34 @@ Namespace PF5
                 Dim DateDifference As UInt32 = Convert.ToUInt32(DateDiff(DateInterval.Second, New Date(2000, 1, 1, 0, 0, 0, 0), value) / 5)
 
                 Dim bytes = BitConverter.GetBytes(DateDifference)
-                Array.Copy(bytes, 0, Data, 6, 4)
+                Array.Copy(bytes, 0, Data, eAdrDevice.D_FDA_Date, 4)
             End Set
         End Property
 
         <XmlIgnore>
         Public Property Protection As Boolean Implements IWriteProtection.Protection
             Get
-                ' Offset 14 is D_LockState. Any non-zero byte reads as protected, and writing
-                ' stores exactly 1 or 0.
-                Return Data(14) > 0
+                ' Any non-zero byte reads as protected, and writing stores exactly 1 or 0.
+                Return Data(eAdrDevice.D_LockState) > 0
             End Get
             Set(value As Boolean)
-                Data(14) = CType(IIf(value, 1, 0), Byte)
+                Data(eAdrDevice.D_LockState) = CType(IIf(value, 1, 0), Byte)
             End Set
         End Property
 
         <XmlIgnore>
         Public Property Password As String Implements IWriteProtection.Password
             Get
-                ' The password uses the 8 bytes at offset 16 (D_LockPw). Reading trims NULs and
+                ' The password uses the 8 bytes at D_LockPw. Reading trims NULs and
                 ' then whitespace at both ends, so leading or trailing spaces in a password do not
                 ' survive a round trip.
-                Return Encoding.UTF8.GetString(Data, 16, 8).Trim(Chr(0)).Trim
+                Return Encoding.UTF8.GetString(Data, eAdrDevice.D_LockPw, 8).Trim(Chr(0)).Trim
             End Get
             Set(value As String)
                 ' Padding fills the field with spaces. Longer input keeps only the leading characters
                 ' whose encoding fits in eight bytes. A Nothing value throws here.
                 value = value.PadRight(8)
-                WriteFixedText(value, Data, 16, 8)
+                WriteFixedText(value, Data, eAdrDevice.D_LockPw, 8)
             End Set
         End Property
 
