@@ -374,7 +374,7 @@ Public Class DeviceProperties
         End Set
     End Property
     ''' <summary>
-    ''' Two-byte text at 270; a longer value keeps only its first two characters.
+    ''' Two-byte text at 270; a longer value keeps only the leading characters that fit in two bytes.
     ''' </summary>
     <ComponentModel.Category("Unit")>
     Public Property UnitHumiString As String
@@ -387,8 +387,8 @@ Public Class DeviceProperties
         End Set
     End Property
     ''' <summary>
-    ''' Four-byte text at 272; UnitAnalogIn2 follows at 276, and a longer value keeps its first four
-    ''' characters.
+    ''' Four-byte text at 272; UnitAnalogIn2 follows at 276, and a longer value keeps only the
+    ''' leading characters that fit in four bytes.
     ''' </summary>
     <ComponentModel.Category("Unit")>
     Public Property UnitAnalogIn1 As String
