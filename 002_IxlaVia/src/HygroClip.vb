@@ -246,10 +246,10 @@ Public Class HygroClip
             Dim Remaining As Integer = Integer.Parse(Parts(2))
 
             ' Turns the reply character limit into bytes per part. It reserves 10 characters and
-            ' counts 4 per byte. Example: 130 gives 30 bytes, so Count 30 (60 bytes from 678)
-            ' becomes parts at 678 and 708 with offsets 0 and 30. The limit must be at least 14 so
-            ' that each part holds at least one byte.
-            maxReadLength = Math.Floor((maxReadLength - 10) / 4)
+            ' counts 4 per byte, rounded down to whole points of 2 bytes. Example: 130 gives 30
+            ' bytes, so Count 30 (60 bytes from 678) becomes parts at 678 and 708 with offsets 0
+            ' and 30. The limit must be at least 18 so that each part holds at least one point.
+            maxReadLength = Math.Floor((maxReadLength - 10) / 8) * 2
 
             ReadCommands = New List(Of String)
             _PartOffset = New List(Of Integer)
@@ -291,19 +291,17 @@ Public Class HygroClip
                 Offset = _PartOffset(partIndex)
 
                 If ReadMode = eReadMode.RawValues Then
-                    ' Writes Count points starting at the part's first point, whatever the part's
-                    ' length. Points past the received bytes become zero until a later part
-                    ' overwrites them, so parts are applied in index order. The same holds for the
-                    ' two branches below.
-                    For i = 0 To m_Count - 1
+                    ' Writes the points received in this part, starting at the part's first
+                    ' point. The same holds for the two branches below.
+                    For i = 0 To Math.Min(iStr.Length \ 2, m_Count) - 1
                         m_RawValues(i + Offset / 2) = BitConverter.ToInt16(Rawdata, i * 2)
                     Next
                 ElseIf ReadMode = eReadMode.AdjValues Then
-                    For i = 0 To m_Count - 1
+                    For i = 0 To Math.Min(iStr.Length \ 2, m_Count) - 1
                         m_AdjValues(i + Offset / 2) = BitConverter.ToUInt16(Rawdata, i * 2)
                     Next
                 ElseIf ReadMode = eReadMode.TempValues Then
-                    For i = 0 To m_Count - 1
+                    For i = 0 To Math.Min(iStr.Length \ 2, m_Count) - 1
                         m_TempValues(i + Offset / 2) = BitConverter.ToInt16(Rawdata, i * 2)
                     Next
                 End If

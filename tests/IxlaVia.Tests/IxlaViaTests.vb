@@ -45,6 +45,22 @@ Public Class IxlaViaTests
     End Sub
 
     <Fact>
+    Public Sub AquiredPoints_ReadInParts_FillEachPointFromItsPart()
+        ' 60 points (120 bytes); a reply limit of 134 characters leaves room for 31 bytes a part.
+        Dim points As New HygroClip.AquiredPoints() With {.Count = 60, .ReadMode = HygroClip.AquiredPoints.eReadMode.AdjValues}
+        points.InitReadCommands(134)
+
+        For part = 0 To points.ReadCommands.Count - 1
+            Dim fields = points.ReadCommands(part).Split(";"c)
+            ' Point i holds the value i: its low byte is i, its high byte 0.
+            Dim reply = String.Concat(Enumerable.Range(CInt(fields(1)) - 878, CInt(fields(2))).Select(Function(b) If(b Mod 2 = 0, b \ 2, 0).ToString("000") & ";"))
+            points.SetData(reply, part)
+        Next
+
+        Assert.Equal(Enumerable.Range(0, 60).Select(Function(i) CUShort(i)), points.AdjValues.Take(60))
+    End Sub
+
+    <Fact>
     Public Sub HexFile_LoadedIntoFirmwareUpdate_GivesFlaSequence()
         Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".hex")
         IO.File.WriteAllText(file, HexFile)
