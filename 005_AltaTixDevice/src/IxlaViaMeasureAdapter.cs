@@ -75,7 +75,7 @@ namespace AltaTix.Device
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.Conductivity:
-                        AddValue(MeasurePointType.Pressure, probe.Humi, sensor);
+                        AddValue(MeasurePointType.Conductivity, probe.Humi, sensor);
                         break;
 
                     case DeviceMeasurement.ProbeData.eProbeType.LeafWetness:
